@@ -1,0 +1,62 @@
+using System;
+using System.Collections.Generic;
+using AccCoreLib;
+using System.Runtime.InteropServices;
+
+namespace GARVAVIK.Services
+{
+    public class PreHooks : IAccPreferencesHook
+    {
+        Dictionary<string, object> has = new Dictionary<string, object>();
+
+        object IAccPreferencesHook.GetChildSpecifiers(string specifier)
+        {
+            List<string> childs = new List<string>();
+            foreach (string child in has.Keys)
+            {
+                // Any longer key with this prefix counts, so "ab" lists "abc" and nested
+                // descendants as well as direct children. Reset keys stay listed.
+                if (child.StartsWith(specifier) && !child.Equals(specifier))
+                {
+                    childs.Add(child);
+                }
+            }
+            if (childs.Count > 0)
+            {
+                return childs.ToArray();
+            }
+            else
+            {
+                // When no key qualifies, this throws instead of returning an empty array. The
+                // HRESULT has its high bit set, so the following return is never reached.
+                Marshal.ThrowExceptionForHR(unchecked((int)0x80040203));
+                return null;
+            }
+        }
+
+        object IAccPreferencesHook.GetDefaultValue(string specifier)
+        {
+            Marshal.ThrowExceptionForHR(unchecked((int)0x80040203));
+            return null;
+        }
+
+        object IAccPreferencesHook.GetValue(string specifier)
+        {
+            // A missing key and a reset key both yield null.
+            if (has.ContainsKey(specifier)) return has[specifier];
+            else return null;
+        }
+
+        void IAccPreferencesHook.Reset(string specifier)
+        {
+            // Reset keeps the key with a null value rather than removing it.
+            has[specifier] = null;
+        }
+
+        void IAccPreferencesHook.SetValue(string specifier, object value)
+        {
+            if (!has.ContainsKey(specifier)) has.Add(specifier, value);
+            else has[specifier] = value;
+        }
+    }
+}
