@@ -14,6 +14,14 @@ Public Enum Status
     Available
 End Enum
 
+''' <summary>
+''' Codes passed to OnOffBuddy on a LOGOFF packet, the same numbers MessageQueue.HandleOffline uses.
+''' </summary>
+Public Enum OnOff
+    Offline = 7
+    Online = 8
+End Enum
+
 Public Enum ProxyType
     None = 0
     Socks4

@@ -1,4 +1,4 @@
-Imports System, System.Net, System.Net.Sockets, System.Threading, System.Text, YahooCryptNET
+Imports System, System.Net, System.Net.Sockets, System.Threading, System.Text
 
 Public Class YRoomList
     Public _roomList As New ArrayList()

@@ -8,15 +8,15 @@ Partial Public Class YahooClient
     Inherits System.ComponentModel.Component
 
     Protected Overridable Sub OnReceive(ByVal receivedData As String)
-        RaiseEvent ReceiveEvent(receivedData)
+        RaiseEvent Receive(receivedData)
     End Sub
 
     Protected Overridable Sub OnConnected(ByVal connected As Boolean)
-        RaiseEvent ConnectedEvent(connected)
+        RaiseEvent Connected(connected)
     End Sub
 
     Protected Overridable Sub OnExcpetion(ByVal ex As Exception)
-        RaiseEvent ExceptionEvent(ex)
+        RaiseEvent Exception(ex)
     End Sub
 
 #Region "Variables"
@@ -33,7 +33,7 @@ Partial Public Class YahooClient
             BeginDataReceive(_mySocket)
 
         Catch ex As Exception
-            RaiseEvent DisconectEvent()
+            RaiseEvent Disconect()
         End Try
     End Sub
 
@@ -157,7 +157,7 @@ Partial Public Class YahooClient
                 YahooCrypt(RawData, Pass)
             Case 84
                 bLogOut = True
-                RaiseEvent LogInStatusEvent("LogIn Failure !!!")
+                RaiseEvent LogInStatus("LogIn Failure !!!")
 
             Case 85 'Parse Yahoo Buddy List
                 If InStr(1, RawTmp, "87" & strCompareTmp, CompareMethod.Binary) > 0 Then
@@ -231,7 +231,7 @@ Partial Public Class YahooClient
                 X = sArr_Value(0)
             End If
 
-            RaiseEvent AccessDeniedBuddyEvent(X2, ID, X)
+            RaiseEvent AccessDeniedBuddy(X2, ID, X)
 
         End If
 
@@ -266,7 +266,7 @@ Partial Public Class YahooClient
             strTmp = Header("54", strTmp)
             SendData(strTmp)
         Catch ex As Exception
-            RaiseEvent DisconnectErrorEvent("Coundn't login account " & ID & " .")
+            RaiseEvent DisconnectError("Coundn't login account " & ID & " .")
         End Try
 
     End Sub
@@ -276,7 +276,7 @@ Partial Public Class YahooClient
         Try
             Str = Yahoo.Crypt.Encryptor.GetEncryptedStrings(Pass, Seed)
         Catch ex As Exception
-            RaiseEvent DisconnectErrorEvent("Coundn't login account " & ID & " .")
+            RaiseEvent DisconnectError("Coundn't login account " & ID & " .")
         End Try
 
     End Sub
@@ -290,7 +290,7 @@ Partial Public Class YahooClient
 
         strMessage = Split(sData, "20" & PacketDeli)(1)
         strMessage = Split(strMessage, PacketDeli)(0)
-        RaiseEvent GetFileEvent(strFrom, strTo, strMessage)
+        RaiseEvent GetFile(strFrom, strTo, strMessage)
 
     End Sub
     Public Sub SendFile(ByVal From As String, ByVal Whoto As String, ByVal fileName As String)
@@ -376,7 +376,7 @@ Partial Public Class YahooClient
             UsersRoom.Add(strTmp)
             strTmp = String.Empty
         Next
-        RaiseEvent JoinChatRoomEvent(ChatID, RoomName, UsersRoom)
+        RaiseEvent JoinChatRoom(ChatID, RoomName, UsersRoom)
 
     End Sub
     Public Sub ParseChatJoin(ByVal Room As String, ByVal CatID As String)
@@ -443,7 +443,7 @@ Partial Public Class YahooClient
         Try
             If _mySocket.Connected = True Then _mySocket.Send(bytHeader)
         Catch ex As Exception
-            RaiseEvent DisconnectErrorEvent(ex.ToString())
+            RaiseEvent DisconnectError(ex.ToString())
         End Try
 
     End Sub
@@ -458,12 +458,12 @@ Partial Public Class YahooClient
                 strTmp2 = Split(Split(strReceive, "20" & PacketDeli)(1), PacketDeli)(0)
                 WriteToErrorLog(strFrom9, " Get Avatar", strTmp2)
             Catch exAvatar As Exception
-                RaiseEvent AvatarInfoEvent(strFrom9, Nothing)
+                RaiseEvent AvatarInfo(strFrom9, Nothing)
                 WriteToErrorLog(exAvatar.ToString, " Get Avatar", "")
                 Exit Sub
             End Try
 
-            RaiseEvent AvatarInfoEvent(strFrom9, strTmp2)
+            RaiseEvent AvatarInfo(strFrom9, strTmp2)
 
         Else
             strTmpCompare = strReceive

@@ -4,7 +4,6 @@ Imports System.Data
 Imports System.Runtime.InteropServices
 Imports System.ComponentModel
 Imports Org.Mentalis.Network.ProxySocket
-Imports Org.Mentalis.Network.ProxySocket.StandardData
 Imports System.Security.Cryptography
 
 

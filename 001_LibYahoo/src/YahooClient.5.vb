@@ -4,7 +4,6 @@ Imports System.Text
 Imports System.Net.Sockets
 Imports System.Runtime.InteropServices.UnmanagedType
 Imports Org.Mentalis.Network.ProxySocket
-Imports YahooCrypto
 
 Partial Public Class YahooClient
 
@@ -19,7 +18,7 @@ Partial Public Class YahooClient
         Dim aStatus As String
         Dim aTemp, ListofBuddy() As String
         Dim ayID As New YID
-        Dim status As New YProfile
+        Dim matched As New YProfile
         Dim temp As New YProfile
         Dim tBuddy As New YProfile
         Dim aTempBuddyInfo As String
@@ -54,13 +53,13 @@ Partial Public Class YahooClient
                         tBuddy = getAddress(idx)
                         If tBuddy.UserID = aStatus Then
                             temp = tBuddy
-                            status = tBuddy
+                            matched = tBuddy
                             matchIdx = idx
                         End If
                     Next
 
                     ' The matched profile is removed here and added back after its fields change.
-                    DeleteData(status)
+                    DeleteData(matched)
                     temp.Online = True
                     ayID.YaID = aStatus
 

@@ -5,7 +5,6 @@ Imports System.Threading
 Imports System.ComponentModel
 Imports System.ComponentModel.Design
 
-Imports YahooCrypt.YahooCrypt
 Imports System.Security.cryptography
 
 Imports System.Windows.Forms

@@ -104,8 +104,10 @@ Partial Public Class YahooClient : Inherits Component
 
 #End Region
 
-    ' Determines the current code page
-    Private Declare Function GetACP Lib "kernel32" () As Integer
+    ' Determines the current ANSI code page (kernel32's GetACP is not there off Windows)
+    Private Shared Function GetACP() As Integer
+        Return Globalization.CultureInfo.CurrentCulture.TextInfo.ANSICodePage
+    End Function
 
     Private Shared _dummy As New ArrayList()
     Private Shared _socketSyncObj As ArrayList = New ArrayList()

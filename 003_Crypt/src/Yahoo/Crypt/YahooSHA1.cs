@@ -62,6 +62,23 @@ namespace Yahoo.Crypt
 			}
 		}
 
+		/// <summary>
+		/// Pads the input (0x80, zeros, then the 64-bit bit count) and returns the 20-byte digest.
+		/// </summary>
+		public byte[] Final()
+		{
+			uint lo = sizeLo, hi = sizeHi;
+			byte[] pad = new byte[((lenW < 56) ? 56 : 120) - lenW];
+			pad[0] = 0x80;
+			Update(pad);
+			Update(new byte[] { (byte)(hi >> 24), (byte)(hi >> 16), (byte)(hi >> 8), (byte)hi,
+				(byte)(lo >> 24), (byte)(lo >> 16), (byte)(lo >> 8), (byte)lo });
+			byte[] digest = new byte[20];
+			for (int i = 0; i < 20; i++)
+				digest[i] = (byte)(H[i / 4] >> (24 - 8 * (i % 4)));
+			return digest;
+		}
+
 		private void HashBlock()
 		{
 			
