@@ -10,18 +10,18 @@ namespace GARVAVIK
     [Serializable]
     public class Account : System.Collections.CollectionBase
     {
-        //プログラムが終了した時間
-        private System.DateTime timeStop;
+        //プログラムが終了した時間 (kept as ticks: Mono's Soap formatter can't read a DateTime field back)
+        private long timeStop;
         //プログラムが終了した時間
         public System.DateTime ClosedTime
         {
             get
             {
-                return timeStop;
+                return new System.DateTime(timeStop);
             }
             set
             {
-                timeStop = value;
+                timeStop = value.Ticks;
             }
         }
         //アカウントを追加する

@@ -41,16 +41,15 @@ namespace GARVAVIK
 		#region Run-time Data Members
 
 		/// <summary>
-		/// Binary deserialization runs neither constructors nor field initializers, so a loaded
-		/// contact starts at the enum's zero value, not Offline.
+		/// Deserialization runs neither constructors nor field initializers, so OnDeserialized
+		/// sets a loaded contact to Offline.
 		/// </summary>
 		[NonSerialized] private ContactStatus status = ContactStatus.Offline;
 
 		[NonSerialized] private bool onServer = false;
 
 		/// <summary>
-		/// This is also null after loading, so a picture is set only for contacts built through the
-		/// constructor.
+		/// Set again to the default picture by OnDeserialized after loading.
 		/// </summary>
 		[NonSerialized] private Image avatar = GARVAVIK.Properties.Resources.noavatar;
 
@@ -67,6 +66,13 @@ namespace GARVAVIK
 			firstName = _firstName;
 			groupName = _group;
 			contactTag = _tag;
+		}
+
+		[System.Runtime.Serialization.OnDeserialized]
+		private void OnDeserialized(System.Runtime.Serialization.StreamingContext context)
+		{
+			status = ContactStatus.Offline;
+			avatar = GARVAVIK.Properties.Resources.noavatar;
 		}
 
 		#region Data Properties

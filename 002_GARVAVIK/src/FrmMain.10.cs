@@ -4,8 +4,6 @@ using System.Drawing;
 using System.Collections.Generic;
 using System.Data;
 using System.Windows.Forms;
-using JScriptEngine;
-using skycode.net;
 using GARVAVIK.Services;
 
 namespace GARVAVIK
@@ -98,6 +96,179 @@ namespace GARVAVIK
             catch (Exception ex)
             {
                 Program.SaveExceptionError("miAllSignOff_Click", "FrmMain", ex.ToString());
+            }
+        }
+
+        /// <summary>
+        /// Starts the service of one account: the account is marked Connecting and the service of
+        /// its network is created, which signs in and registers itself in the matching chatting
+        /// table (ICQ and AIM are registered here). Yahoo and Yahoo Japan take host and port from
+        /// their settings pages; the other services read their own pages.
+        /// </summary>
+        public void ConnectService(AccountInfo ai)
+        {
+            try
+            {
+                if (ai == null || ai.ConnectionState != ConnectionState.Disconnected)
+                    return;
+                ai.ConnectionState = ConnectionState.Connecting;
+                switch (ai.Service)
+                {
+                    case Service.Yahoo:
+                        new ServiceYahoo(this, ai.UserID, ai.Password, Program.configInfo.PageYahoo.HostPage, Program.configInfo.PageYahoo.PortPage);
+                        break;
+                    case Service.YahooJapan:
+                        new ServiceYahooJP(this, ai.UserID, ai.Password, Program.configInfo.PageYahooJapan.HostPage, Program.configInfo.PageYahooJapan.PortPage);
+                        break;
+                    case Service.MSN:
+                        new ServiceMSN(this, ai.UserID, ai.Password);
+                        break;
+                    case Service.GTalk:
+                        new ServiceGTalk(ai.UserID, ai.Password, this);
+                        break;
+                    case Service.ICQ:
+                        ServiceICQ icq = new ServiceICQ(this, ai.UserID, ai.Password);
+                        // A failed logon has already closed the service and set Disconnected.
+                        if (ai.ConnectionState != ConnectionState.Disconnected && !chattingICQAccount.ContainsKey(ai.UserID))
+                            chattingICQAccount.Add(ai.UserID, icq);
+                        break;
+                    case Service.AIM:
+                        ServiceAIM aim = new ServiceAIM(this, ai.UserID, ai.Password);
+                        if (ai.ConnectionState != ConnectionState.Disconnected && !chattingAIMAccount.ContainsKey(ai.UserID))
+                            chattingAIMAccount.Add(ai.UserID, aim);
+                        break;
+                    case Service.Skype:
+                        // Skype has one service object, made in the constructor when the client
+                        // is installed; without it the account cannot sign in.
+                        if (chattingSkypeAccount == null)
+                        {
+                            ai.ConnectionState = ConnectionState.Disconnected;
+                            OMMessageBox frmShowError = new OMMessageBox();
+                            frmShowError.Show(Program.Language["YouDontInstallSkypeClient"], Program.Language["SorryForInconvenient"]);
+                        }
+                        else if (!chattingSkypeAccount.SignIn(ai.UserID, ai.Password))
+                        {
+                            ServiceOnClose(Service.Skype, ai.UserID);
+                        }
+                        break;
+                }
+            }
+            catch (Exception ex)
+            {
+                ServiceOnClose(ai.Service, ai.UserID);
+                Program.SaveExceptionError("ConnectService", "FrmMain", ex.ToString());
+            }
+        }
+
+        /// <summary>
+        /// Signs the account out through its service; ServiceOnClose then drops the service, its
+        /// contacts' nodes and marks the account Disconnected.
+        /// </summary>
+        public void DisconnectService(AccountInfo ai)
+        {
+            try
+            {
+                switch (ai.Service)
+                {
+                    case Service.Yahoo:
+                        if (chattingYahooAccount[ai.UserID] is ServiceYahoo)
+                            ((ServiceYahoo)chattingYahooAccount[ai.UserID]).YahooConnection.LogOutService();
+                        break;
+                    case Service.YahooJapan:
+                        if (chattingYahooAccount[ai.UserID] is ServiceYahooJP)
+                            ((ServiceYahooJP)chattingYahooAccount[ai.UserID]).YahooConnection.LogOutService();
+                        break;
+                    case Service.MSN:
+                        if (chattingMSNAccount.ContainsKey(ai.UserID))
+                            ((ServiceMSN)chattingMSNAccount[ai.UserID]).Logout();
+                        break;
+                    case Service.GTalk:
+                        if (chattingGTalkAccount.ContainsKey(ai.UserID))
+                            ((ServiceGTalk)chattingGTalkAccount[ai.UserID]).Logout();
+                        break;
+                    case Service.ICQ:
+                        if (chattingICQAccount.ContainsKey(ai.UserID))
+                            ((ServiceICQ)chattingICQAccount[ai.UserID]).logOutICQ();
+                        break;
+                    case Service.AIM:
+                        if (chattingAIMAccount.ContainsKey(ai.UserID))
+                            ((ServiceAIM)chattingAIMAccount[ai.UserID]).LogOut();
+                        break;
+                    case Service.Skype:
+                        if (chattingSkypeAccount != null)
+                            chattingSkypeAccount.Logout(true);
+                        break;
+                }
+            }
+            catch (Exception ex)
+            {
+                Program.SaveExceptionError("DisconnectService", "FrmMain", ex.ToString());
+            }
+            ServiceOnClose(ai.Service, ai.UserID);
+        }
+
+        private delegate void ServiceOnCloseDelegate(Service service, string userID);
+
+        /// <summary>
+        /// Called by a service when its connection ends (sign-out, failed sign-in, lost network):
+        /// the service leaves its chatting table, the account becomes Disconnected and its
+        /// contacts leave the contact list. Safe to call more than once.
+        /// </summary>
+        public void ServiceOnClose(Service service, string userID)
+        {
+            if (InvokeRequired)
+            {
+                BeginInvoke(new ServiceOnCloseDelegate(ServiceOnClose), new object[] { service, userID });
+                return;
+            }
+            try
+            {
+                switch (service)
+                {
+                    // Yahoo and Yahoo Japan share one table, so only an entry of the closing
+                    // network's type is removed.
+                    case Service.Yahoo:
+                        if (chattingYahooAccount[userID] is ServiceYahoo) chattingYahooAccount.Remove(userID);
+                        break;
+                    case Service.YahooJapan:
+                        if (chattingYahooAccount[userID] is ServiceYahooJP) chattingYahooAccount.Remove(userID);
+                        break;
+                    case Service.MSN: chattingMSNAccount.Remove(userID); break;
+                    case Service.GTalk: chattingGTalkAccount.Remove(userID); break;
+                    case Service.ICQ: chattingICQAccount.Remove(userID); break;
+                    case Service.AIM: chattingAIMAccount.Remove(userID); break;
+                    case Service.Skype: pbSkype.Image = GARVAVIK.Properties.Resources.Skype_Offline; break;
+                }
+                if (!Program.account.Contains(service, userID))
+                    return;
+                AccountInfo ai = Program.account[userID, service];
+                ai.ConnectionState = ConnectionState.Disconnected;
+
+                // Contact nodes are named "contact@account.Service", at the top (by name) or
+                // under a header (other sorts).
+                string suffix = "@" + userID + "." + service;
+                foreach (TreeView tv in new TreeView[] { tvContacts, tvTempContact })
+                {
+                    ArrayList drop = new ArrayList();
+                    foreach (TreeNode root in tv.Nodes)
+                    {
+                        if (root.Tag != null && root.Name.EndsWith(suffix, StringComparison.OrdinalIgnoreCase)) drop.Add(root);
+                        foreach (TreeNode node in root.Nodes)
+                            if (node.Tag != null && node.Name.EndsWith(suffix, StringComparison.OrdinalIgnoreCase)) drop.Add(node);
+                    }
+                    foreach (TreeNode node in drop)
+                        node.Remove();
+                }
+                // The service's own header goes once its last account has left it; with no
+                // account left the list is emptied.
+                if (SortType == 1 && tvContacts.Nodes.ContainsKey(service.ToString()) && tvContacts.Nodes[service.ToString()].Nodes.Count == 0)
+                    tvContacts.Nodes.RemoveByKey(service.ToString());
+                if (Program.account.NumberAccountOnConnect == 0)
+                    tvContacts.Nodes.Clear();
+            }
+            catch (Exception ex)
+            {
+                Program.SaveExceptionError("ServiceOnClose", "FrmMain", ex.ToString());
             }
         }
 
@@ -420,6 +591,20 @@ namespace GARVAVIK
             }
         }
 
+        /// <summary>
+        /// Opens the web-mail page of an account in the default browser.
+        /// </summary>
+        private void CheckMail(string url)
+        {
+            try
+            {
+                System.Diagnostics.Process.Start(url);
+            }
+            catch (Exception ex)
+            {
+                Program.SaveExceptionError("CheckMail", "FrmMain", ex.ToString());
+            }
+        }
         #endregion
 
 

@@ -10,16 +10,7 @@ using System.IO;
 using FarsiLibrary.Win;
 using System.Diagnostics;
 using Microsoft.Win32;
-using libYahoo;
-using MSNPSharp;
-using MSNPSharp.Core;
-using agsXMPP;
-using agsXMPP.Xml.Dom;
-using TrillianMultiProtocol.Services.Skype;
 using GARVAVIK.Services;
-using TrillianMultiProtocol.Services.AIM;
-using TrillianMultiProtocol.Services;
-using GARVAVIK.Ctr;
 using GARVAVIK.Properties;
 using System.Text.RegularExpressions;
 
@@ -28,72 +19,15 @@ namespace GARVAVIK
     public partial class FrmMain : Form
     {
 
-        #region Variable API
-
-        private const int GWL_STYLE = (-16);
-        private const int TVS_NOTOOLTIPS = 0x0080;
-
-        [DllImport("User32", CharSet = CharSet.Auto)]
-        private static extern int GetWindowLong(IntPtr hWnd, int Index);
-        [DllImport("User32", CharSet = CharSet.Auto)]
-        private static extern int SetWindowLong(IntPtr hWnd, int Index, int Value);
-        [DllImport("User32.dll")]
-        private static extern bool ShowScrollBar(IntPtr hWnd, int wBar, bool bShow); 
-        #endregion
-
         #region Variables
 
         #region Default
         private System.ComponentModel.IContainer components = null;
         private ArrayList arrRemoveContact = new ArrayList();
         private ArrayList arrSkypeAccount = new ArrayList();
-        
-        private ToolStripMenuItem miByService,
-            miByStatus, miByGroup,
-            miByName, miAvailable,
-            miAvailableWithMessage;
         private string strTextNode = null;
         private string offlineNode = "Offline";
         private string onlineNode = "Online";
-        #endregion
-
-        #region Controls Status
-        public PictureBox pbAvatar;
-        public Label lbUser;
-        private Button btStatus,
-            btAddAContact, btMail;
-        public ContextMenuStrip cmStatus;
-        private ToolStripMenuItem miStatusAvailable,
-            miStatusAvailableWithMessage,
-            miStatusAway,
-            miStatusAwayWithMessage,
-            miStatusInvisible;
-        private ToolStripSeparator toolStripSeparator15;
-        public ToolStripMenuItem miStatusYahoo;
-        private ToolStripMenuItem miStatusMSN,
-            miStatusGTalk, miStatusICQ,
-            miStatusAIM, miStatusSkype;
-        public TreeView tvContacts;
-        private Button btHori;
-        private GroupBox gbContact;
-        public Button btUser;
-        public ToolStripMenuItem miShowOfflineContacts;
-        #endregion
-
-        #region Forms and variables
-        public FrmAccountManager formAccountManager;
-        public FrmConversation formConversation;
-        public FrmSettingPreference formSettingPreference;
-        public FrmLoginAlert frmLoginAlert;
-        private FrmProfile formProfile;
-        public Hashtable chattingGTalkAccount;
-        public Hashtable chattingYahooAccount;
-        public Hashtable chattingMSNAccount;
-        public Hashtable chattingAIMAccount;
-        public Hashtable chattingICQAccount;
-        public ServiceSkype chattingSkypeAccount;
-        public Hashtable POP3EMail;
-        public TreeView tvTempContact;
         #endregion
 
         #region Hight light treeview
@@ -131,8 +65,9 @@ namespace GARVAVIK
 
                 #region Auto run
                 // The Run key is opened for writing under HKLM. If that is refused, OpenSubKey
-                // throws and the catch below shows the message, which skips the rest of the
-                // constructor's setup.
+                // throws; the error is logged and the rest of the constructor's setup still runs.
+                try
+                {
                 RegistryKey hKey = Registry.LocalMachine.OpenSubKey(@"Software\MicroSoft\Windows\CurrentVersion\Run", true);
                 if (hKey != null)
                 {
@@ -156,12 +91,20 @@ namespace GARVAVIK
                 {
                     Program.SaveExceptionError("Check-Autorun", "FrmMain", "Can not open registry");
                 }
+                }
+                catch (Exception ex)
+                {
+                    Program.SaveExceptionError("Check-Autorun", "FrmMain", ex.ToString());
+                }
                 #endregion
 
                 #region Check Skype client
                 // HKCU is checked first, then HKLM. If neither key exists, chattingSkypeAccount
                 // stays null. If a key exists without SkypePath, it also stays null, and no
-                // message is shown in that case.
+                // message is shown in that case. A registry or Skype start-up error is logged and
+                // does not stop the rest of the set-up.
+                try
+                {
                 RegistryKey regSkype = Registry.CurrentUser.OpenSubKey(@"Software\Skype\Phone");
                 if (regSkype == null)
                 {
@@ -188,6 +131,11 @@ namespace GARVAVIK
                     {
                         chattingSkypeAccount = new ServiceSkype(this);
                     }
+                }
+                }
+                catch (Exception ex)
+                {
+                    Program.SaveExceptionError("Check-Skype", "FrmMain", ex.ToString());
                 }
                 #endregion
 
@@ -227,7 +175,17 @@ namespace GARVAVIK
             // Bar 0 is the horizontal scrollbar (SB_HORZ). The tree view shows it again whenever a
             // node is wider than the control, so this is repeated every 200 ms by killHScroll
             // rather than done once.
-            ShowScrollBar(this.tvContacts.Handle, 0, false);
+            try
+            {
+                ShowScrollBar(this.tvContacts.Handle, 0, false);
+            }
+            catch (Exception ex)
+            {
+                // Where user32 has no ShowScrollBar (Mono), the timer is stopped so the failure is
+                // logged once and the UI thread keeps running.
+                killHScroll.Stop();
+                Program.SaveExceptionError("KillScroll", "FrmMain", ex.ToString());
+            }
         }
 
         /// <summary>
@@ -1181,6 +1139,220 @@ namespace GARVAVIK
             catch (Exception ex)
             {
                 Program.SaveExceptionError("miSendFile_Click", "FrmMain", ex.ToString());
+            }
+        }
+
+        /// <summary>
+        /// Opens the conversation with a contact on its own network. Tabs are keyed the way the
+        /// services key them when a message comes in (account ID followed by contact ID; GTalk by
+        /// the two bare JIDs, Skype by the Skype user name): an open tab is selected, a tab kept in
+        /// tabItemCollection is brought back, otherwise a new tab page is made. The conversation
+        /// window is then shown with the input focused.
+        /// </summary>
+        private void Chat(ContactInfo ci)
+        {
+            try
+            {
+                if (ci == null)
+                    return;
+                AccountInfo ai = ci.AccountInfo;
+                string name = string.IsNullOrEmpty(ci.ScreenName) ? ci.UserID : ci.ScreenName;
+                string key = ai.UserID + ci.UserID;
+                ServiceGTalk gtalk = null;
+                XMPP.Jid jid = null;
+                if (ai.Service == Service.Skype)
+                    key = chattingSkypeAccount.skypeUsername + ci.UserID;
+                else if (ai.Service == Service.GTalk)
+                {
+                    gtalk = (ServiceGTalk)chattingGTalkAccount[ai.UserID];
+                    jid = ci.Tag as XMPP.Jid ?? new XMPP.Jid(ci.Email);
+                    key = gtalk.GtalkConnection.MyJID.Bare + jid.Bare;
+                }
+
+                if (formConversation.tabItemCollection.Items.ContainsKey(key) && !formConversation.tabConversation.Items.ContainsKey(key))
+                {
+                    formConversation.tabConversation.Items.Add(formConversation.tabItemCollection.Items[key]);
+                    formConversation.tabItemCollection.Items.RemoveByKey(key);
+                }
+                else if (!formConversation.tabConversation.Items.ContainsKey(key))
+                {
+                    FATabStripItem page = null;
+                    switch (ai.Service)
+                    {
+                        case Service.Yahoo:
+                            TabPageYahoo pageYahoo = new TabPageYahoo(ai.UserID, ci.UserID, ((ServiceYahoo)chattingYahooAccount[ai.UserID]).YahooConnection, "Yahoo", this);
+                            pageYahoo.Mail = ci.UserID;
+                            page = pageYahoo;
+                            break;
+                        case Service.YahooJapan:
+                            page = new TabPageYahoo(ai.UserID, ci.UserID, ((ServiceYahooJP)chattingYahooAccount[ai.UserID]).YahooConnection, "YahooJapan", this);
+                            break;
+                        case Service.MSN:
+                            MSNLibrary.Conversation conversation = ((ServiceMSN)chattingMSNAccount[ai.UserID]).Messenger.CreateConversation();
+                            conversation.Invite(ci.UserID);
+                            TabPageMSN pageMSN = new TabPageMSN(conversation, formConversation);
+                            pageMSN.Title = name + " (MSN)";
+                            pageMSN.Mail = ci.UserID;
+                            pageMSN.ai = ai;
+                            pageMSN.ci = ci;
+                            pageMSN.NotExistContact = pageMSN.Action_Click();
+                            page = pageMSN;
+                            break;
+                        case Service.GTalk:
+                            XMPP.protocol.client.Message message = new XMPP.protocol.client.Message();
+                            message.Type = XMPP.protocol.client.MessageType.chat;
+                            message.To = gtalk.GtalkConnection.MyJID;
+                            message.From = jid;
+                            page = new TabPageGTalk(message, gtalk.GtalkConnection);
+                            break;
+                        case Service.ICQ:
+                            ServiceICQ icq = (ServiceICQ)chattingICQAccount[ai.UserID];
+                            page = new GARVAVIK.Controls.TabPageICQ(icq, this, icq.disNameICQAcc, ai.UserID, ci.UserID, name);
+                            page.Title = name + " (ICQ)";
+                            break;
+                        case Service.AIM:
+                            page = new GARVAVIK.Controls.TabPageAIM((ServiceAIM)chattingAIMAccount[ai.UserID], this, ai.UserID, ci.UserID, name, ci);
+                            page.Title = name + " (AIM)";
+                            break;
+                        case Service.Skype:
+                            page = new TabPageSkype(string.IsNullOrEmpty(ci.NickName) ? ci.UserID : ci.NickName, ci.UserID, chattingSkypeAccount.skypeConnection, chattingSkypeAccount);
+                            break;
+                    }
+                    page.Name = key;
+                    formConversation.tabConversation.Items.Add(page);
+                }
+                formConversation.tabConversation.SelectedItem = formConversation.tabConversation.Items[key];
+                if (!formConversation.Visible)
+                    formConversation.Show();
+                if (formConversation.WindowState == FormWindowState.Minimized)
+                    formConversation.WindowState = FormWindowState.Normal;
+                formConversation.Activate();
+                formConversation.FocusInput();
+            }
+            catch (Exception ex)
+            {
+                Program.SaveExceptionError("Chat", "FrmMain", ex.ToString());
+            }
+        }
+
+        /// <summary>
+        /// Removes the selected node after the user confirms: a contact leaves its network's list
+        /// and this one; a group (group view) is dropped and its contacts go to "Others".
+        /// </summary>
+        private void RemoveContact()
+        {
+            TreeNode node = tvContacts.SelectedNode;
+            if (node == null)
+                return;
+            OMMessageBox msgbox = new OMMessageBox();
+            if (msgbox.Show(this, Program.Language["AreYouSureToDelete"], Program.Language["Remove"], MessageBoxButtons.YesNo) != DialogResult.Yes)
+                return;
+            if (node.Tag != null)
+            {
+                RemoveBlockContact((ContactInfo)node.Tag, true);
+                return;
+            }
+            foreach (ContactInfo ci in Program.contact)
+                if (string.Equals(getUnicode(ci.Group), node.Name, StringComparison.OrdinalIgnoreCase))
+                    ci.Group = "Others";
+            if (!tvContacts.Nodes.ContainsKey("Others"))
+            {
+                TreeNode others = new TreeNode("Others");
+                others.Name = "Others";
+                tvContacts.Nodes.Add(others);
+            }
+            ArrayList children = new ArrayList(node.Nodes);
+            foreach (TreeNode child in children)
+            {
+                child.Remove();
+                tvContacts.Nodes["Others"].Nodes.Add(child);
+            }
+            Program.GroupList.Remove(node.Text);
+            node.Remove();
+        }
+
+        /// <summary>
+        /// Blocks the selected contact, or unblocks it when it is blocked.
+        /// </summary>
+        private void BlockContact()
+        {
+            if (tvContacts.SelectedNode != null && tvContacts.SelectedNode.Tag != null)
+                RemoveBlockContact((ContactInfo)tvContacts.SelectedNode.Tag, false);
+        }
+
+        /// <summary>
+        /// With remove set, deletes the contact on its network and from the contact list;
+        /// otherwise turns its block on or off, whichever it is not now.
+        /// </summary>
+        public void RemoveBlockContact(ContactInfo ci, bool remove)
+        {
+            try
+            {
+                AccountInfo ai = ci.AccountInfo;
+                if (remove)
+                {
+                    switch (ai.Service)
+                    {
+                        case Service.Yahoo:
+                            ((ServiceYahoo)chattingYahooAccount[ai.UserID]).YahooConnnection_DelBuddy(ci.UserID, ci);
+                            break;
+                        case Service.YahooJapan:
+                            ((ServiceYahooJP)chattingYahooAccount[ai.UserID]).YahooConnnection_DelBuddy(ci.UserID, ci);
+                            break;
+                        case Service.MSN:
+                            ((ServiceMSN)chattingMSNAccount[ai.UserID]).RemoveContact((MSNLibrary.Contact)ci.Tag);
+                            break;
+                        case Service.GTalk:
+                            ((ServiceGTalk)chattingGTalkAccount[ai.UserID]).RemoveContact(ci.Tag as XMPP.Jid ?? new XMPP.Jid(ci.Email));
+                            break;
+                        case Service.ICQ:
+                            ((ServiceICQ)chattingICQAccount[ai.UserID]).RemoveBuddyCancelAuthor(ci.UserID);
+                            break;
+                        case Service.AIM:
+                            ((ServiceAIM)chattingAIMAccount[ai.UserID]).RemoveContact((AccCoreLib.IAccUser)ci.Tag);
+                            break;
+                        case Service.Skype:
+                            chattingSkypeAccount.RemoveContact(ci.UserID);
+                            break;
+                    }
+                    Program.contact.Remove(ci);
+                    string filterUserName = ci.UserID + "@" + ai.UserID + "." + ai.Service;
+                    tvTempContact.Nodes.RemoveByKey(filterUserName);
+                    tvContacts.Nodes.RemoveByKey(filterUserName);
+                    foreach (TreeNode root in tvContacts.Nodes)
+                        root.Nodes.RemoveByKey(filterUserName);
+                    return;
+                }
+                switch (ai.Service)
+                {
+                    case Service.Yahoo:
+                    case Service.YahooJapan:
+                        bool ignored = ci.Status == ContactStatus.Block;
+                        LibYahoo.YahooClient yahoo = ai.Service == Service.Yahoo ? ((ServiceYahoo)chattingYahooAccount[ai.UserID]).YahooConnection : ((ServiceYahooJP)chattingYahooAccount[ai.UserID]).YahooConnection;
+                        yahoo.IgnoreBuddy(ci.UserID, !ignored);
+                        ci.Status = ignored ? ContactStatus.Offline : ContactStatus.Block;
+                        TreeNode node = ContactNode(ci);
+                        if (node != null)
+                            node.ImageKey = node.SelectedImageKey = ContactImageKey(ci);
+                        break;
+                    case Service.MSN:
+                        ((ServiceMSN)chattingMSNAccount[ai.UserID]).BlockUnBlockContact((MSNLibrary.Contact)ci.Tag);
+                        break;
+                    case Service.AIM:
+                        AccCoreLib.IAccUser user = (AccCoreLib.IAccUser)ci.Tag;
+                        ((ServiceAIM)chattingAIMAccount[ai.UserID]).BlockContact(user, !(bool)user.get_Property(AccCoreLib.AccUserProp.UserProp_IsBlocked));
+                        break;
+                    case Service.Skype:
+                        if (ci.Status.ToString().Contains("Block"))
+                            chattingSkypeAccount.UnBlockContact(ci.UserID);
+                        else
+                            chattingSkypeAccount.BlockContact(ci.UserID);
+                        break;
+                }
+            }
+            catch (Exception ex)
+            {
+                Program.SaveExceptionError("RemoveBlockContact", "FrmMain", ex.ToString());
             }
         }
 

@@ -10,13 +10,9 @@ using System.Text.RegularExpressions;
 using System.Windows.Forms;
 using GARVAVIK.Services;
 using Yahoo;
-using Yahoo.YahooMessenger;
-using Yahoo.YahooMessenger.Client;
 using optlynxntc.OscarLib;
-using iChatAV2Lib;
 using Microsoft.Win32;
 
-using ICBLib;
 using Manva.Web.SkinCrafter;
 using MSNLibrary;
 

@@ -361,7 +361,7 @@ namespace GARVAVIK
                                     // sent, so setInvisible will first return this connection to
                                     // Available.
                                     objChatYahoo.indexStatus = 10;
-                                    objChatYahoo.YahooConnection_SendStatus(Convert.ToInt32(YStatusType.Custom), Convert.ToInt32(YStatusIcon.NotAtHome), strMessageAvai);
+                                    objChatYahoo.YahooConnection_SendStatus(Convert.ToInt32(YStatusType.UserStatusCustom), Convert.ToInt32(YStatusIcon.UserStatusIconOnline), strMessageAvai);
                                 }
 
                                 SetNodeFontAccInvisible(Program.account.AccountYahoo.ConnectedAccount[i], false);
@@ -396,7 +396,7 @@ namespace GARVAVIK
                                         objChatYahoo.YahooConnection_Available();
                                     }
                                     objChatYahoo.indexStatusJP = 10;
-                                    objChatYahoo.YahooConnection_SendStatus(Convert.ToInt32(YStatusType.Custom), Convert.ToInt32(YStatusIcon.NotAtHome), strMessageAvai);
+                                    objChatYahoo.YahooConnection_SendStatus(Convert.ToInt32(YStatusType.UserStatusCustom), Convert.ToInt32(YStatusIcon.UserStatusIconOnline), strMessageAvai);
                                 }
 
                                 SetNodeFontAccInvisible(Program.account.AccountYahooJanpan.ConnectedAccount[i], false);

@@ -288,6 +288,161 @@ namespace GARVAVIK
         }
 
         /// <summary>
+        /// Counterpart of OfflineContacts: the contact's node is brought back from tvTempContact
+        /// or moved to the header it now belongs to (Online in the status view), created when
+        /// missing, and given the contact's text, icon and online colour. Services look the node
+        /// up right after this call, so it is always left in tvContacts.
+        /// </summary>
+        public void OnlineContacts(ContactInfo ci)
+        {
+            try
+            {
+                TreeNode node = ContactNode(ci);
+                if (node == null)
+                {
+                    AddContactsShowGroup(ci, SortType - 1, true);
+                    return;
+                }
+                TreeNodeCollection parent = ContactParentNodes(ci, SortType - 1, false);
+                if (!parent.Contains(node))
+                {
+                    node.Remove();
+                    parent.Add(node);
+                }
+                node.Tag = ci;
+                node.Text = getUnicode(string.IsNullOrEmpty(ci.ScreenName) ? ci.UserID : ci.ScreenName);
+                node.ImageKey = ContactImageKey(ci);
+                node.SelectedImageKey = node.ImageKey;
+                node.ForeColor = Color.FromArgb(153, 141, 72);
+            }
+            catch (Exception ex)
+            {
+                Program.SaveExceptionError("OnlineContacts", "FrmMain", ex.ToString());
+            }
+        }
+
+        /// <summary>
+        /// The node of a contact, named "contact@account.Service": at the top of tvContacts (by
+        /// name), under a header, or parked in tvTempContact; null when there is none.
+        /// </summary>
+        private TreeNode ContactNode(ContactInfo ci)
+        {
+            string filterUserName = ci.UserID + "@" + ci.AccountInfo.UserID + "." + ci.AccountInfo.Service;
+            foreach (TreeNode root in tvContacts.Nodes)
+            {
+                if (root.Tag != null && root.Name == filterUserName)
+                    return root;
+                if (root.Nodes.ContainsKey(filterUserName))
+                    return root.Nodes[filterUserName];
+            }
+            return tvTempContact.Nodes[filterUserName];
+        }
+
+        /// <summary>
+        /// Creates the node of one contact under the header of the given mode (0 service, 1
+        /// status, 2 group, 3 by name at the top), named "contact@account.Service". An offline,
+        /// pending or blocked contact is parked in tvTempContact instead when showOffline is
+        /// false.
+        /// </summary>
+        private void AddContactsShowGroup(ContactInfo ci, int mode, bool showOffline)
+        {
+            try
+            {
+                string filterUserName = ci.UserID + "@" + ci.AccountInfo.UserID + "." + ci.AccountInfo.Service;
+                string status = ci.Status.ToString();
+                bool offline = status.Contains("Offline") || status.Contains("Pending") || status.Contains("Block");
+
+                TreeNode node = new TreeNode();
+                node.Name = filterUserName;
+                node.Text = getUnicode(string.IsNullOrEmpty(ci.ScreenName) ? ci.UserID : ci.ScreenName);
+                node.Tag = ci;
+                node.ImageKey = ContactImageKey(ci);
+                node.SelectedImageKey = node.ImageKey;
+                node.ForeColor = offline ? Color.FromArgb(217, 210, 174) : Color.FromArgb(153, 141, 72);
+
+                // A node left from an earlier build is replaced, wherever it is.
+                tvTempContact.Nodes.RemoveByKey(filterUserName);
+                tvContacts.Nodes.RemoveByKey(filterUserName);
+                foreach (TreeNode root in tvContacts.Nodes)
+                    root.Nodes.RemoveByKey(filterUserName);
+                if (offline && !showOffline)
+                {
+                    tvTempContact.Nodes.Add(node);
+                    return;
+                }
+                ContactParentNodes(ci, mode, offline).Add(node);
+                if (node.Parent != null)
+                    node.Parent.Expand();
+            }
+            catch (Exception ex)
+            {
+                Program.SaveExceptionError("AddContactsShowGroup", "FrmMain", ex.ToString());
+            }
+        }
+
+        /// <summary>
+        /// The node collection a contact belongs in for a sort mode (0 service, 1 status, 2
+        /// group, 3 by name); a missing header is created.
+        /// </summary>
+        private TreeNodeCollection ContactParentNodes(ContactInfo ci, int mode, bool offline)
+        {
+            string key, text;
+            switch (mode)
+            {
+                case 0:
+                    key = text = ci.AccountInfo.Service.ToString();
+                    break;
+                case 1:
+                    key = offline ? "Offline" : "Online";
+                    text = offline ? offlineNode : onlineNode;
+                    break;
+                case 2:
+                    key = text = getUnicode(string.IsNullOrEmpty(ci.Group) ? "Others" : ci.Group);
+                    break;
+                default:
+                    return tvContacts.Nodes;
+            }
+            if (!tvContacts.Nodes.ContainsKey(key))
+            {
+                TreeNode root = new TreeNode(text);
+                root.Name = key;
+                tvContacts.Nodes.Add(root);
+            }
+            return tvContacts.Nodes[key].Nodes;
+        }
+
+        /// <summary>
+        /// Image key of a contact's node: Skype keeps its key in the contact's Tag, MSN marks
+        /// blocked contacts, the others use "Service_online/_busy/_offline/_block".
+        /// </summary>
+        private string ContactImageKey(ContactInfo ci)
+        {
+            bool offline = ci.Status == ContactStatus.Offline || ci.Status == ContactStatus.Invisible || ci.Status == ContactStatus.Pending;
+            switch (ci.AccountInfo.Service)
+            {
+                case Service.Skype:
+                    if (ci.Tag is string)
+                        return (string)ci.Tag;
+                    return offline ? "Skype_Offline" : "Skype_Online";
+                case Service.MSN:
+                    bool blocked = ci.Tag is MSNLibrary.Contact && ((MSNLibrary.Contact)ci.Tag).Blocked;
+                    if (offline)
+                        return blocked ? "MSN_blockoffline" : "msn_offline";
+                    if (blocked)
+                        return "msn_blockonline";
+                    return ci.Status == ContactStatus.Online ? "msn_online" : "msn_busy";
+            }
+            string prefix = ci.AccountInfo.Service == Service.YahooJapan ? "Yahoo" : ci.AccountInfo.Service.ToString();
+            if (ci.Status == ContactStatus.Block)
+                return prefix + "_block";
+            if (offline)
+                return prefix + "_offline";
+            if (ci.Status == ContactStatus.Online || ci.Status == ContactStatus.FreeForChat)
+                return prefix + "_online";
+            return prefix + "_busy";
+        }
+
+        /// <summary>
         /// Builds or refreshes the tree for one account's contacts under the active grouping
         /// (service, status, user group, or name by default). The mode numbers passed to
         /// AddContactsShowGroup follow that choice: 0 for service, 1 for status, 2 for group, 3 for

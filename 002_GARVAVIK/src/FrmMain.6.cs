@@ -11,8 +11,6 @@ using System.Collections.Generic;
 using System.ComponentModel;
 using Microsoft.Win32;
 using System.Collections.Specialized;
-using PicturesDialogNameSpace;
-using AdiumLook;
 
 
 namespace GARVAVIK
@@ -793,7 +791,8 @@ namespace GARVAVIK
             try
             {
                 DirectoryInfo directory = new DirectoryInfo(Program.PathApp + "\\language");
-                FileInfo[] ListFileInfo = directory.GetFiles("*.xml");
+                // Without a language folder only the built-in language is offered.
+                FileInfo[] ListFileInfo = directory.Exists ? directory.GetFiles("*.xml") : new FileInfo[0];
                 ToolStripMenuItem mi;
                 XmlDocument doc = new XmlDocument();
                 int i = 1;

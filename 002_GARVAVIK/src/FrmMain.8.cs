@@ -9,7 +9,6 @@ using System.Web;
 using System.Runtime.Serialization.Formatters.Soap;
 using System.Security.Permissions;
 using System.Security.Principal;
-using Skype4COMLib;
 
 namespace GARVAVIK
 {

@@ -6,8 +6,6 @@ using System.Media;
 using System.Runtime.Serialization.Formatters.Soap;
 using System.Security.Principal;
 using System.Windows.Forms;
-using MyExtensionMethod;
-using GARVAVIK.Chat;
 using GARVAVIK.Properties;
 using GARVAVIK.Services;
 using Timer = System.Windows.Forms.Timer;
@@ -276,14 +274,14 @@ namespace GARVAVIK
                         if (((ServiceYahoo)chattingYahooAccount[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text]).indexStatus == 8)
                             ((ServiceYahoo)chattingYahooAccount[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text]).YahooConnection_Available();
                         ((ServiceYahoo)chattingYahooAccount[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text]).indexStatus = 10;
-                        ((ServiceYahoo)chattingYahooAccount[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text]).YahooConnection_SendStatus(Convert.ToInt32(LibYahoo.YStatusType.CUSTOM), Convert.ToInt32(LibYahoo.YStatusIcon.None), strCustom);
+                        ((ServiceYahoo)chattingYahooAccount[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text]).YahooConnection_SendStatus(Convert.ToInt32(LibYahoo.YStatusType.UserStatusCustom), Convert.ToInt32(LibYahoo.YStatusIcon.UserStatusIconOnline), strCustom);
                     }
                     else
                     {
                         if (((ServiceYahooJP)chattingYahooAccount[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text]).indexStatusJP == 8)
                             ((ServiceYahooJP)chattingYahooAccount[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text]).YahooConnection_Available();
                         ((ServiceYahooJP)chattingYahooAccount[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text]).indexStatusJP = 10;
-                        ((ServiceYahooJP)chattingYahooAccount[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text]).YahooConnection_SendStatus(Convert.ToInt32(LibYahoo.YStatusType.CUSTOM), Convert.ToInt32(LibYahoo.YStatusIcon.None), strCustom);
+                        ((ServiceYahooJP)chattingYahooAccount[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text]).YahooConnection_SendStatus(Convert.ToInt32(LibYahoo.YStatusType.UserStatusCustom), Convert.ToInt32(LibYahoo.YStatusIcon.UserStatusIconOnline), strCustom);
                     }
                 }
             }
@@ -340,13 +338,13 @@ namespace GARVAVIK
                 if (((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Tag.ToString() == "US")
                 {
                     ((ServiceYahoo)chattingYahooAccount[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text]).indexStatus = 6;
-                    ((ServiceYahoo)chattingYahooAccount[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text]).YahooConnection_SendBusyStatus(Convert.ToInt32(LibYahoo.YStatusType.STEPPEDOUT), Convert.ToInt32(LibYahoo.YStatusIcon.Idle));
+                    ((ServiceYahoo)chattingYahooAccount[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text]).YahooConnection_SendBusyStatus(Convert.ToInt32(LibYahoo.YStatusType.UserStatusSteppedOut), Convert.ToInt32(LibYahoo.YStatusIcon.UserStatusIconIdle));
                     SetNodeFontAccInvisible(Program.account[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text, Service.Yahoo], false);
                 }
                 else
                 {
                     ((ServiceYahooJP)chattingYahooAccount[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text]).indexStatusJP = 6;
-                    ((ServiceYahooJP)chattingYahooAccount[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text]).YahooConnection_SendBusyStatus(Convert.ToInt32(LibYahoo.YStatusType.STEPPEDOUT), Convert.ToInt32(LibYahoo.YStatusIcon.Idle));
+                    ((ServiceYahooJP)chattingYahooAccount[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text]).YahooConnection_SendBusyStatus(Convert.ToInt32(LibYahoo.YStatusType.UserStatusSteppedOut), Convert.ToInt32(LibYahoo.YStatusIcon.UserStatusIconIdle));
                     SetNodeFontAccInvisible(Program.account[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text, Service.YahooJapan], false);
                 }
             }
@@ -363,13 +361,13 @@ namespace GARVAVIK
                 if (((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Tag.ToString() == "US")
                 {
                     ((ServiceYahoo)chattingYahooAccount[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text]).indexStatus = 5;
-                    ((ServiceYahoo)chattingYahooAccount[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text]).YahooConnection_SendBusyStatus(Convert.ToInt32(LibYahoo.YStatusType.ONPHONE), Convert.ToInt32(LibYahoo.YStatusIcon.Idle));
+                    ((ServiceYahoo)chattingYahooAccount[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text]).YahooConnection_SendBusyStatus(Convert.ToInt32(LibYahoo.YStatusType.UserStatusOnThePhone), Convert.ToInt32(LibYahoo.YStatusIcon.UserStatusIconIdle));
                     SetNodeFontAccInvisible(Program.account[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text, Service.Yahoo], false);
                 }
                 else
                 {
                     ((ServiceYahooJP)chattingYahooAccount[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text]).indexStatusJP = 5;
-                    ((ServiceYahooJP)chattingYahooAccount[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text]).YahooConnection_SendBusyStatus(Convert.ToInt32(LibYahoo.YStatusType.ONPHONE), Convert.ToInt32(LibYahoo.YStatusIcon.Idle));
+                    ((ServiceYahooJP)chattingYahooAccount[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text]).YahooConnection_SendBusyStatus(Convert.ToInt32(LibYahoo.YStatusType.UserStatusOnThePhone), Convert.ToInt32(LibYahoo.YStatusIcon.UserStatusIconIdle));
                     SetNodeFontAccInvisible(Program.account[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text, Service.YahooJapan], false);
                 }
             }
@@ -386,13 +384,13 @@ namespace GARVAVIK
                 if (((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Tag.ToString() == "US")
                 {
                     ((ServiceYahoo)chattingYahooAccount[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text]).indexStatus = 4;
-                    ((ServiceYahoo)chattingYahooAccount[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text]).YahooConnection_SendBusyStatus(Convert.ToInt32(LibYahoo.YStatusType.NOTATDESK), Convert.ToInt32(LibYahoo.YStatusIcon.Idle));
+                    ((ServiceYahoo)chattingYahooAccount[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text]).YahooConnection_SendBusyStatus(Convert.ToInt32(LibYahoo.YStatusType.UserStatusNotAtMyDesk), Convert.ToInt32(LibYahoo.YStatusIcon.UserStatusIconIdle));
                     SetNodeFontAccInvisible(Program.account[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text, Service.Yahoo], false);
                 }
                 else
                 {
                     ((ServiceYahooJP)chattingYahooAccount[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text]).indexStatusJP = 4;
-                    ((ServiceYahooJP)chattingYahooAccount[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text]).YahooConnection_SendBusyStatus(Convert.ToInt32(LibYahoo.YStatusType.NOTATDESK), Convert.ToInt32(LibYahoo.YStatusIcon.Idle));
+                    ((ServiceYahooJP)chattingYahooAccount[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text]).YahooConnection_SendBusyStatus(Convert.ToInt32(LibYahoo.YStatusType.UserStatusNotAtMyDesk), Convert.ToInt32(LibYahoo.YStatusIcon.UserStatusIconIdle));
                     SetNodeFontAccInvisible(Program.account[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text, Service.YahooJapan], false);
                 }
             }
@@ -409,13 +407,13 @@ namespace GARVAVIK
                 if (((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Tag.ToString() == "US")
                 {
                     ((ServiceYahoo)chattingYahooAccount[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text]).indexStatus = 2;
-                    ((ServiceYahoo)chattingYahooAccount[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text]).YahooConnection_SendBusyStatus(Convert.ToInt32(LibYahoo.YStatusType.BRB), Convert.ToInt32(LibYahoo.YStatusIcon.Idle));
+                    ((ServiceYahoo)chattingYahooAccount[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text]).YahooConnection_SendBusyStatus(Convert.ToInt32(LibYahoo.YStatusType.UserStatusBRB), Convert.ToInt32(LibYahoo.YStatusIcon.UserStatusIconIdle));
                     SetNodeFontAccInvisible(Program.account[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text, Service.Yahoo], false);
                 }
                 else
                 {
                     ((ServiceYahooJP)chattingYahooAccount[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text]).indexStatusJP = 2;
-                    ((ServiceYahooJP)chattingYahooAccount[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text]).YahooConnection_SendBusyStatus(Convert.ToInt32(LibYahoo.YStatusType.BRB), Convert.ToInt32(LibYahoo.YStatusIcon.Idle));
+                    ((ServiceYahooJP)chattingYahooAccount[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text]).YahooConnection_SendBusyStatus(Convert.ToInt32(LibYahoo.YStatusType.UserStatusBRB), Convert.ToInt32(LibYahoo.YStatusIcon.UserStatusIconIdle));
                     SetNodeFontAccInvisible(Program.account[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text, Service.YahooJapan], false);
                 }
             }
@@ -585,13 +583,13 @@ namespace GARVAVIK
                 if (((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Tag.ToString() == "US")
                 {
                     ((ServiceYahoo)chattingYahooAccount[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text]).indexStatus = 3;
-                    ((ServiceYahoo)chattingYahooAccount[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text]).YahooConnection_SendStatus(Convert.ToInt32(LibYahoo.YStatusType.BUSY), Convert.ToInt32(LibYahoo.YStatusIcon.Idle), "Busy");
+                    ((ServiceYahoo)chattingYahooAccount[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text]).YahooConnection_SendStatus(Convert.ToInt32(LibYahoo.YStatusType.UserStatusBusy), Convert.ToInt32(LibYahoo.YStatusIcon.UserStatusIconIdle), "Busy");
                     SetNodeFontAccInvisible(Program.account[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text, Service.Yahoo], false);
                 }
                 else
                 {
                     ((ServiceYahooJP)chattingYahooAccount[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text]).indexStatusJP = 3;
-                    ((ServiceYahooJP)chattingYahooAccount[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text]).YahooConnection_SendStatus(Convert.ToInt32(LibYahoo.YStatusType.BUSY), Convert.ToInt32(LibYahoo.YStatusIcon.Idle), "Busy");
+                    ((ServiceYahooJP)chattingYahooAccount[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text]).YahooConnection_SendStatus(Convert.ToInt32(LibYahoo.YStatusType.UserStatusBusy), Convert.ToInt32(LibYahoo.YStatusIcon.UserStatusIconIdle), "Busy");
                     SetNodeFontAccInvisible(Program.account[((ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text, Service.YahooJapan], false);
                 }
             }

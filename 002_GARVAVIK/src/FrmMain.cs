@@ -1,4 +1,3 @@
-using MSN;
 using System;
 using System.Collections;
 using System.Resources;

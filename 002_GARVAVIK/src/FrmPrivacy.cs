@@ -79,7 +79,7 @@ namespace GARVAVIK
         {
             try
             {
-                foreach (var ai in Program.account.ConnectedAccount)
+                foreach (AccountInfo ai in Program.account.ConnectedAccount)
                 {
                     // GTalk, Facebook, YahooJapan and ICQ accounts are never offered. btOK_Click
                     // handles only msn, skype, gtalk and aim.

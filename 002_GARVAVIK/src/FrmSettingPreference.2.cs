@@ -5,12 +5,10 @@ using System.ComponentModel;
 using System.Windows.Forms;
 
 using System.Net.Sockets;
-using TabStrip;
 
 using System.IO;
 using System.Xml.Schema;
 
-using ClassDataModule;
 using System.Text.RegularExpressions;
 #endregion
 
@@ -729,13 +727,13 @@ namespace GARVAVIK
 			if(Program.configInfo.PageYahoo==null)
 			{
 				
-				Program.configInfo.PageYahoo=new PageYahoo(txtHostProxyYahoo.Text, maskPortProxyYahoo.Text, txtUserProxyYahoo.Text, txtPasswordProxyYahoo.Text, txtPagerHost.Text, maskPagerPort.Text, txtFileHost.Text, maskFilePort.Text, txtChatRoom.Text, "NoProxy", chkVoidChat.Checked, chkVideoChat.Checked, chkFileTransfer.Checked, cbYahooAuthentication.Checked);
+				Program.configInfo.PageYahoo=new PageYahoo(txtHostProxyYahoo.Text, maskPortProxyYahoo.Text, txtUserProxyYahoo.Text, txtPasswordProxyYahoo.Text, txtPagerHost.Text, maskPagerPort.Text, txtFileHost.Text, maskFilePort.Text, txtChatRoom.Text, "No Proxy", chkVoidChat.Checked, chkVideoChat.Checked, chkFileTransfer.Checked, cbYahooAuthentication.Checked);
 				flags=true;
 			}
 
 			if(Program.configInfo.PageYahooJapan==null)
 			{			
-				Program.configInfo.PageYahooJapan=new PageYahooJapan(txtHostProxyYahooJapan.Text, maskPortProxyYahooJapan.Text, txtUserProxyYahooJapan.Text, txtPasswordProxyYahooJapan.Text, txtPagerHostJapan.Text, maskPagerPortJapan.Text, txtFileHostJapan.Text, maskFilePortJapan.Text, txtChatRoomJapan.Text, "NoProxy", chkVoidChatJapan.Checked, chkVideoChatJapan.Checked, chkFileTransferJapan.Checked, cbYahooJapanAuthentication.Checked);
+				Program.configInfo.PageYahooJapan=new PageYahooJapan(txtHostProxyYahooJapan.Text, maskPortProxyYahooJapan.Text, txtUserProxyYahooJapan.Text, txtPasswordProxyYahooJapan.Text, txtPagerHostJapan.Text, maskPagerPortJapan.Text, txtFileHostJapan.Text, maskFilePortJapan.Text, txtChatRoomJapan.Text, "No Proxy", chkVoidChatJapan.Checked, chkVideoChatJapan.Checked, chkFileTransferJapan.Checked, cbYahooJapanAuthentication.Checked);
 				flags=true;
 			}
 
@@ -816,13 +814,13 @@ namespace GARVAVIK
 			
 			if(Program.configInfo.PageMSN==null)
 			{	
-				Program.configInfo.PageMSN=new PageMSN(txtHostProxyMSN.Text, maskPortProxyMSN.Text, txtUserProxyMSN.Text, txtPasswordProxyMSN.Text, chkConversation.Checked, chkTimeOut.Checked, txtLogServerMSN.Text, maskPortMSN.Text, chkUseHTTPMSN.Checked, "No Proxy", chkVoidChat.Checked, chkVieoMSN.Checked, chkFileMSN.Checked, cbMSNAuthentication.Checked);
+				Program.configInfo.PageMSN=new PageMSN(txtHostProxyMSN.Text, maskPortProxyMSN.Text, txtUserProxyMSN.Text, txtPasswordProxyMSN.Text, chkConversation.Checked, chkTimeOut.Checked, txtLogServerMSN.Text, maskPortMSN.Text, chkUseHTTPMSN.Checked, "No Proxy", chkVoidChatMSN.Checked, chkVieoMSN.Checked, chkFileMSN.Checked, cbMSNAuthentication.Checked);
 				flags=true;
 			}	
 			
 			if(Program.configInfo.PagePOP3==null)
 			{
-				Program.configInfo.PagePOP3=new PagePOP3(fullName, txtUserNamePOP3.Text, maskPOP3Port.Text, txtUserNamePOP3.Text, txtPasswordPOP3.Text, txtEmailProgram.Text);
+				Program.configInfo.PagePOP3=new PagePOP3(fullName, txtPOP3Server.Text, maskPOP3Port.Text, txtUserNamePOP3.Text, txtPasswordPOP3.Text, txtEmailProgram.Text);
 				flags=true;
 			}
 			

@@ -167,6 +167,7 @@ namespace GARVAVIK
                        this.txtEncodingICQ.Text, "No Proxy", this.chkVoidChatICQ.Checked, 
                        this.chkVideoChatICQ.Checked, this.chkFileICQ.Checked);
                 }
+                this.cbProxyICQ.Text=pi.ProxyType;
                 this.txtExternalIP.Text=pi.ExternalProxyIP;
                 this.chkExternalIP.Checked=pi.CheckProxyIP;
                 this.chkAuthenticationICQ.Checked= pi.Authentication;
@@ -184,7 +185,6 @@ namespace GARVAVIK
                 this.txtAuthHostICQ.Text=pi.AuHost;
                 this.maskAuthPortICQ.Text=pi.AuPort;
                 this.txtEncodingICQ.Text=pi.Encode;
-                this.cbProxyICQ.Text=pi.ProxyType;
                 this.chkVoidChatICQ.Checked=pi.VoidChat;
                 this.chkVideoChatICQ.Checked=pi.VideoChat;
                 this.chkFileICQ.Checked=pi.FileTranfer;
@@ -216,7 +216,7 @@ namespace GARVAVIK
                         ,this.txtUserProxyMSN.Text, this.txtPasswordProxyMSN.Text
                         ,this.chkConversation.Checked, this.chkTimeOut.Checked, this.txtLogServerMSN.Text
                         ,this.maskPortMSN.Text, this.chkUseHTTPMSN.Checked,this.cbProxyTypeMSN.Text,
-                        this.chkVoidChat.Checked,this.chkVieoMSN.Checked,this.chkFileMSN.Checked,this.cbMSNAuthentication.Checked);
+                        this.chkVoidChatMSN.Checked,this.chkVieoMSN.Checked,this.chkFileMSN.Checked,this.cbMSNAuthentication.Checked);
                 }
                 this.cbMSNAuthentication.Checked = pm.ProxyAuthentication;
                 this.lbPasswordProxyMSN.Enabled = pm.ProxyAuthentication; ;
@@ -234,7 +234,7 @@ namespace GARVAVIK
                 this.maskPortMSN.Text=pm.Port;
                 this.chkUseHTTPMSN.Checked=pm.UseHTML;
                 this.cbProxyTypeMSN.Text=pm.ProxyType;
-                this.chkVoidChat.Checked=pm.VoidChat;
+                this.chkVoidChatMSN.Checked=pm.VoidChat;
                 this.chkVieoMSN.Checked=pm.VideoChat;
                 this.chkFileMSN.Checked=pm.FileTranfer;
                 

@@ -168,7 +168,7 @@ namespace GARVAVIK
 																	this.cbMSNAuthentication.Checked);
 						
 						//--- Save - POP3 Setting
-						Program.configInfo.PagePOP3 = new PagePOP3(fullName, txtUserNamePOP3.Text, 
+						Program.configInfo.PagePOP3 = new PagePOP3(fullName, txtPOP3Server.Text, 
 																		maskPOP3Port.Text, 
 																		txtUserNamePOP3.Text, 
 																		txtPasswordPOP3.Text, 
@@ -546,6 +546,7 @@ namespace GARVAVIK
 			invalidData = Program.Language["InvalidData"];
 			invalidValue = Program.Language["InvalidValue"];
 			userInvalid = Program.Language["UserInvalid"];
+			serverInvalid = Program.Language["ServerInvalid"];
 			passInvalid = Program.Language["PasswordInvalid"];
 			accountExisted = Program.Language["AccountExisted"];
             addAccount = Program.Language["AddAccount"];

@@ -3,12 +3,59 @@ using System.Drawing;
 using System.Collections;
 using System.Windows.Forms;
 using System.Media;
-using GARVAVIK.LibEmoticons;
 
 namespace GARVAVIK
 {
 	public partial class FrmSettingPreference : System.Windows.Forms.Form
 	{
+		// Messages and captions of the current language, set by ApplyLanguage.
+		private string accountExisted, addAccount, comeOnline, goOffline, retreiveIM, retreiveEmail;
+		private string emailInvalid, fileDefault, invalid, invalidData, invalidValue, passInvalid, serverInvalid, ttInvalidType, userInvalid;
+		// Mail address (user@domain) of the POP3 account being added or replaced.
+		private string fullName;
+		// Folder holding the Avatar folder.
+		private string pathImageAvatar = Program.PathApp;
+		// Index of the chosen avatar in ilAccountIcon (-1: none), number of default avatars, index when the form opened.
+		private int currentImage = -1;
+		private int defaultImageCount;
+		private int imageIndexStart;
+		// Set by a port box whose text did not parse; relaxes the port checks of Check().
+		private bool flags;
+		// Which alert kind the shared alert controls show now.
+		private bool online, offline, message, email;
+		// Avatar names removed in this session, and the full path of each avatar in ilAccountIcon.
+		private ArrayList imageNameDelete;
+		private ArrayList pathImage;
+		// Settings as they stood when the form opened, put back when it closes unsaved.
+		private AccountPOP3 accPOP3Start;
+		private ImageName imageNameStart;
+		private AlertContactOnline acoStart;
+		private AlertContactOffline acofStart;
+		private AlertReceiveEmail areStart;
+		private AlertReceiveMessange armStart;
+
+		public FrmSettingPreference()
+		{
+			InitializeComponent();
+		}
+
+		/// <summary>
+		/// Shows one settings panel at (176, 12) in place of all the others.
+		/// </summary>
+		private void ShowPage(Control page)
+		{
+			foreach (Control c in new Control[] { tabControlSettings, grConnection, grYahoo, grYahooJapan, grMSN, grGoogle, grICQ, grAIM, grSkype,
+				grArchive, grPlugins, grPOP3, grTyping, grAlert, grAudio, grVideo, grFile, grAccountIcon })
+			{
+				if (c != page)
+				{
+					this.Controls.Remove(c);
+				}
+			}
+			page.Location = new System.Drawing.Point(176, 12);
+			this.Controls.Add(page);
+		}
+
 		/// <summary>
 		/// Only one settings panel is on the form at a time. Each branch removes every other panel
 		/// and adds the chosen one at (176, 12). Removing a control that is not in the collection
@@ -230,7 +277,7 @@ namespace GARVAVIK
 
 
 			// This is a separate if chain, not part of the one above. Every selection is tested
-			// against these three node positions too, so a node matched above and also matched
+			// against these node positions too, so a node matched above and also matched
 			// here ends with this chain's panel shown.
 			if(e.Node == tvSettings.Nodes[0].Nodes[4])
 			{
@@ -306,6 +353,26 @@ namespace GARVAVIK
 				// the collection leaves a single instance.
 				grAccountIcon.Location = new System.Drawing.Point(176, 12);
 				this.Controls.Add(grAccountIcon);
+			}
+			else if(e.Node == tvSettings.Nodes[0].Nodes[2])
+			{
+				ShowPage(grPlugins);
+			}
+			else if(e.Node == tvSettings.Nodes[0].Nodes[3])
+			{
+				ShowPage(grPOP3);
+			}
+			else if(e.Node == tvSettings.Nodes[0].Nodes[6])
+			{
+				ShowPage(grAudio);
+			}
+			else if(e.Node == tvSettings.Nodes[0].Nodes[7])
+			{
+				ShowPage(grVideo);
+			}
+			else if(e.Node == tvSettings.Nodes[0].Nodes[8])
+			{
+				ShowPage(grFile);
 			}
 
 		}

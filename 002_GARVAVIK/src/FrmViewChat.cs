@@ -4,13 +4,11 @@ using System;
 using System.Windows.Forms;
 using System.IO;
 
-using MessageService;
 using System.Drawing;
 using System.Xml.Serialization;
 using System.Xml.Schema;
 using System.Windows;
 using System.Collections.Generic;
-using mshtml;
 
 #endregion
 

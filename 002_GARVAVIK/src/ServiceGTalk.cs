@@ -282,7 +282,7 @@ namespace GARVAVIK
                     // unavailable stanzas for a contact already offline stay silent.
                     if (Program.contact[pres.From.User, Program.account[username, Service.GTalk]].Status == ContactStatus.Online)
                     {
-                        if (Program.configInfo.AlertContactOnline.AlertMess)
+                        if (Program.configInfo.AlertContactOffline.AlertMess)
                         {
                             FrmStatusAlert alert = new FrmStatusAlert(pres.From.User, Service.GTalk, ContactStatus.Offline);
                             alert.Show();
@@ -317,7 +317,7 @@ namespace GARVAVIK
                     // goes from Offline to Online.
                     if (!firstPresence && Program.contact[pres.From.User, Program.account[username, Service.GTalk]].Status == ContactStatus.Offline)
                     {
-                        if (Program.configInfo.AlertContactOffline.AlertMess)
+                        if (Program.configInfo.AlertContactOnline.AlertMess)
                         {
                             FrmStatusAlert alert = new FrmStatusAlert(pres.From.User, Service.GTalk, ContactStatus.Online);
                             alert.Show();

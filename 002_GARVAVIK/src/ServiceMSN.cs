@@ -333,17 +333,17 @@ namespace GARVAVIK
             // "Others".
             foreach (Contact c in messenger.ContactList.Forward)
             {
-                if (Program.contact.Contains(c.Name, Program.account[username, Service.MSN]))
+                if (Program.contact.Contains(c.Mail, Program.account[username, Service.MSN]))
                 {
-                    Program.contact[c.Name, Program.account[username, Service.MSN]].Email = c.Mail;
-                    Program.contact[c.Name, Program.account[username, Service.MSN]].NickName = c.Name.Replace("@hotmail.com", "");
-                    Program.contact[c.Name, Program.account[username, Service.MSN]].ScreenName = c.Name.Replace("@hotmail.com", "");
-                    Program.contact[c.Name, Program.account[username, Service.MSN]].FirstName = c.Name.Replace("@hotmail.com", "");
-                    Program.contact[c.Name, Program.account[username, Service.MSN]].LastName = c.Name.Replace("@hotmail.com", "");
-                    Program.contact[c.Name, Program.account[username, Service.MSN]].Tag = c;
-                    Program.contact[c.Name, Program.account[username, Service.MSN]].Status = ContactStatus.Offline;
-                    Program.contact[c.Name, Program.account[username, Service.MSN]].OnServer = true;
-                    Program.contact[c.Name, Program.account[username, Service.MSN]].Avatar = Properties.Resources.noavatar;
+                    Program.contact[c.Mail, Program.account[username, Service.MSN]].Email = c.Mail;
+                    Program.contact[c.Mail, Program.account[username, Service.MSN]].NickName = c.Name.Replace("@hotmail.com", "");
+                    Program.contact[c.Mail, Program.account[username, Service.MSN]].ScreenName = c.Name.Replace("@hotmail.com", "");
+                    Program.contact[c.Mail, Program.account[username, Service.MSN]].FirstName = c.Name.Replace("@hotmail.com", "");
+                    Program.contact[c.Mail, Program.account[username, Service.MSN]].LastName = c.Name.Replace("@hotmail.com", "");
+                    Program.contact[c.Mail, Program.account[username, Service.MSN]].Tag = c;
+                    Program.contact[c.Mail, Program.account[username, Service.MSN]].Status = ContactStatus.Offline;
+                    Program.contact[c.Mail, Program.account[username, Service.MSN]].OnServer = true;
+                    Program.contact[c.Mail, Program.account[username, Service.MSN]].Avatar = Properties.Resources.noavatar;
                     continue;
                 }
                 ContactInfo cmsn = new ContactInfo(Program.account[username, Service.MSN],

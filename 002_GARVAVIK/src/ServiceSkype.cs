@@ -44,6 +44,38 @@ namespace GARVAVIK
         private string userName;
         private string passWord;
 
+        public ServiceSkype(FrmMain _frmMain)
+        {
+            frmMain = _frmMain;
+            skype = new Access();
+            checkSkypeClient = new System.Windows.Forms.Timer();
+            checkSkypeClient.Tick += new EventHandler(StartCheckSkypeClient);
+            skype.Command += SendedDebug;
+            skype.Result += ResultDebug;
+            skype.MessageReceived += IMMessageReceived;
+            skype.ConnectionStatusChanged += IncomeConnection;
+            skype.APIStatusChanged += APIStatusChange;
+            skype.UserStatusChanged += UserStatusChange;
+            skype.OnlineStatusChanged += FriendStatusChange;
+            skype.ChatMessageSent += OutComeMessage;
+        }
+
+        /// <summary>
+        /// A contact's presence changed: its status and icon key are refreshed and its node is
+        /// moved to match; pending and blocked contacts go with the offline ones, as in
+        /// UpdateNewMoodText.
+        /// </summary>
+        private void FriendStatusChange(User friendSkype, SkypeOnlineStatus onlineStatus)
+        {
+            if (!isLogin || !Program.contact.Contains(friendSkype.Handle, Program.account[skypeUsername, Service.Skype])) return;
+            ContactInfo contact = Program.contact[friendSkype.Handle, Program.account[skypeUsername, Service.Skype]];
+            contact.Status = getFriendStatus(friendSkype);
+            contact.Tag = getFriendStatusImage(friendSkype);
+            string statusName = contact.Status.ToString();
+            if (statusName.Contains("Offline") || statusName.Contains("Pending") || statusName.Contains("Block")) frmMain.OfflineContacts(contact);
+            else frmMain.OnlineContacts(contact);
+        }
+
         private void SendedDebug(string messSend)
         {
         }
@@ -1150,5 +1182,26 @@ namespace GARVAVIK
         #endregion
         #endregion
         #endregion
+    }
+
+    /// <summary>
+    /// The name a Skype user is shown under: the display name, else the full name, else the
+    /// handle.
+    /// </summary>
+    public class SkypeInfoItem
+    {
+        private string description;
+
+        public SkypeInfoItem(string handle, ref string displayName, ref string fullName)
+        {
+            if (!String.IsNullOrEmpty(displayName)) description = displayName;
+            else if (!String.IsNullOrEmpty(fullName)) description = fullName;
+            else description = handle;
+        }
+
+        public string Description
+        {
+            get { return description; }
+        }
     }
 }

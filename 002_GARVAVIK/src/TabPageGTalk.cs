@@ -1,13 +1,10 @@
 using System;
 using System.Windows.Forms;
 using FarsiLibrary.Win;
-using FarsiLibrary.Win.Controls;
 
 using XMPP;
 using XMPP.protocol.client;
-using XMPP.Serialization.GMail;
 using XMPP.protocol.extensions.chatstates;
-using GARVAVIK.Language;
 using Message = XMPP.protocol.client.Message;
 
 /*

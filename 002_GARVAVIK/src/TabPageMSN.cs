@@ -2,8 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Windows.Forms;
 using FarsiLibrary.Win;
-using FarsiLibrary.Win.Controls;
-using GARVAVIK.Language;
 
 /*
  * this code for send message MSN  protocol

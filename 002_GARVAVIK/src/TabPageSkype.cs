@@ -27,12 +27,14 @@ namespace GARVAVIK
 
         #region Methods
         #region Constructors
-        public TabPageSkype(string _userFriend, Access _skypeChat)
+        public TabPageSkype(string _userFriend, string _friendHandle, Access _skypeChat, ServiceSkype _skypeService)
         {
             try
             {
                 userFriend = _userFriend;
+                friendHandle = _friendHandle;
                 skypeChat = _skypeChat;
+                skypeService = _skypeService;
                 InitializeComponent();
                 this.Title = userFriend + " (Skype)";
                 // A name such as "alice-x" is cut at the first '-', so the friend part "alice"
@@ -44,7 +46,7 @@ namespace GARVAVIK
                     this.Title = userFriend + " (Skype)";
                 }
                 else
-                    tabpageSkype = new UsCtrTabpage("Skype", friendHandle, userFriend);
+                    tabpageSkype = new UsCtrTabpage("Skype", skypeChat.CurrentUserHandle, userFriend);
                 tabpageSkype.btSend.Click += new EventHandler(btSend_Click);
                 this.Controls.Add(tabpageSkype);
                 // Send starts disabled; Enter in the input box still sends, because
@@ -52,9 +54,7 @@ namespace GARVAVIK
                 tabpageSkype.btSend.Enabled = false;
                 tabpageSkype.btFont.Visible = false;
                 
-                // friendHandle is never assigned in this class, so the account and contact lookups
-                // use its default value.
-                ai = Program.account[friendHandle, Service.Skype];
+                ai = Program.account[skypeChat.CurrentUserHandle, Service.Skype];
                 // An unknown contact gets a fresh ContactInfo that is not added to
                 // Program.contact, so Action_Click will not find it in the contact list.
                 if (!Program.contact.Contains(friendHandle,ai))
@@ -72,6 +72,7 @@ namespace GARVAVIK
                 tabpageSkype.ci = ci;
                 
                 tabpageSkype.rtbInput.KeyDown += new KeyEventHandler(rtbInput_KeyDown);
+                skypeChat.ChatMessageReceived += MessageCallback;
 
                 skypeUser = skypeChat.Profile.FullName;
                 

@@ -1,13 +1,10 @@
 using System;
 using System.Text;
 using System.Windows.Forms;
-using CrownEmoticon;
 using FarsiLibrary.Win;
 using LibYahoo;
 using System.Data;
-using RedCell.Net;
 using Microsoft.Win32;
-using CrownEmoticon.Yahoo;
 
 namespace GARVAVIK
 {

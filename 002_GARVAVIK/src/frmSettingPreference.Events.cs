@@ -334,6 +334,37 @@ namespace GARVAVIK
             }
         }
 
+        /// <summary>
+        /// The public IP is typed in only while it is not detected automatically.
+        /// </summary>
+        private void chkAutodetect_CheckedChanged(object sender, EventArgs e)
+        {
+            btNetSave.Enabled = true;
+            txtPublicIP.Enabled = !chkAutodetect.Checked;
+        }
+
+        private void chkManual_CheckedChanged(object sender, EventArgs e)
+        {
+            btNetSave.Enabled = true;
+            domStartPort.Enabled = chkManual.Checked;
+            domEndPort.Enabled = chkManual.Checked;
+        }
+
+        /// <summary>
+        /// Used by the proxy type and the authentication box: host, port and authentication apply
+        /// only with a proxy, user and password only with authentication as well.
+        /// </summary>
+        private void cbNetProxyTpe_SelectedIndexChanged(object sender, EventArgs e)
+        {
+            btNetSave.Enabled = true;
+            bool proxy = cbNetProxyTpe.Text != "No Proxy";
+            txtNetHost.Enabled = proxy;
+            maskNetPort.Enabled = proxy;
+            cbNetworkAuthen.Enabled = proxy;
+            txtNetUser.Enabled = proxy && cbNetworkAuthen.Checked;
+            txtNetPass.Enabled = proxy && cbNetworkAuthen.Checked;
+        }
+
         private void txtNetHost_TextChanged(object sender, EventArgs e)
         {
             btNetSave.Enabled = true;

@@ -6,7 +6,6 @@ using System.Text.RegularExpressions;
 using AccCoreLib;
 using System.Runtime.InteropServices;
 using System.IO;
-using GARVAVIK.Struct;
 
 namespace GARVAVIK.Services
 {
@@ -54,6 +53,33 @@ namespace GARVAVIK.Services
         private AIMBlockContact _block;
         [NonSerialized]
         private AIMType _type;
+
+        /// <summary>
+        /// Keeps the account and the main form, creates the session with its preference hook and
+        /// attaches the session event handlers below.
+        /// </summary>
+        public ServiceAIM(FrmMain _mainForm, string _accountAIM, string _passAIM)
+        {
+            this.mainForm = _mainForm;
+            this.accountAIM = _accountAIM;
+            this.passAIM = _passAIM;
+            this.aSession = new AccSession();
+            this.aSession.PrefsHook = new PreHooks();
+            this.aSession.OnUserChange += s_OnUserChange;
+            this.aSession.OnSessionChange += aSession_OnSessionChange;
+            this.aSession.BeforeImSend += s_BeforeImSend;
+            this.aSession.BeforeImReceived += s_BeforeImReceived;
+            this.aSession.OnAlertReceived += s_OnAlertReceived;
+            this.aSession.OnBuddyListChange += s_OnBuddyListChange;
+            this.aSession.OnBuddyAdded += s_OnBuddyAdded;
+            this.aSession.OnBuddyRemoved += s_OnBuddyRemoved;
+            this.aSession.OnImSendResult += s_OnImSendResult;
+            this.aSession.OnUserRequestPropertyResult += s_OnUserRequestPropertyResult;
+            this.aSession.OnBartItemRequestPropertyResult += aSession_OnBartItemRequestPropertyResult;
+            this.aSession.OnNewSecondarySession += s_OnNewSecondarySession;
+            this.aSession.OnSecondarySessionChange += s_OnSecondarySessionChange;
+            this.aSession.OnSecondarySessionStateChange += s_OnSecondarySessionStateChange;
+        }
         
         /// <summary>
         /// Returns null both for success and for any code not listed, so callers show a message

@@ -13,12 +13,9 @@ using optlynxntc.OscarLib.ChatHelper;
 using optlynxntc.OscarLib.Files;
 
 using GARVAVIK.Controls;
-using GARVAVIK.Core;
 using System.Collections.Generic;
-using fbNotifier;
 using optlynxntc.OscarLib.Network.ProxySocket;
-using GARVAVIK.Forms;
-using GARVAVIK.AttentionDialog;
+using Authorization = optlynxntc.OscarLib.Authorization;
 namespace GARVAVIK.Services
 {
 	public class ServiceICQ
@@ -1056,8 +1053,10 @@ namespace GARVAVIK.Services
 					mainForm.OfflineContacts(Program.contact[userInfo.Info.ScreenName, Program.account[accountICQ, Service.ICQ]]);
 				    return;
 				}
+				bool wasOffline = false;
 				if (Program.contact.Contains(userInfo.Info.ScreenName, Program.account[accountICQ, Service.ICQ]))
 				{
+				    wasOffline = Program.contact[userInfo.Info.ScreenName, Program.account[accountICQ, Service.ICQ]].Status == ContactStatus.Offline;
 				    Program.contact[userInfo.Info.ScreenName, Program.account[accountICQ, Service.ICQ]].Status = getContactStatus(userInfo.Info.ICQUserStatus);
                 }
 				string contactGroup = "";
@@ -1162,9 +1161,10 @@ namespace GARVAVIK.Services
                     mainForm.tvContacts.Nodes[contactGroup].Nodes[userInfo.Info.ScreenName + "@" + accountICQ + ".ICQ"].SelectedImageKey = getImageStatus(userInfo.Info.ICQUserStatus);
                     mainForm.tvContacts.Nodes[contactGroup].Nodes[userInfo.Info.ScreenName + "@" + accountICQ + ".ICQ"].ForeColor = Color.FromArgb(153, 141, 72);
 				}
-				// An online alert appears only when enabled. Focus then returns to the
-				// conversation window if visible, otherwise to the main form.
-				if (Program.contact[userInfo.Info.ScreenName, Program.account[accountICQ, Service.ICQ]].Status == ContactStatus.Offline)
+				// An online alert appears only for a contact that was offline, and only when
+				// enabled. Focus then returns to the conversation window if visible, otherwise to
+				// the main form.
+				if (wasOffline)
 				{
 					if (Program.configInfo.AlertContactOnline.AlertMess)
 					{

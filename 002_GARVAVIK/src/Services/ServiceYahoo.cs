@@ -14,9 +14,6 @@ using System.Net;
 using Microsoft.Win32;
 using GARVAVIK.Properties;
 using LibYahoo;
-using GARVAVIK.SpecialForm;
-using GARVAVIK.AppForms;
-using System.IO;
 
 namespace GARVAVIK.Services
 {
@@ -74,7 +71,7 @@ namespace GARVAVIK.Services
             // InvokeRequired and re-posts itself with BeginInvoke, so each runs on the UI thread
             // either way.
             YahooConnection.SynchronizingObject = (System.ComponentModel.ISynchronizeInvoke)_formMain;
-            YahooConnection.TypeOfProxy = ProxyType.NoKnow;
+            YahooConnection.TypeOfProxy = ProxyType.None;
 
             YahooConnection.Connected += new YahooClient.ConnectedEventHandler(YahooConnection_Connected);
             YahooConnection.BuddyItem += new YahooClient.BuddyItemEventHandler(YahooConnection_BuddyParse);
@@ -117,7 +114,7 @@ namespace GARVAVIK.Services
                 //use program proxy
                 if (Program.configInfo.PageYahoo.ProxyType.Contains((ProxyTypes.SOCKS4).ToString()))
                 {
-                    YahooConnection.TypeOfProxy = ProxyType.SOCKS4;
+                    YahooConnection.TypeOfProxy = ProxyType.Socks4;
                     YahooConnection.ProxyHost = Program.configInfo.PageYahoo.HostProxyType;
                     // The port conversion throws on non-numeric config, which ends in the
                     // network-error handling below.
@@ -125,7 +122,7 @@ namespace GARVAVIK.Services
                 }
                 else if (Program.configInfo.PageYahoo.ProxyType.Contains((ProxyTypes.SOCKS5).ToString()))
                 {
-                    YahooConnection.TypeOfProxy = ProxyType.SOCKS5;
+                    YahooConnection.TypeOfProxy = ProxyType.Socks5;
                     YahooConnection.ProxyHost = Program.configInfo.PageYahoo.HostProxyType;
                     YahooConnection.ProxyPort = Convert.ToInt32(Program.configInfo.PageYahoo.PortProxyType);
                     // Proxy credentials are set only for SOCKS5; SOCKS4 here uses host and port
@@ -140,14 +137,14 @@ namespace GARVAVIK.Services
                 {
                     if (Program.configInfo.NetworkInfo.NetProxy.Contains((ProxyTypes.SOCKS4).ToString()))
                     {
-                        YahooConnection.TypeOfProxy = ProxyType.SOCKS4;
+                        YahooConnection.TypeOfProxy = ProxyType.Socks4;
 
                         YahooConnection.ProxyHost = Program.configInfo.NetworkInfo.NetHost;
                         YahooConnection.ProxyPort = Convert.ToInt32(Program.configInfo.NetworkInfo.NetPort);
                     }
                     else if (Program.configInfo.NetworkInfo.NetProxy.Contains((ProxyTypes.SOCKS5).ToString()))
                     {
-                        YahooConnection.TypeOfProxy = ProxyType.SOCKS5;
+                        YahooConnection.TypeOfProxy = ProxyType.Socks5;
 
                         YahooConnection.ProxyHost = Program.configInfo.NetworkInfo.NetHost;
                         YahooConnection.ProxyPort = Convert.ToInt32(Program.configInfo.NetworkInfo.NetPort);
@@ -326,7 +323,7 @@ namespace GARVAVIK.Services
                             // This looks up the contact by indexer, so a denial from a buddy this
                             // account does not know throws here.
                             if (Program.contact[buddyName, Program.account[yahooID, Service.Yahoo]].Status == ContactStatus.Invisible || Program.contact[buddyName, Program.account[yahooID, Service.Yahoo]].Status == ContactStatus.Offline)
-                                node = "Ofline";
+                                node = "Offline";
                             else
                                 node = "Online";
                         }
@@ -477,7 +474,7 @@ namespace GARVAVIK.Services
                         case 2:
                             {
                                 if (Program.contact[buddyName, Program.account[yahooID, Service.Yahoo]].Status == ContactStatus.Invisible || Program.contact[buddyName, Program.account[yahooID, Service.Yahoo]].Status == ContactStatus.Offline)
-                                    node = "Ofline";
+                                    node = "Offline";
                                 else
                                     node = "Online";
                             }
@@ -864,9 +861,9 @@ namespace GARVAVIK.Services
                         case 2:
                             {
                                 // Invisible and Offline contacts are both looked up under the
-                                // "Ofline" node; the key is spelled that way throughout this file.
+                                // "Offline" node.
                                 if (Program.contact[buddy.YaID.ToString(), Program.account[yahooID, Service.Yahoo]].Status == ContactStatus.Invisible || Program.contact[buddy.YaID.ToString(), Program.account[yahooID, Service.Yahoo]].Status == ContactStatus.Offline)
-                                    node = "Ofline";
+                                    node = "Offline";
                                 else
                                     node = "Online";
                             }
@@ -909,7 +906,7 @@ namespace GARVAVIK.Services
                                     statusBuff = Encoding.GetEncoding(932).GetString(bytes);
                                     mainForm.tvContacts.Nodes[buddy.YaID.ToString() + "@" + yahooID + ".Yahoo"].Text = buddy.YaID.ToString() + " (" + statusBuff + ")";
 
-                                    if (buddy.Status_ID == Status.Available || buddy.Status_ID == Status.Online)
+                                    if (buddy.Status_ID == Status.Available || buddy.Status_ID == Status.OnLine)
                                     {
                                         mainForm.tvContacts.Nodes[buddy.YaID.ToString() + "@" + yahooID + ".Yahoo"].ImageKey = "Yahoo_online";
                                         mainForm.tvContacts.Nodes[buddy.YaID.ToString() + "@" + yahooID + ".Yahoo"].SelectedImageKey = "Yahoo_online";

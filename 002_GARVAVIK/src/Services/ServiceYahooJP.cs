@@ -58,7 +58,7 @@ namespace GARVAVIK.Services
             // UI thread. The InvokeRequired checks in the handlers cover the cases where it does
             // not.
             YahooConnection.SynchronizingObject = _formMain;
-            YahooConnection.TypeOfProxy = ProxyType.Nonproxy;
+            YahooConnection.TypeOfProxy = ProxyType.None;
 
             YahooConnection.Connected += new YahooClient.ConnectedEventHandler(YahooConnection_Connected);
             YahooConnection.BuddyItem += new YahooClient.BuddyItemEventHandler(YahooConnection_BuddyParse);
@@ -99,13 +99,13 @@ namespace GARVAVIK.Services
                 // and any other value leaves the client as Nonproxy, as set in the constructor.
                 if (Program.configInfo.PageYahooJapan.ProxyType.Contains(ProxyTypes.SOCKS4.ToString()))
                 {
-                    YahooConnection.TypeOfProxy = ProxyType.SOCKS4;
+                    YahooConnection.TypeOfProxy = ProxyType.Socks4;
                     YahooConnection.ProxyHost = Program.configInfo.PageYahooJapan.HostProxyType;
                     YahooConnection.ProxyPort = Convert.ToInt32(Program.configInfo.PageYahooJapan.PortProxyType);
                 }
                 else if (Program.configInfo.PageYahooJapan.ProxyType.Contains(ProxyTypes.SOCKS5.ToString()))
                 {
-                    YahooConnection.TypeOfProxy = ProxyType.SOCKS5;
+                    YahooConnection.TypeOfProxy = ProxyType.Socks5;
                     YahooConnection.ProxyHost = Program.configInfo.PageYahooJapan.HostProxyType;
                     YahooConnection.ProxyPort = Convert.ToInt32(Program.configInfo.PageYahooJapan.PortProxyType);
                     // Proxy credentials apply only to SOCKS5; the SOCKS4 branches never set them.
@@ -120,13 +120,13 @@ namespace GARVAVIK.Services
                     //Network
                     if (Program.configInfo.NetworkInfo.NetProxy.Contains(ProxyTypes.SOCKS4.ToString()))
                     {
-                        YahooConnection.TypeOfProxy = ProxyType.SOCKS4;
+                        YahooConnection.TypeOfProxy = ProxyType.Socks4;
                         YahooConnection.ProxyHost = Program.configInfo.NetworkInfo.NetHost;
                         YahooConnection.ProxyPort = Convert.ToInt32(Program.configInfo.NetworkInfo.NetPort);
                     }
                     else if (Program.configInfo.NetworkInfo.NetProxy.Contains(ProxyTypes.SOCKS5.ToString()))
                     {
-                        YahooConnection.TypeOfProxy = ProxyType.SOCKS5;
+                        YahooConnection.TypeOfProxy = ProxyType.Socks5;
                         YahooConnection.ProxyHost = Program.configInfo.NetworkInfo.NetHost;
                         YahooConnection.ProxyPort = Convert.ToInt32(Program.configInfo.NetworkInfo.NetPort);
                         if (Program.configInfo.NetworkInfo.ProxyAuthen)
@@ -297,7 +297,7 @@ namespace GARVAVIK.Services
                     case 2:
                         // In sort mode 2 invisible and offline contacts share one group node.
                         if ((Program.contact[buddyName, Program.account[yahooID, Service.YahooJapan]].Status == ContactStatus.Invisible) || (Program.contact[buddyName, Program.account[yahooID, Service.YahooJapan]].Status == ContactStatus.Offline))
-                            type = "Ofline";
+                            type = "Offline";
                         else
                             type = ContactStatus.Online.ToString();
                         break;
@@ -440,11 +440,11 @@ namespace GARVAVIK.Services
                     switch (mainForm.SortType)
                     {
                         case 1:
-                            type = "Yahoo";
+                            type = "YahooJapan";
                             break;
                         case 2:
                             if ((Program.contact[buddyName, Program.account[yahooID, Service.YahooJapan]].Status == ContactStatus.Invisible) || (Program.contact[buddyName, Program.account[yahooID, Service.YahooJapan]].Status == ContactStatus.Offline))
-                                type = "Ofline";
+                                type = "Offline";
                             else
                                 type = ContactStatus.Online.ToString();
                             break;
@@ -796,7 +796,7 @@ namespace GARVAVIK.Services
                             break;
                         case 2:
                             if ((Program.contact[buddy.YaID.ToString(), Program.account[yahooID, Service.YahooJapan]].Status == ContactStatus.Invisible) || (Program.contact[buddy.YaID.ToString(), Program.account[yahooID, Service.YahooJapan]].Status == ContactStatus.Offline))
-                                type = "Ofline";
+                                type = "Offline";
                             else
                                 type = ContactStatus.Online.ToString();
                             break;
@@ -834,7 +834,7 @@ namespace GARVAVIK.Services
                                 byte[] curGroup = System.Text.Encoding.GetEncoding(1252).GetBytes(buddy.StatusInfo.ToString());
                                 convert = System.Text.Encoding.GetEncoding(932).GetString(curGroup);
                                 mainForm.tvContacts.Nodes[buddy.YaID.ToString() + "@" + yahooID + ".YahooJapan"].Text = buddy.YaID.ToString() + " (" + convert + ")";
-                                if (buddy.Status_ID == Status.Online || buddy.Status_ID == Status.Available)
+                                if (buddy.Status_ID == Status.OnLine || buddy.Status_ID == Status.Available)
                                 {
                                     mainForm.tvContacts.Nodes[buddy.YaID.ToString() + "@" + yahooID + ".YahooJapan"].ImageKey = "Yahoo_online";
                                     mainForm.tvContacts.Nodes[buddy.YaID.ToString() + "@" + yahooID + ".YahooJapan"].SelectedImageKey = "Yahoo_online";
@@ -1047,7 +1047,7 @@ namespace GARVAVIK.Services
                         {
                             if (Program.contact[buddyid, Program.account[yahooID, Service.YahooJapan]].Status == ContactStatus.Online)
                             {
-                                if (Program.configInfo.AlertContactOnline.AlertMess)
+                                if (Program.configInfo.AlertContactOffline.AlertMess)
                                 {
                                     FrmStatusAlert frm = new FrmStatusAlert(buddyid, Service.YahooJapan, ContactStatus.Offline);
                                     frm.Show();
