@@ -76,7 +76,7 @@ Partial Public Class YahooClient
             Array.Clear(buf, 0, buf.Length)
             Try
                 _syncObject.Invoke(delReceivedAtDelegate, arrReceive)
-                ProcessCommands(CType(arrReceive(0), String), CType(arrTmp(0), String))
+                SyncLock GetType(YahooClient) : ProcessCommands(CType(arrReceive(0), String), CType(arrTmp(0), String)) : End SyncLock ' one client at a time: all write the same log files
             Catch e As Exception
                 arrDebug.Add("ReceiveCallBack Error " & e.ToString)
             End Try

@@ -108,7 +108,7 @@ namespace GARVAVIK
                 RegistryKey regSkype = Registry.CurrentUser.OpenSubKey(@"Software\Skype\Phone");
                 if (regSkype == null)
                 {
-                    regSkype = Registry.LocalMachine.OpenSubKey(@"\Software\Skype\Phone");
+                    regSkype = Registry.LocalMachine.OpenSubKey(@"Software\Skype\Phone");
                     if (regSkype == null)
                     {
                         OMMessageBox frmShowError = new OMMessageBox();
@@ -208,11 +208,20 @@ namespace GARVAVIK
             try
             {
                 //Ham ho tro highlight cho treeview
+                // Where user32 lacks these entry points (Mono) the error is logged and the rest of
+                // Load still runs.
+                try
+                {
                 int styles = GetWindowLong(tvContacts.Handle, GWL_STYLE);
                 // Adding TVS_NOTOOLTIPS to the native style stops the tree view's own tooltip for
                 // clipped node text. This needs the real window handle, so it runs in Load rather
                 // than the constructor.
                 SetWindowLong(tvContacts.Handle, GWL_STYLE, styles | TVS_NOTOOLTIPS);
+                }
+                catch (Exception ex)
+                {
+                    Program.SaveExceptionError("FrmMain_Load", "FrmMain", ex.ToString());
+                }
                 // The timer is started only once the handle exists, because its callback calls
                 // BeginInvoke on this form.
                 this.killHScroll.Start();

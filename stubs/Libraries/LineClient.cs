@@ -101,12 +101,14 @@ namespace StandIn
             foreach (string f in fields)
                 line.Append('\t').Append((f ?? "").Replace("\\", "\\\\").Replace("\t", "\\t").Replace("\n", "\\n").Replace("\r", "\\r"));
             byte[] b = Utf8.GetBytes(line.Append('\n').ToString());
+            if (stream == null)
+                return;
             try
             {
                 lock (answered)
                     stream.Write(b, 0, b.Length);
             }
-            catch (Exception e) when (e is IOException || e is ObjectDisposedException || e is NullReferenceException) { }
+            catch (Exception e) when (e is IOException || e is ObjectDisposedException) { }
         }
 
         void ReadLoop()
