@@ -488,12 +488,12 @@ namespace GARVAVIK
                     && Program.account.AccountICQ.NumberAccountConnected == 0
                     && Program.account.AccountAIM.NumberAccountConnected > 0)
                 {
-                    miAvailableWithMessage.Enabled = false;
+                    miStatusAvailableWithMessage.Enabled = false;
                 }
 
                 // When ICQ is the only connected service, both "available" and "available with
-                // message" are disabled. These items are not re-enabled here, so they stay
-                // disabled on later openings.
+                // message" are disabled in the menu just shown; the next opening enables them
+                // again.
                 if (Program.account.AccountGTalk.NumberAccountConnected == 0
                     && Program.account.AccountYahooJanpan.NumberAccountConnected == 0
                     && Program.account.AccountYahoo.NumberAccountConnected == 0
@@ -502,8 +502,8 @@ namespace GARVAVIK
                     && Program.account.AccountICQ.NumberAccountConnected > 0
                     && Program.account.AccountAIM.NumberAccountConnected == 0)
                 {
-                    miAvailableWithMessage.Enabled = false;
-                    miAvailable.Enabled = false;
+                    miStatusAvailableWithMessage.Enabled = false;
+                    miStatusAvailable.Enabled = false;
                 }
                 #endregion
                 
@@ -729,7 +729,7 @@ namespace GARVAVIK
                         // Otherwise the group is just recorded in GroupList.
                         if (tvContacts.Nodes.ContainsKey("Others".ToLower()))
                         {
-                            tvContacts.Nodes.Insert(tvContacts.Nodes["Others".ToLower()].Index-1, node);
+                            tvContacts.Nodes.Insert(tvContacts.Nodes["Others".ToLower()].Index, node);
                         }
 
                         Program.GroupList.Add(name);

@@ -501,7 +501,7 @@ namespace GARVAVIK
                                 }
                                 else if (tableIndexService.ContainsKey("GTalk"))
                                 {
-                                    tvContacts.Nodes.Insert(int.Parse(tableIndexService["GTalk"].ToString()) - 1, RootService);
+                                    tvContacts.Nodes.Insert(int.Parse(tableIndexService["GTalk"].ToString()), RootService);
                                 }
                                 else
                                 {
@@ -516,11 +516,11 @@ namespace GARVAVIK
                             {
                                 if (tableIndexService.ContainsKey("AIM"))
                                 {
-                                    tvContacts.Nodes.Insert(int.Parse(tableIndexService["AIM"].ToString()) - 1, RootService);
+                                    tvContacts.Nodes.Insert(int.Parse(tableIndexService["AIM"].ToString()), RootService);
                                 }
                                 else if (tableIndexService.ContainsKey("GTalk"))
                                 {
-                                    tvContacts.Nodes.Insert(int.Parse(tableIndexService["GTalk"].ToString()) - 1, RootService);
+                                    tvContacts.Nodes.Insert(int.Parse(tableIndexService["GTalk"].ToString()), RootService);
                                 }
                                 else
                                 {

@@ -413,9 +413,7 @@ namespace GARVAVIK
                                                         else
                                                             if (hashNode.ContainsKey("GTalk"))
                                                             {
-                                                                // A GTalk header at index 0 would make this index
-                                                                // -1, and Insert would throw.
-                                                                tvContacts.Nodes.Insert(int.Parse(hashNode["GTalk"].ToString()) - 1, TNode);
+                                                                tvContacts.Nodes.Insert(int.Parse(hashNode["GTalk"].ToString()), TNode);
                                                             }
                                                             else
                                                             {
@@ -430,12 +428,12 @@ namespace GARVAVIK
                                                     {
                                                         if (hashNode.ContainsKey("AIM"))
                                                         {
-                                                            tvContacts.Nodes.Insert(int.Parse(hashNode["AIM"].ToString()) - 1, TNode);
+                                                            tvContacts.Nodes.Insert(int.Parse(hashNode["AIM"].ToString()), TNode);
                                                         }
                                                         else
                                                             if (hashNode.ContainsKey("GTalk"))
                                                             {
-                                                                tvContacts.Nodes.Insert(int.Parse(hashNode["GTalk"].ToString()) - 1, TNode);
+                                                                tvContacts.Nodes.Insert(int.Parse(hashNode["GTalk"].ToString()), TNode);
                                                             }
                                                             else
                                                             {

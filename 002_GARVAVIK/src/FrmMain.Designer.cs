@@ -572,6 +572,7 @@ namespace GARVAVIK
             this.lbUser.AutoSize = true;
             this.lbUser.Location = new System.Drawing.Point(68, 15);
             this.lbUser.Name = "lbUser";
+            this.lbUser.Padding = new System.Windows.Forms.Padding(8, 0, 8, 0);
             this.lbUser.Size = new System.Drawing.Size(29, 13);
             this.lbUser.TabIndex = 2;
             this.lbUser.Text = "User";
