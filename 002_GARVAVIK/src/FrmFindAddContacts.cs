@@ -427,8 +427,6 @@ namespace GARVAVIK
                         break;
                     case "Skype":
                         user = (User)lvResult.SelectedItems[0].Tag;
-                        // The Skype contact starts as not authorized until the other side accepts.
-                        user.BuddyStatus = SkypeBuddyStatus.budNotAuthorized;
 
                         if (Program.contact.Contains(user.Handle, Program.account[skype.CurrentUserHandle, Service.Skype]))
                         {
@@ -437,6 +435,8 @@ namespace GARVAVIK
                                        Program.Language["SorryForInconvenient"]);
                             return;
                         }
+                        // The Skype contact starts as not authorized until the other side accepts.
+                        user.BuddyStatus = SkypeBuddyStatus.budNotAuthorized;
                         break;
                 }
                 // The Yahoo contact is shown straight away with a placeholder nickname.

@@ -146,9 +146,21 @@ namespace GARVAVIK
                             OMMessageBox frmShowError = new OMMessageBox();
                             frmShowError.Show(Program.Language["YouDontInstallSkypeClient"], Program.Language["SorryForInconvenient"]);
                         }
-                        else if (!chattingSkypeAccount.SignIn(ai.UserID, ai.Password))
+                        else
                         {
-                            ServiceOnClose(Service.Skype, ai.UserID);
+                            // Attach to the client first; SignIn then types the account into its
+                            // login window unless it is signed in already. Going online loads the
+                            // contacts (UserStatusChange).
+                            chattingSkypeAccount.StartSkypeClient();
+                            if (!chattingSkypeAccount.SignIn(ai.UserID, ai.Password))
+                            {
+                                ServiceOnClose(Service.Skype, ai.UserID);
+                            }
+                            else
+                            {
+                                chattingSkypeAccount.isLogin = true;
+                                chattingSkypeAccount.setStatus(1);
+                            }
                         }
                         break;
                 }
@@ -598,7 +610,15 @@ namespace GARVAVIK
         {
             try
             {
-                System.Diagnostics.Process.Start(url);
+                try
+                {
+                    System.Diagnostics.Process.Start(url);
+                }
+                catch (System.ComponentModel.Win32Exception)
+                {
+                    // Mono's shell opens no address: the desktop's opener is asked instead.
+                    System.Diagnostics.Process.Start("xdg-open", url);
+                }
             }
             catch (Exception ex)
             {

@@ -311,7 +311,7 @@ namespace GARVAVIK
                         string server = Program.configInfo.AccountPOP3[i].Server;
                         string user = Program.configInfo.AccountPOP3[i].FullName;
                         string pass = Program.configInfo.AccountPOP3[i].Password;
-                        POP3client pop = new POP3client(server, user, pass);
+                        POP3client pop = new POP3client(server, Program.configInfo.AccountPOP3[i].Port, Program.configInfo.AccountPOP3[i].UserName, pass, user);
                         // POP3 clients are keyed by FullName. Two POP3 accounts with the same
                         // FullName make Hashtable.Add throw, which abandons the loop and skips
                         // ApplyLanguage.
@@ -1136,6 +1136,23 @@ namespace GARVAVIK
             catch (Exception ex)
             {
                 Program.SaveExceptionError("miBock_Click", "FrmMain", ex.ToString());
+            }
+        }
+
+        /// <summary>
+        /// Opens the privacy options (block or allow the contacts of an account) for the selected
+        /// contact.
+        /// </summary>
+        private void miPrivacy_Click(object sender, EventArgs e)
+        {
+            try
+            {
+                ContactInfo ci = (ContactInfo)tvContacts.SelectedNode.Tag;
+                new FrmPrivacy(ci.AccountInfo.Service.ToString(), this, ci).ShowDialog(this);
+            }
+            catch (Exception ex)
+            {
+                Program.SaveExceptionError("miPrivacy_Click", "FrmMain", ex.ToString());
             }
         }
 

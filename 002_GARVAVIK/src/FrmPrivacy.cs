@@ -82,7 +82,7 @@ namespace GARVAVIK
                 foreach (AccountInfo ai in Program.account.ConnectedAccount)
                 {
                     // GTalk, Facebook, YahooJapan and ICQ accounts are never offered. btOK_Click
-                    // handles only msn, skype, gtalk and aim.
+                    // handles msn, yahoo, skype, gtalk and aim.
                     if (ai.Service != Service.GTalk && ai.Service != Service.Facebook && ai.Service != Service.YahooJapan && ai.Service != Service.ICQ)
                     {
                         var mi = new ToolStripMenuItem();
@@ -253,6 +253,7 @@ namespace GARVAVIK
                                     }
                                 }
                                 break;
+                            case "yahoo":
                             case "skype":
                                 foreach (ContactInfo c in Program.contact.ContactOfAccount(Ai))
                                 {
@@ -293,6 +294,7 @@ namespace GARVAVIK
                                     }
                                 }
                                 break;
+                            case "yahoo":
                             case "skype":
                                 foreach (ContactInfo c in Program.contact.ContactOfAccount(Ai))
                                 {
@@ -335,6 +337,7 @@ namespace GARVAVIK
                                     formMain.RemoveBlockContact(ci, false);
                                 }
                                 break;
+                            case "yahoo":
                             case "skype":
                                 foreach (ContactInfo c in Program.contact.ContactOfAccount(Ai))
                                 {
@@ -380,6 +383,7 @@ namespace GARVAVIK
                                     }
                                 }
                                 break;
+                            case "yahoo":
                             case "skype":
                                 foreach (ContactInfo c in Program.contact.ContactOfAccount(Ai))
                                 {
@@ -422,6 +426,7 @@ namespace GARVAVIK
                                     formMain.RemoveBlockContact(ci, false);
                                 }
                                 break;
+                            case "yahoo":
                             case "skype":
                                 foreach (ContactInfo c in Program.contact.ContactOfAccount(Ai))
                                 {

@@ -274,10 +274,12 @@ namespace GARVAVIK
                 );
             Program.saveConfig();
             // The form closes before the account manager opens, so FormClosing above has already
-            // run on the settings that were just saved.
+            // run on the settings that were just saved. The manager is shown modeless, as the
+            // main menu shows it: it only hides on close, and Mono enables the windows a modal
+            // dialog disabled only when that dialog really closes.
             this.Close();
             ((FrmMain)Owner).formAccountManager.ApplyLanguage();
-            ((FrmMain)Owner).formAccountManager.ShowDialog();
+            ((FrmMain)Owner).formAccountManager.Show();
         }
 
         /// <summary>

@@ -5,6 +5,8 @@ using System.Windows.Forms;
 using System.IO;
 
 using System.Drawing;
+using System.Net;
+using System.Text.RegularExpressions;
 using System.Xml.Serialization;
 using System.Xml.Schema;
 using System.Windows;
@@ -35,6 +37,7 @@ namespace GARVAVIK
         private TreeView tvAccountChat;
         private ListView lvContact;
         private WebBrowser wbChat;
+        private RichTextBox rtbChat;
         private ToolStrip toolStrip1;
         private ToolStripButton tsDelete;
         private ToolStripButton tsRefresh;
@@ -57,6 +60,13 @@ namespace GARVAVIK
                 // Setting DocumentText first makes sure Document exists before OpenNew and Write
                 // are called on it.
                 wbChat.DocumentText = "<html><body></body></html>";
+                // A WebBrowser without a document (Mono) gives way to the text box.
+                if (wbChat.Document == null)
+                {
+                    wbChat.Visible = vScContent.Visible = false;
+                    rtbChat.Visible = true;
+                    return;
+                }
                 wbChat.Document.OpenNew(true);
                 wbChat.Document.Write("<html><body ><font face=\"Times New Roman\" color= black size=12pt><SPAN style=font-size:\"12pt\"></span></font></body></html>");
                 // break-word keeps long words from widening the page. The scroll maths rely on a
@@ -108,6 +118,7 @@ namespace GARVAVIK
             this.grFrame = new System.Windows.Forms.GroupBox();
             this.vScContent = new System.Windows.Forms.VScrollBar();
             this.wbChat = new System.Windows.Forms.WebBrowser();
+            this.rtbChat = new System.Windows.Forms.RichTextBox();
             this.toolStrip1 = new System.Windows.Forms.ToolStrip();
             this.tsDelete = new System.Windows.Forms.ToolStripButton();
             this.tsRefresh = new System.Windows.Forms.ToolStripButton();
@@ -213,6 +224,7 @@ namespace GARVAVIK
             this.lvContact.UseCompatibleStateImageBehavior = false;
             this.lvContact.View = System.Windows.Forms.View.Details;
             this.lvContact.Click += new System.EventHandler(this.lvContact_Click);
+            this.lvContact.ItemSelectionChanged += new System.Windows.Forms.ListViewItemSelectionChangedEventHandler(this.lvContact_ItemSelectionChanged);
             // 
             // chDate
             // 
@@ -228,6 +240,7 @@ namespace GARVAVIK
             // 
             this.grFrame.Controls.Add(this.vScContent);
             this.grFrame.Controls.Add(this.wbChat);
+            this.grFrame.Controls.Add(this.rtbChat);
             this.grFrame.Dock = System.Windows.Forms.DockStyle.Fill;
             this.grFrame.Font = new System.Drawing.Font("Microsoft Sans Serif", 1.5F, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, ((byte)(0)));
             this.grFrame.Location = new System.Drawing.Point(0, 0);
@@ -253,6 +266,14 @@ namespace GARVAVIK
             this.wbChat.Name = "wbChat";
             this.wbChat.Size = new System.Drawing.Size(542, 283);
             this.wbChat.TabIndex = 5;
+            // 
+            // rtbChat
+            // 
+            this.rtbChat.Dock = System.Windows.Forms.DockStyle.Fill;
+            this.rtbChat.Font = new System.Drawing.Font("Microsoft Sans Serif", 9.75F);
+            this.rtbChat.Name = "rtbChat";
+            this.rtbChat.ReadOnly = true;
+            this.rtbChat.Visible = false;
             // 
             // toolStrip1
             // 
@@ -334,9 +355,8 @@ namespace GARVAVIK
                 try
                 {
                     this.FilePath = fp;
-                    // The node text is the last path segment, the contact folder's name. A path
-                    // with no backslash gives LastIndexOf -1, so the whole string is kept.
-                    this.Text = fp.Substring(fp.LastIndexOf(@"\") + 1);
+                    // The node text is the last path segment, the contact folder's name.
+                    this.Text = Path.GetFileName(fp);
                 }
                 catch (Exception ex)
                 {
@@ -656,7 +676,7 @@ namespace GARVAVIK
                                     string _filepath = filechat.DirectoryName;
                                     // The Contact column shows the name of the file's parent
                                     // folder, which is the contact folder and not the file name.
-                                    string _filename = _filepath.Substring(_filepath.LastIndexOf(@"\") + 1);
+                                    string _filename = Path.GetFileName(_filepath);
                                     item.Tag = filechat;
                                     item.SubItems.Add(_filename);
                                     lvContact.Items.Add(item);
@@ -667,21 +687,11 @@ namespace GARVAVIK
                                 FileInfo _showFile = (FileInfo)lvContact.Items[0].Tag;
                                 lvContact.Items[0].Selected = true;
 
-                                #region Set document in webBrowser
-                                // Writing the body via InnerHtml needs a body element. If the
-                                // document has lost it, a new empty page is opened and styled
-                                // first.
-                                if (wbChat.Document.Body == null)
-                                {
-                                    wbChat.Document.OpenNew(true);
-                                    wbChat.DocumentText = "<html><body></body></html>";
-                                    wbChat.Document.Body.Style = "word-wrap:break-word;";
-                                }
-
-                                wbChat.Document.Body.InnerHtml = ReadFile(_showFile.FullName);
-                                #endregion
+                                ShowLog(ReadFile(_showFile.FullName));
                             }
                         }
+                        if (wbChat.Document == null)
+                            return;
                         // Puts the newest text in view by scrolling so the last frame-height of
                         // the document shows. ScrollTop stays at 0 when the content is shorter
                         // than the frame.
@@ -710,15 +720,7 @@ namespace GARVAVIK
                 {
                     tsDelete.Enabled = false;
 
-                    #region Set document in webBrowser
-                    if (wbChat.Document.Body == null)
-                    {
-                        wbChat.Document.OpenNew(true);
-                        wbChat.DocumentText = "<html><body></body></html>";
-                        wbChat.Document.Body.Style = "word-wrap:break-word;";
-                    }
-                    wbChat.Document.Body.InnerHtml = "";
-                    #endregion
+                    ShowLog("");
                 }
             }
             catch (Exception ex)
@@ -778,6 +780,29 @@ namespace GARVAVIK
 
         #endregion
 
+        /// <summary>
+        /// Puts a log in the browser, whose body is made anew if it has lost it. Without a
+        /// document (Mono's WebBrowser) the text box shows the log as text and false is returned.
+        /// </summary>
+        private bool ShowLog(string html)
+        {
+            if (wbChat.Document == null)
+            {
+                rtbChat.Text = WebUtility.HtmlDecode(Regex.Replace(Regex.Replace(html, @"<br\s*/?>", "\n", RegexOptions.IgnoreCase), "<[^>]*>", string.Empty));
+                rtbChat.SelectionStart = rtbChat.TextLength;
+                rtbChat.ScrollToCaret();
+                return false;
+            }
+            if (wbChat.Document.Body == null)
+            {
+                wbChat.Document.OpenNew(true);
+                wbChat.DocumentText = "<html><body></body></html>";
+                wbChat.Document.Body.Style = "word-wrap:break-word;";
+            }
+            wbChat.Document.Body.InnerHtml = html;
+            return true;
+        }
+
         #region private void lvContact_ItemSelectionChanged(object sender, ListViewItemSelectionChangedEventArgs e)
         private void lvContact_ItemSelectionChanged(object sender, ListViewItemSelectionChangedEventArgs e)
         {
@@ -809,14 +834,8 @@ namespace GARVAVIK
 
                     #region Set document in webBrowser
 
-                    if (wbChat.Document.Body == null)
-                    {
-                        wbChat.Document.OpenNew(true);
-                        wbChat.DocumentText = "<html><body></body></html>";
-                        wbChat.Document.Body.Style = "word-wrap:break-word;";
-                    }
-
-                    wbChat.Document.Body.InnerHtml = ReadFile(filechat.FullName);
+                    if (!ShowLog(ReadFile(filechat.FullName)))
+                        return;
 
                     // Same bottom scroll and thumb sizing as in tvAccountChat_AfterSelect, so a
                     // picked log opens at its last lines.
@@ -857,7 +876,7 @@ namespace GARVAVIK
 
                         lvContact.Items.Clear();
                         
-                        wbChat.Document.Body.InnerHtml = "";
+                        ShowLog("");
                         // When the account folder has no other contacts left, it is deleted as
                         // well so the account drops out of the tree.
                         if (directoryContact.Parent.GetDirectories().Length == 0)
@@ -883,7 +902,7 @@ namespace GARVAVIK
 
                         lvContact.Items.Clear();
 
-                        wbChat.Document.Body.InnerHtml = "";
+                        ShowLog("");
 
                         File.Delete(fileChat.FullName);
                         DirectoryInfo dir = fileChat.Directory;
@@ -928,7 +947,7 @@ namespace GARVAVIK
 
                 lvContact.Items.Clear();
 
-                wbChat.Document.Body.InnerHtml = "";
+                ShowLog("");
                 loadViewChat();
             }
             catch (Exception ex)

@@ -19,6 +19,9 @@ namespace GARVAVIK
         public string user;
         public string pwd;
         public string pop;
+        public int port = 110;
+        //the account's name in the POP3 list (user@domain)
+        public string fullName;
         public connect_state state = connect_state.DISC;
         
         private TcpClient Server;
@@ -35,14 +38,16 @@ namespace GARVAVIK
         {
         }
         
-        public POP3client(string pop_server, string user_name, string password)
+        public POP3client(string pop_server, string pop_port, string user_name, string password, string full_name)
         {
             
             try 
             { 
                 pop = pop_server;
+                port = int.Parse(pop_port);
                 user = user_name;
                 pwd = password;
+                fullName = full_name;
                 string str;
                 str = connect();
                 if (str.Contains("Error"))
@@ -51,14 +56,14 @@ namespace GARVAVIK
                     
                     return;
                 }
-                if (USER().Contains("Error"))
+                if (USER().Contains("Error") || error)
                 {
                     OMMessageBox frmBox = new OMMessageBox();
                     frmBox.Show(Program.Language["InvalidUser"], Program.Language["POP3Account"]+ " :" + user);
 
                     return;
                 }
-                if (PASS().Contains("Error"))
+                if (PASS().Contains("Error") || error)
                 {
                     OMMessageBox frmBox = new OMMessageBox();
                     frmBox.Show(Program.Language["InvalidPassword"], Program.Language["POP3Account"] + " :" + user);
@@ -83,7 +88,7 @@ namespace GARVAVIK
             try
             {
                 
-                Server = new TcpClient(pop, 110);
+                Server = new TcpClient(pop, port);
                 
                 try
                 {
@@ -359,12 +364,12 @@ namespace GARVAVIK
             {
                 newEmail = 0;
                 string stat = STAT();
-                if (stat.Contains("Error"))
+                if (stat.Contains("Error") || error)
                 {
                     return;
                 }      
                 string[] str = this.LIST().Trim().Split("\r\n".ToCharArray());
-                if (str[0].Contains("Error"))
+                if (str[0].Contains("Error") || error)
                 {
                     return;
                 }
@@ -374,9 +379,9 @@ namespace GARVAVIK
                     {
                         string[] str1 = str[i].Trim().Split(" ".ToCharArray());
 
-                        if (!Program.configInfo.AccountPOP3[user].POP3Mail.Contains(str1[1]))
+                        if (!Program.configInfo.AccountPOP3[fullName].POP3Mail.Contains(str1[1]))
                         {
-                            Program.configInfo.AccountPOP3[user].POP3Mail.Add(str1[1]);
+                            Program.configInfo.AccountPOP3[fullName].POP3Mail.Add(str1[1]);
                             newEmail++;
                         }
                     }

@@ -131,7 +131,9 @@ namespace GARVAVIK
         public static void saveAccounts()
         {
             EncryptDecrypt ed = new EncryptDecrypt();
-            if (!File.Exists(PathApp + "\\accounts.acm"))
+            // A key is made only when none is stored: a new one would make every other copy's
+            // accounts.acm on this machine unreadable (and DecryptFile then deletes it).
+            if (!File.Exists(PathApp + "\\accounts.acm") && Microsoft.Win32.Registry.LocalMachine.OpenSubKey(@"Software\Install\KeyEncrypt") == null)
                 ed.GenerateKey();
             saveFile(PathApp + "\\accountsConfig.xml", account);
             ed.EncryptFile();

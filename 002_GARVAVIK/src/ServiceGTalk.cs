@@ -51,7 +51,8 @@ namespace GARVAVIK
 
                 gtalkConnection = new XmppClientConnection();
                 gtalkConnection.Server = "gmail.com";
-                gtalkConnection.ConnectServer = "talk.google.com";
+                gtalkConnection.ConnectServer = Properties.Settings.Default.GTalkServer;
+                gtalkConnection.Port = Properties.Settings.Default.GTalkPort;
                 gtalkConnection.UseStartTLS = true;
                 // The service's own proxy setting takes precedence. "Use Global Proxy Settings"
                 // falls back to the network-wide SOCKS type, and any other value connects
@@ -433,9 +434,10 @@ namespace GARVAVIK
                 formMain.BeginInvoke(new XmppClientConnection.MessageHandler(gtalkConnection_OnMessage), new object[] { sender, msg });
                 return;
             }
-            // Messages carrying a data form element are ignored entirely.
+            // Messages carrying a data form element are ignored entirely, and chat states without
+            // a body open no tab (an open tab's grabber shows them).
             Element data = msg.SelectSingleElement(typeof(Data));
-            if (data == null)
+            if (data == null && msg.Body != null)
             {
                 // Normal-type messages without an active chat state are treated as offline
                 // messages. They go to the contact's tab, which is created if missing, and are
@@ -550,7 +552,7 @@ namespace GARVAVIK
             WebRequest request = null;
             try
             {
-                request = WebRequest.Create("https://mail.google.com/mail/feed/atom");
+                request = WebRequest.Create(Properties.Settings.Default.GmailFeed);
                 // The system proxy is given the current Windows user's default credentials for
                 // this request.
                 request.Proxy.Credentials = CredentialCache.DefaultCredentials;

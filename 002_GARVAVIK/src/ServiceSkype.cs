@@ -56,8 +56,7 @@ namespace GARVAVIK
             skype.ConnectionStatusChanged += IncomeConnection;
             skype.APIStatusChanged += APIStatusChange;
             skype.UserStatusChanged += UserStatusChange;
-            skype.OnlineStatusChanged += FriendStatusChange;
-            skype.ChatMessageSent += OutComeMessage;
+            skype.ChatMessageReceived += OutComeMessage;
         }
 
         /// <summary>
@@ -142,7 +141,7 @@ namespace GARVAVIK
                 if (splitString[2] == "AVATAR")
                 {
                     ContactInfo contact2 = Program.contact[splitString[1], Program.account[skypeUsername, Service.Skype]];
-                    contact2.Avatar = Image.FromFile(AvatarDirectory + "\\" + splitString[1] + ".png");
+                    contact2.Avatar = Image.FromStream(new MemoryStream(File.ReadAllBytes(AvatarDirectory + "\\" + splitString[1] + ".png")));
                 }
                 #endregion
             }
@@ -839,7 +838,7 @@ namespace GARVAVIK
         /// </summary>
         public ContactStatus getFriendStatus(User userFriend)
         {
-            if (userFriend.Blocked) return ContactStatus.Block;
+            if (userFriend.IsBlocked) return ContactStatus.Block;
             if (userFriend.BuddyStatus == SkypeBuddyStatus.bsPendingAuthorization)
                 if (userFriend.Handle != "echo123") return ContactStatus.Pending;
             switch (userFriend.OnlineStatus)
@@ -871,7 +870,7 @@ namespace GARVAVIK
         /// </summary>
         public string getFriendStatusImage(User userFriend)
         {
-            if (userFriend.Blocked) return "Skype_Block";
+            if (userFriend.IsBlocked) return "Skype_Block";
             if (userFriend.BuddyStatus == SkypeBuddyStatus.bsPendingAuthorization)
                 if (userFriend.Handle != "echo123") return "Skype_Offline";
             switch (userFriend.OnlineStatus)
@@ -973,7 +972,7 @@ namespace GARVAVIK
                         }
                         else
                         {
-                            newContactAdd.Avatar = Image.FromFile(AvatarDirectory + "\\" + newContactAdd.UserID + ".png");
+                            newContactAdd.Avatar = Image.FromStream(new MemoryStream(File.ReadAllBytes(AvatarDirectory + "\\" + newContactAdd.UserID + ".png")));
                         }
                     }
 
@@ -981,10 +980,12 @@ namespace GARVAVIK
 
                 } // End for
                 Application.DoEvents();
+                // CreatTreeNode sets loadContactIsFinish, so whether this is the first load is
+                // read before it.
+                bool firstLoad = !loadContactIsFinish;
                 frmMain.CreatTreeNode(0, Program.account[skype.CurrentUserHandle, Service.Skype]);
-                // Missed messages and contact requests are shown only while loadContactIsFinish is
-                // false.
-                if (!loadContactIsFinish)
+                // Missed messages and contact requests are shown on the first load only.
+                if (firstLoad)
                 {
                     DisplayMissedMessage();
                     DisplayAuthorizedUser();
@@ -1106,9 +1107,9 @@ namespace GARVAVIK
             ChatMessageCollection messCollection = skype.GetMissedChatMessageList();
             if (messCollection.Count > 0)
             {
-                // Walks the missed messages from the newest index down to 1, which assumes the
-                // collection is indexed from 1.
-                for (int i = messCollection.Count; i > 0; i--)
+                // The collection holds the newest first, counted from 0, so walking it from the
+                // end delivers the oldest first.
+                for (int i = messCollection.Count - 1; i >= 0; i--)
                 {
                     if (DateTime.Compare(messCollection[i].Timestamp, Program.account.ClosedTime) < 0)
                     {
@@ -1128,6 +1129,7 @@ namespace GARVAVIK
                         #region show tab if in tabItemCollection
                         frmMain.formConversation.tabConversation.Items.Add(frmMain.formConversation.tabItemCollection.Items[skype.CurrentUserHandle + messCollection[i].MessageFrom.Handle]);
                         frmMain.formConversation.tabItemCollection.Items.RemoveByKey(skype.CurrentUserHandle + messCollection[i].MessageFrom.Handle);
+                        ((TabPageSkype)frmMain.formConversation.tabConversation.Items[skype.CurrentUserHandle + messCollection[i].MessageFrom.Handle]).incomingMessage(messCollection[i]);
                         #endregion
                     }
                     else if (!frmMain.formConversation.tabItemCollection.Items.ContainsKey(skype.CurrentUserHandle + messCollection[i].MessageFrom.Handle) &&
@@ -1157,10 +1159,15 @@ namespace GARVAVIK
             }
         }
 
+        /// <summary>
+        /// A message that comes in is shown like a missed one: in its open tab, in its closed tab
+        /// brought back, or in a new tab.
+        /// </summary>
         void OutComeMessage(ChatMessage mesSend)
         {
             if (mesSend.Status == SkypeChatMessageStatus.smsMessageStatusReceived)
             {
+                DisplayMissedMessage();
             }
         }
 

@@ -285,7 +285,7 @@ namespace GARVAVIK
         {
             try
             {
-                if (tabPageMSN != null)
+                if (tabPageMSN != null && !base.IsDisposed)
                 {
                     // The friend name is filled from the tab title only when no message has been
                     // received yet.
@@ -495,6 +495,9 @@ namespace GARVAVIK
 
                 SetAvata(ci.Avatar);
                 this.tabPageMSN.ci = this.ci;
+                // ci is known only now, so whether the contact is in the list is decided here
+                // (the constructor saw no ci).
+                this.NotExistContact = Action_Click();
                 this.Mail = sender.Mail;
 
 
@@ -550,6 +553,10 @@ namespace GARVAVIK
         {
             try
             {
+                // A tab that handed its conversation to another tab and was disposed stays
+                // subscribed; the tab that took it over shows the text.
+                if (base.IsDisposed)
+                    return;
                 if (base.InvokeRequired)
                 {
                     base.Invoke(new TextReceivedDelegate(this.TextReceived), new object[] { e.Sender, e.Message});

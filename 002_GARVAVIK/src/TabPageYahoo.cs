@@ -249,6 +249,7 @@ namespace GARVAVIK
                 #endregion
 
                 tabpageYahoo.AddSendMessage(buddyTo, tabpageYahoo.FontHTML + message);
+                tabpageYahoo.SaveLogFile("<b><font color=Gray>" + buddyTo + "(" + DateTime.Now.ToString() + ") :</font>  </b>" + tabpageYahoo.GetTextBody(_service, " " + message, true) + "<br>", buddyTo, buddyFrom);
 
                 message = tabpageYahoo.BodyHtmlInputFontYahoo(tabpageYahoo.FontHTML) +
                     tabpageYahoo.messageYahooText + message.Trim().Replace("<BR>", "");
@@ -320,6 +321,7 @@ namespace GARVAVIK
                 }
 
                 tabpageYahoo.AddReceivedMessage(buddyFrom, messageT);
+                tabpageYahoo.SaveLogFile("<font color=blue><b>" + buddyFrom + "(" + DateTime.Now.ToString() + ") : </font> </b>" + messageT + "<br>", buddyTo, buddyFrom);
             }
             catch (Exception ex)
             {

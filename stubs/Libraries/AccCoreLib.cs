@@ -1,7 +1,10 @@
-// Stand-in for AccCoreLib, AOL's AIM SDK (AccCore COM library): the session, interfaces and enums the program uses, with local state; the server work comes later.
+// Stand-in for AccCoreLib, AOL's AIM SDK (AccCore COM library): the session, interfaces and enums the program uses, working through the stand-in server's line protocol (StandIn.LineClient, network "aim").
 using System;
 using System.Collections.Generic;
+using System.Net.Sockets;
 using System.Runtime.InteropServices;
+using System.Threading;
+using StandIn;
 
 namespace AccCoreLib
 {
@@ -30,6 +33,7 @@ namespace AccCoreLib
 
     /// <summary>Offline is below online, and away is at or above online.</summary>
     public enum AccUserState { ACCUSERSTATE_OFFLINE = 0, ACCUSERSTATE_ONLINE = 1, ACCUSERSTATE_AWAY = 2 }
+    public enum AccSessionState { ACCSTATE_OFFLINE = 0, ACCSTATE_ONLINE = 10 }
     public enum AccSessionProp { ACCSESSION_PROP_CONTACTLISTBART, ACCSESSION_PROP_PRIVACY, ACCSESSION_PROP_AWAYMESSAGE, ACCSESSION_PROP_BARTICON }
     public enum AccBartItemProp { ACCBARTITEM_PROP_TYPE, ACCBARTITEM_PROP_DATA, ACCBARTITEM_PROP_FILE_NAME }
     public enum AccBartItemType { ACCBARTITEMTYPE_BARTTYPE_BUDDYICON = 1 }
@@ -41,7 +45,12 @@ namespace AccCoreLib
     public enum AccBuddyListProp { }
 
     public interface IAccSession { }
-    public interface IAccParticipant { }
+
+    /// <summary>The other side of an IM.</summary>
+    public interface IAccParticipant
+    {
+        string Name { get; }
+    }
 
     public interface IAccUser
     {
@@ -110,9 +119,11 @@ namespace AccCoreLib
         void SetValue(string specifier, object value);
     }
 
+    public delegate void DAccEvents_OnStateChangeEventHandler(AccSession session, AccSessionState state, AccResult hr);
     public delegate void DAccEvents_OnUserChangeEventHandler(AccSession session, IAccUser oldUser, IAccUser newUser, AccUserProp property, AccResult hr);
     public delegate void DAccEvents_OnSessionChangeEventHandler(AccSession session, AccSessionProp property);
     public delegate void DAccEvents_ImEventHandler(AccSession session, IAccImSession imSession, IAccParticipant participant, IAccIm im);
+    public delegate void DAccEvents_OnInputStateChangeEventHandler(AccSession session, IAccImSession imSession, string userName, AccImInputState state);
     public delegate void DAccEvents_OnAlertReceivedEventHandler(AccSession session, IAccAlert alert);
     public delegate void DAccEvents_OnBuddyListChangeEventHandler(AccSession session, IAccBuddyList buddyList, AccBuddyListProp property);
     public delegate void DAccEvents_OnBuddyAddedEventHandler(AccSession session, IAccGroup group, IAccUser user, int position, AccResult hr);
@@ -125,19 +136,30 @@ namespace AccCoreLib
 
     /// <summary>
     /// One AIM session. The events pass the session first as AccSession, so handlers declared
-    /// with AccSession or with IAccSession both bind. Changes made here are reported through
-    /// the matching event at once.
+    /// with AccSession or with IAccSession both bind. As with the COM object, events are raised
+    /// on the thread that created the session (through its SynchronizationContext, when it has
+    /// one), after the call that caused them has returned; an exception a handler throws stays
+    /// in that handler's event.
+    /// SignOn reads the server from the preferences "aimcc.connect.host.address" and
+    /// "aimcc.connect.host.port" of PrefsHook.
     /// </summary>
     public class AccSession : IAccSession
     {
         private readonly Dictionary<AccSessionProp, object> properties = new Dictionary<AccSessionProp, object>();
+        private readonly Dictionary<string, User> users = new Dictionary<string, User>(StringComparer.OrdinalIgnoreCase);
+        private readonly Dictionary<User, int> iconRequests = new Dictionary<User, int>();
         private readonly BuddyListImpl buddyList;
+        private readonly SynchronizationContext context;
+        private LineClient client;
+        private bool listDone;
         private int lastTransId;
 
+        public event DAccEvents_OnStateChangeEventHandler OnStateChange;
         public event DAccEvents_OnUserChangeEventHandler OnUserChange;
         public event DAccEvents_OnSessionChangeEventHandler OnSessionChange;
         public event DAccEvents_ImEventHandler BeforeImSend;
         public event DAccEvents_ImEventHandler BeforeImReceived;
+        public event DAccEvents_OnInputStateChangeEventHandler OnInputStateChange;
         public event DAccEvents_OnAlertReceivedEventHandler OnAlertReceived;
         public event DAccEvents_OnBuddyListChangeEventHandler OnBuddyListChange;
         public event DAccEvents_OnBuddyAddedEventHandler OnBuddyAdded;
@@ -152,6 +174,7 @@ namespace AccCoreLib
         public AccSession()
         {
             buddyList = new BuddyListImpl(this);
+            context = SynchronizationContext.Current;
         }
 
         public IAccBuddyList BuddyList { get { return buddyList; } }
@@ -159,9 +182,50 @@ namespace AccCoreLib
         /// <summary>Where the session keeps its preferences.</summary>
         public IAccPreferencesHook PrefsHook { get; set; }
 
-        /// <summary>Nothing is signed on while the session has no server to talk to.</summary>
+        /// <summary>The screen name SignOn signs in.</summary>
+        public string Identity { get; set; }
+
+        /// <summary>
+        /// Starts signing Identity on. OnStateChange tells the outcome: ACCSTATE_ONLINE once the
+        /// buddy list is in, or ACCSTATE_OFFLINE with the error (SIGNINREJECTED for a wrong
+        /// password, FAILURE for an unknown screen name, UNABLETOCONNECT when no server answers).
+        /// </summary>
+        public void SignOn(string password)
+        {
+            string host = Convert.ToString(PrefsHook.GetValue("aimcc.connect.host.address"));
+            int port = Convert.ToInt32(PrefsHook.GetValue("aimcc.connect.host.port"));
+            string name = Identity;
+            LineClient c = new LineClient();
+            client = c;
+            listDone = false;
+            c.Received += (cmd, f) => Post(() => Receive(c, cmd, f));
+            c.Closed += () => Post(() => Offline(c, AccResult.ACCRESULT_SUCCESS));
+            new Thread(() =>
+            {
+                AccResult hr = AccResult.ACCRESULT_SUCCESS;
+                try
+                {
+                    c.Connect(host, port);
+                    if (!c.SignIn("aim", name, password))
+                        hr = c.RefusedReason == "wrong password" ? AccResult.ACCERR_TRANSLATOR_SIGNINREJECTED
+                            : c.RefusedReason == "unknown user" ? AccResult.ACCRESULT_FAILURE : AccResult.ACCERR_TRANSLATOR_UNABLETOCONNECT;
+                }
+                catch (SocketException)
+                {
+                    hr = AccResult.ACCERR_TRANSLATOR_UNABLETOCONNECT;
+                }
+                if (hr != AccResult.ACCRESULT_SUCCESS)
+                    Post(() => Offline(c, hr));
+            }) { IsBackground = true }.Start();
+        }
+
+        /// <summary>Signs off; no event follows.</summary>
         public void SignOff()
         {
+            LineClient c = client;
+            client = null;
+            if (c != null)
+                c.SignOut();
         }
 
         public object get_Property(AccSessionProp property)
@@ -170,10 +234,27 @@ namespace AccCoreLib
             return properties.TryGetValue(property, out value) ? value : null;
         }
 
+        /// <summary>
+        /// PRIVACY "true" makes the user invisible; otherwise an AWAYMESSAGE makes him away with it,
+        /// and none makes him available. BARTICON takes the bytes of the own buddy icon.
+        /// </summary>
         public void set_Property(AccSessionProp property, object value)
         {
             properties[property] = value;
-            if (OnSessionChange != null) OnSessionChange(this, property);
+            if (client != null)
+            {
+                if (property == AccSessionProp.ACCSESSION_PROP_BARTICON)
+                    client.SetAvatar((byte[])value);
+                else if (property == AccSessionProp.ACCSESSION_PROP_PRIVACY || property == AccSessionProp.ACCSESSION_PROP_AWAYMESSAGE)
+                {
+                    string away = get_Property(AccSessionProp.ACCSESSION_PROP_AWAYMESSAGE) as string;
+                    if (string.Equals(Convert.ToString(get_Property(AccSessionProp.ACCSESSION_PROP_PRIVACY)), "true", StringComparison.OrdinalIgnoreCase))
+                        client.SetStatus("invisible", "");
+                    else
+                        client.SetStatus(away == null ? "online" : "away", away ?? "");
+                }
+            }
+            Post(() => { if (OnSessionChange != null) OnSessionChange(this, property); });
         }
 
         public IAccImSession CreateImSession(string name, AccImSessionType type)
@@ -186,61 +267,202 @@ namespace AccCoreLib
             return new Im(text);
         }
 
-        internal int NextTransId()
+        private void Post(Action action)
         {
-            return ++lastTransId;
+            if (context != null)
+                context.Post(state => Raise(action), null);
+            else
+                Raise(action);
         }
 
-        internal void RaiseBuddyAdded(IAccGroup group, IAccUser user, int position)
+        private static void Raise(Action action)
         {
-            if (OnBuddyAdded != null) OnBuddyAdded(this, group, user, position, AccResult.ACCRESULT_SUCCESS);
+            try
+            {
+                action();
+            }
+            catch (Exception e)
+            {
+                Console.Error.WriteLine("AccCoreLib: an event handler failed: " + e);
+            }
         }
 
-        internal void RaiseBuddyRemoved(IAccGroup group, IAccUser user)
+        private User GetUser(string name)
         {
-            if (OnBuddyRemoved != null) OnBuddyRemoved(this, group, user, AccResult.ACCRESULT_SUCCESS);
+            User user;
+            if (!users.TryGetValue(name, out user))
+                users[name] = user = new User(this, name);
+            return user;
         }
 
-        internal void RaiseUserProperty(IAccUser user, AccUserProp property, int transId, object value)
+        private void Offline(LineClient c, AccResult hr)
+        {
+            if (client != c)
+                return;
+            client = null;
+            c.Close();
+            if (OnStateChange != null) OnStateChange(this, AccSessionState.ACCSTATE_OFFLINE, hr);
+        }
+
+        /// <summary>One line from the server, on the session's thread.</summary>
+        private void Receive(LineClient c, string command, string[] f)
+        {
+            if (client != c)
+                return;
+            User user = command == "CONTACT" || command == "BLOCKED" || command == "PRESENCE" || command == "MSG" || command == "TYPING" || command == "AVATAR" ? GetUser(f[0]) : null;
+            switch (command)
+            {
+                case "GROUP":
+                    buddyList.Find(f[0], true);
+                    break;
+                case "CONTACT":
+                    user.Blocked = f[5] == "1";
+                    user.Presence(f[3], f[4]);
+                    Group group = buddyList.Find(f[1], true);
+                    if (!group.Buddies.Contains(user))
+                        group.Buddies.Add(user);
+                    if (listDone)
+                    {
+                        if (OnBuddyAdded != null) OnBuddyAdded(this, group, user, group.Buddies.IndexOf(user), AccResult.ACCRESULT_SUCCESS);
+                        user.Show();
+                    }
+                    break;
+                case "BLOCKED":
+                    user.Blocked = true;
+                    break;
+                case "LISTEND":
+                    listDone = true;
+                    if (OnStateChange != null) OnStateChange(this, AccSessionState.ACCSTATE_ONLINE, AccResult.ACCRESULT_SUCCESS);
+                    foreach (User buddy in new List<User>(users.Values))
+                        buddy.Show();
+                    break;
+                case "MAIL":
+                    if (OnAlertReceived != null) OnAlertReceived(this, new MailAlert(int.Parse(f[0])));
+                    break;
+                case "PRESENCE":
+                    user.Presence(f[1], f[2]);
+                    user.Show();
+                    break;
+                case "MSG":
+                    if (BeforeImReceived != null) BeforeImReceived(this, new ImSession(this, user.Name), user, new Im(f[1]));
+                    break;
+                case "TYPING":
+                    if (OnInputStateChange != null)
+                        OnInputStateChange(this, new ImSession(this, user.Name), user.Name, f[1] == "1" ? AccImInputState.ACCIMINPUTSTATE_ACTIVE : AccImInputState.ACCIMINPUTSTATE_EMPTY);
+                    break;
+                case "AVATAR":
+                    User old = user.Copy();
+                    user.Icon = new BartItem(this, Convert.FromBase64String(f[1]));
+                    int transId;
+                    if (iconRequests.TryGetValue(user, out transId))
+                    {
+                        iconRequests.Remove(user);
+                        RaiseUserProperty(user, AccUserProp.ACCUSER_PROP_BARTICON, transId, user.Icon);
+                    }
+                    else if (OnUserChange != null)
+                        OnUserChange(this, old, user, AccUserProp.ACCUSER_PROP_BARTICON, AccResult.ACCRESULT_SUCCESS);
+                    break;
+                case "ERR":
+                    // A buddy the server does not know leaves the list again, with the failure.
+                    if (f[0] == "ADD" && f.Length > 1)
+                        foreach (Group g in buddyList.Groups)
+                        {
+                            User failed = g.Buddies.Find(b => string.Equals(b.Name, f[1], StringComparison.OrdinalIgnoreCase));
+                            if (failed == null)
+                                continue;
+                            g.Buddies.Remove(failed);
+                            if (OnBuddyRemoved != null) OnBuddyRemoved(this, g, failed, AccResult.ACCRESULT_FAILURE);
+                        }
+                    break;
+            }
+        }
+
+        private void RaiseUserProperty(User user, AccUserProp property, int transId, object value)
         {
             if (OnUserRequestPropertyResult != null) OnUserRequestPropertyResult(this, user, property, transId, AccResult.ACCRESULT_SUCCESS, value);
         }
 
-        internal void RaiseBeforeImSend(IAccImSession imSession, IAccIm im)
-        {
-            if (BeforeImSend != null) BeforeImSend(this, imSession, null, im);
-        }
-
-        private class User : IAccUser
+        private class User : IAccUser, IAccParticipant
         {
             private readonly AccSession session;
-            private readonly Dictionary<AccUserProp, object> properties = new Dictionary<AccUserProp, object>();
+            /// <summary>What the server last said: state and status text.</summary>
+            private AccUserState serverState;
+            private string text = "";
+            /// <summary>What the program has been told.</summary>
+            private AccUserState state;
+            private string shownText = "";
+            public bool Blocked;
+            public BartItem Icon;
 
             public User(AccSession session, string name)
             {
                 this.session = session;
                 Name = name;
-                properties[AccUserProp.ACCUSER_PROP_STATE] = AccUserState.ACCUSERSTATE_OFFLINE;
-                properties[AccUserProp.ACCUSER_PROP_BLOCKED] = false;
             }
 
             public string Name { get; private set; }
 
+            public User Copy()
+            {
+                return (User)MemberwiseClone();
+            }
+
+            public void Presence(string status, string statusText)
+            {
+                serverState = status == "offline" ? AccUserState.ACCUSERSTATE_OFFLINE : status == "online" ? AccUserState.ACCUSERSTATE_ONLINE : AccUserState.ACCUSERSTATE_AWAY;
+                text = statusText ?? "";
+            }
+
+            /// <summary>Tells the program of a change of state or status text; a blocked user shows offline.</summary>
+            public void Show()
+            {
+                AccUserState now = Blocked ? AccUserState.ACCUSERSTATE_OFFLINE : serverState;
+                if (!session.listDone || (now == state && text == shownText))
+                    return;
+                User old = Copy();
+                AccUserProp property = now == state ? AccUserProp.ACCUSER_PROP_PROFILE : AccUserProp.ACCUSER_PROP_STATE;
+                state = now;
+                shownText = text;
+                if (session.OnUserChange != null) session.OnUserChange(session, old, this, property, AccResult.ACCRESULT_SUCCESS);
+            }
+
             public object get_Property(AccUserProp property)
             {
-                object value;
-                return properties.TryGetValue(property, out value) ? value : null;
+                switch (property)
+                {
+                    case AccUserProp.ACCUSER_PROP_STATE: return state;
+                    case AccUserProp.ACCUSER_PROP_BLOCKED: return Blocked;
+                    case AccUserProp.ACCUSER_PROP_BARTICON: return Icon;
+                    case AccUserProp.ACCUSER_PROP_PROFILE: return new Im(shownText);
+                }
+                return null;
             }
 
+            /// <summary>Only BLOCKED can be set: the server blocks or unblocks the user.</summary>
             public void set_Property(AccUserProp property, object value)
             {
-                properties[property] = value;
+                if (property != AccUserProp.ACCUSER_PROP_BLOCKED)
+                    throw new COMException("Read-only property", unchecked((int)0x80004005));
+                Blocked = (bool)value;
+                if (session.client != null)
+                    session.client.Block(Name, Blocked);
+                session.Post(Show);
             }
 
+            /// <summary>The PROFILE of a user is the status text he shows (his away message).</summary>
             public int RequestProperty(AccUserProp property)
             {
-                int transId = session.NextTransId();
-                session.RaiseUserProperty(this, property, transId, get_Property(property));
+                int transId = ++session.lastTransId;
+                if (property == AccUserProp.ACCUSER_PROP_BARTICON && Icon == null && session.client != null)
+                {
+                    session.iconRequests[this] = transId;
+                    session.client.RequestAvatar(Name);
+                }
+                else
+                {
+                    object value = get_Property(property);
+                    session.Post(() => session.RaiseUserProperty(this, property, transId, value));
+                }
                 return transId;
             }
         }
@@ -248,7 +470,7 @@ namespace AccCoreLib
         private class Group : IAccGroup
         {
             private readonly AccSession session;
-            private readonly List<User> buddies = new List<User>();
+            public readonly List<User> Buddies = new List<User>();
 
             public Group(AccSession session, string name)
             {
@@ -257,57 +479,64 @@ namespace AccCoreLib
             }
 
             public string Name { get; private set; }
-            public int BuddyCount { get { return buddies.Count; } }
+            public int BuddyCount { get { return Buddies.Count; } }
 
             public IAccUser GetBuddyByIndex(int index)
             {
-                return buddies[index];
+                return Buddies[index];
             }
 
-            internal IAccUser Find(string name)
-            {
-                return buddies.Find(b => string.Equals(b.Name, name, StringComparison.OrdinalIgnoreCase));
-            }
-
+            /// <summary>The buddy is in the list at once; OnBuddyAdded follows when the server has added him.</summary>
             public IAccUser InsertBuddy(string name, int position)
             {
-                User user = new User(session, name);
-                position = position < 0 || position > buddies.Count ? buddies.Count : position;
-                buddies.Insert(position, user);
-                session.RaiseBuddyAdded(this, user, position);
+                User user = session.GetUser(name);
+                if (!Buddies.Contains(user))
+                    Buddies.Insert(position < 0 || position > Buddies.Count ? Buddies.Count : position, user);
+                if (session.client != null)
+                    session.client.Add(name, Name, "");
                 return user;
             }
 
             public void RemoveBuddy(int index)
             {
-                User user = buddies[index];
-                buddies.RemoveAt(index);
-                session.RaiseBuddyRemoved(this, user);
+                User user = Buddies[index];
+                Buddies.RemoveAt(index);
+                if (session.client != null)
+                    session.client.Remove(user.Name);
+                session.Post(() => { if (session.OnBuddyRemoved != null) session.OnBuddyRemoved(session, this, user, AccResult.ACCRESULT_SUCCESS); });
             }
         }
 
         private class BuddyListImpl : IAccBuddyList
         {
             private readonly AccSession session;
-            private readonly List<Group> groups = new List<Group>();
+            public readonly List<Group> Groups = new List<Group>();
 
             public BuddyListImpl(AccSession session)
             {
                 this.session = session;
             }
 
-            public int GroupCount { get { return groups.Count; } }
+            public int GroupCount { get { return Groups.Count; } }
 
             public IAccGroup GetGroupByIndex(int index)
             {
-                return groups[index];
+                return Groups[index];
+            }
+
+            public Group Find(string name, bool add)
+            {
+                Group group = Groups.Find(g => string.Equals(g.Name, name, StringComparison.OrdinalIgnoreCase));
+                if (group == null && add)
+                    Groups.Add(group = new Group(session, name));
+                return group;
             }
 
             public IAccUser GetBuddyByName(string name)
             {
-                foreach (Group group in groups)
+                foreach (Group group in Groups)
                 {
-                    IAccUser user = group.Find(name);
+                    User user = group.Buddies.Find(b => string.Equals(b.Name, name, StringComparison.OrdinalIgnoreCase));
                     if (user != null) return user;
                 }
                 throw new COMException("No buddy named " + name, unchecked((int)0x80004005));
@@ -315,9 +544,14 @@ namespace AccCoreLib
 
             public IAccGroup InsertGroup(string name, int position)
             {
-                Group group = new Group(session, name);
-                position = position < 0 || position > groups.Count ? groups.Count : position;
-                groups.Insert(position, group);
+                Group group = Find(name, false);
+                if (group == null)
+                {
+                    group = new Group(session, name);
+                    Groups.Insert(position < 0 || position > Groups.Count ? Groups.Count : position, group);
+                    if (session.client != null)
+                        session.client.Send("ADDGROUP", name);
+                }
                 return group;
             }
         }
@@ -332,23 +566,88 @@ namespace AccCoreLib
             public string Text { get; private set; }
         }
 
+        private class MailAlert : IAccAlert
+        {
+            private readonly int unread;
+
+            public MailAlert(int unread)
+            {
+                this.unread = unread;
+            }
+
+            public AccAlertType type { get { return AccAlertType.ACCALERT_MAIL_STATUS; } }
+
+            /// <summary>1001 is the number of unread mails.</summary>
+            public object get_Property(int property)
+            {
+                return property == 1001 ? (object)unread : null;
+            }
+        }
+
+        private class BartItem : IAccBartItem
+        {
+            private readonly AccSession session;
+            private readonly byte[] data;
+
+            public BartItem(AccSession session, byte[] data)
+            {
+                this.session = session;
+                this.data = data;
+            }
+
+            public object get_Property(AccBartItemProp property)
+            {
+                switch (property)
+                {
+                    case AccBartItemProp.ACCBARTITEM_PROP_TYPE: return AccBartItemType.ACCBARTITEMTYPE_BARTTYPE_BUDDYICON;
+                    case AccBartItemProp.ACCBARTITEM_PROP_DATA: return data;
+                }
+                return null;
+            }
+
+            public int RequestProperty(AccBartItemProp property)
+            {
+                int transId = ++session.lastTransId;
+                object value = get_Property(property);
+                session.Post(() => { if (session.OnBartItemRequestPropertyResult != null) session.OnBartItemRequestPropertyResult(session, this, property, transId, AccResult.ACCRESULT_SUCCESS, value); });
+                return transId;
+            }
+        }
+
         private class ImSession : IAccImSession
         {
             private readonly AccSession session;
+            private readonly string name;
+            private AccImInputState inputState;
 
             public ImSession(AccSession session, string name)
             {
                 this.session = session;
-                Name = name;
+                this.name = name;
             }
 
-            public string Name { get; private set; }
             public AccSecondarySessionServiceId ServiceId { get { return AccSecondarySessionServiceId.ACCSESSSID_IM; } }
-            public AccImInputState InputState { get; set; }
+
+            /// <summary>Any state but EMPTY tells the other side that text is being entered.</summary>
+            public AccImInputState InputState
+            {
+                get { return inputState; }
+                set
+                {
+                    inputState = value;
+                    if (session.client != null)
+                        session.client.Typing(name, value != AccImInputState.ACCIMINPUTSTATE_EMPTY);
+                }
+            }
 
             public void SendIm(IAccIm im)
             {
-                session.RaiseBeforeImSend(this, im);
+                User user = session.GetUser(name);
+                if (session.BeforeImSend != null) session.BeforeImSend(session, this, user, im);
+                AccResult hr = session.client != null ? AccResult.ACCRESULT_SUCCESS : AccResult.ACCERR_NOTSIGNEDIN;
+                if (session.client != null)
+                    session.client.Message(name, im.Text);
+                session.Post(() => { if (session.OnImSendResult != null) session.OnImSendResult(session, this, user, im, hr); });
             }
         }
     }

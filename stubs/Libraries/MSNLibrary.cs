@@ -1,8 +1,9 @@
-// Stand-in for the MSN messenger library (namespaces MSNLibrary, MSNLibrary.Core, MSNLibrary.DataTransfer): called members only, local state; the server work comes later.
+// Stand-in for the MSN messenger library (namespaces MSNLibrary, MSNLibrary.Core, MSNLibrary.DataTransfer): called members only, working through the stand-in server's line protocol (StandIn.LineClient).
 using System;
 using System.Collections.Generic;
 using System.Drawing;
 using System.IO;
+using System.Threading;
 using MSNLibrary.Core;
 
 namespace MSNLibrary
@@ -51,9 +52,9 @@ namespace MSNLibrary
     public class Contact
     {
         public string Mail, Name;
-        public PresenceStatus Status;
         public DisplayImage DisplayImage;
         internal MSNLists Lists;
+        public virtual PresenceStatus Status { get; set; }
         public bool Online { get { return Status != PresenceStatus.Offline; } }
         public bool OnForwardList { get { return (Lists & MSNLists.ForwardList) != 0; } }
         public bool OnAllowedList { get { return (Lists & MSNLists.AllowedList) != 0; } }
@@ -64,7 +65,20 @@ namespace MSNLibrary
     /// <summary>The signed-in user.</summary>
     public class Owner : Contact
     {
+        internal Messenger Messenger;
         public Image InitImage;
+
+        /// <summary>Setting it while signed in tells the server (Hidden/AppearOffline hides this user from the contacts).</summary>
+        public override PresenceStatus Status
+        {
+            get { return base.Status; }
+            set
+            {
+                base.Status = value;
+                if (Messenger.Client != null)
+                    Messenger.Client.SetStatus(Messenger.Word(value), "");
+            }
+        }
     }
 
     public class ContactList
@@ -74,52 +88,250 @@ namespace MSNLibrary
         /// <summary>The contact with that address, or null.</summary>
         public Contact this[string mail]
         {
-            get { Contact c; return contacts.TryGetValue(mail, out c) ? c : null; }
+            get { lock (contacts) { Contact c; return contacts.TryGetValue(mail, out c) ? c : null; } }
         }
         public IEnumerable<Contact> Forward { get { return OnList(MSNLists.ForwardList); } }
         public IEnumerable<Contact> Reverse { get { return OnList(MSNLists.ReverseList); } }
 
+        /// <summary>The contact with that address, added (on no list, offline) when unknown.</summary>
+        internal Contact Get(string mail)
+        {
+            lock (contacts)
+            {
+                Contact c;
+                if (!contacts.TryGetValue(mail, out c))
+                    contacts[mail] = c = new Contact { Mail = mail, Name = mail };
+                return c;
+            }
+        }
+
         IEnumerable<Contact> OnList(MSNLists list)
         {
-            foreach (Contact c in new List<Contact>(contacts.Values))
+            List<Contact> all;
+            lock (contacts)
+                all = new List<Contact>(contacts.Values);
+            foreach (Contact c in all)
                 if ((c.Lists & list) != 0) yield return c;
         }
     }
 
+    /// <summary>
+    /// One MSN session on the stand-in server's line protocol (network "msn"). Connect signs in on a worker thread;
+    /// the server's lines are turned into the events below on the reading thread (never the UI thread): SignedIn once
+    /// the contact list is loaded, then SynchronizationCompleted, then ContactStatusChanged for each contact online.
+    /// </summary>
     public class Messenger
     {
+        /// <summary>The status words of the line protocol, by PresenceStatus value.</summary>
+        static readonly string[] Words = { "offline", "online", "busy", "brb", "away", "inacall", "lunch", "idle", "invisible" };
+
         public readonly Credentials Credentials = new Credentials();
         public readonly ConnectivitySettings ConnectivitySettings = new ConnectivitySettings();
         public readonly SocketMessageProcessor NameserverProcessor = new SocketMessageProcessor();
-        public readonly Nameserver Nameserver = new Nameserver();
+        public readonly Nameserver Nameserver;
         public readonly Owner Owner = new Owner();
         public readonly ContactList ContactList = new ContactList();
         public event ConversationCreatedEventHandler ConversationCreated;
 
+        internal StandIn.LineClient Client;
+        readonly List<Conversation> conversations = new List<Conversation>();
+        volatile bool listLoaded, signingOff;
+
+        public Messenger()
+        {
+            Owner.Messenger = this;
+            Nameserver = new Nameserver(this);
+        }
+
         public bool Connected { get { return NameserverProcessor.Connected; } }
 
-        /// <summary>Signs in at ConnectivitySettings.Host:Port with Credentials (server work comes later).</summary>
-        public void Connect() { }
+        internal string Word(PresenceStatus status) { return Words[(int)status]; }
 
-        public void Disconnect() { NameserverProcessor.Disconnect(); }
+        /// <summary>Signs in at ConnectivitySettings.Host:Port with Credentials; the events tell how it went.</summary>
+        public void Connect()
+        {
+            Owner.Mail = Credentials.Account;
+            listLoaded = signingOff = false;
+            new Thread(SignIn) { IsBackground = true }.Start();
+        }
+
+        void SignIn()
+        {
+            StandIn.LineClient client = new StandIn.LineClient();
+            client.Received += Received;
+            client.Closed += Closed;
+            try
+            {
+                client.Connect(ConnectivitySettings.Host, ConnectivitySettings.Port);
+            }
+            catch (Exception e)
+            {
+                NameserverProcessor.OnException(true, e);
+                return;
+            }
+            NameserverProcessor.Connected = true;
+            NameserverProcessor.OnConnectionEstablished();
+            Client = client;
+            if (client.SignIn("msn", Credentials.Account, Credentials.Password))
+                return;
+            Client = null;
+            signingOff = true;
+            client.Close();
+            NameserverProcessor.Connected = false;
+            if (client.RefusedReason == "no answer")
+                NameserverProcessor.OnException(false, new IOException("no answer from the server"));
+            else
+                Nameserver.OnAuthenticationError(new UnauthorizedException());
+        }
+
+        /// <summary>Signs out; no event follows.</summary>
+        public void Disconnect()
+        {
+            signingOff = true;
+            if (Client != null)
+                Client.SignOut();
+            Client = null;
+            Closed();
+        }
+
+        void Closed()
+        {
+            NameserverProcessor.Connected = false;
+            lock (conversations)
+                foreach (Conversation c in conversations)
+                    c.SwitchboardProcessor.Connected = false;
+            if (!signingOff && listLoaded)
+                NameserverProcessor.OnException(false, new IOException("the server closed the connection"));
+        }
 
         /// <summary>A conversation started by this side; Initiator is this messenger.</summary>
         public Conversation CreateConversation()
         {
-            Conversation c = new Conversation(this);
+            Conversation c = Open(new Conversation(this));
             if (ConversationCreated != null) ConversationCreated(this, new ConversationCreatedEventArgs(c, this));
             return c;
+        }
+
+        Conversation Open(Conversation c)
+        {
+            c.SwitchboardProcessor.Connected = true;
+            lock (conversations)
+            {
+                conversations.RemoveAll(x => !x.SwitchboardProcessor.Connected);
+                conversations.Add(c);
+            }
+            return c;
+        }
+
+        /// <summary>The newest open conversation with that contact, or null.</summary>
+        Conversation With(string mail)
+        {
+            lock (conversations)
+                return conversations.FindLast(c => c.SwitchboardProcessor.Connected && c.Invited.Exists(m => string.Equals(m, mail, StringComparison.OrdinalIgnoreCase)));
         }
 
         public DataTransfer.MSNSLPHandler GetMSNSLPHandler(string mail)
         {
             return new DataTransfer.MSNSLPHandler();
         }
+
+        static PresenceStatus Parse(string word)
+        {
+            int i = Array.IndexOf(Words, word);
+            return i <= 0 || i == (int)PresenceStatus.Hidden ? PresenceStatus.Offline : (PresenceStatus)i;
+        }
+
+        void Received(string command, string[] f)
+        {
+            try
+            {
+                Handle(command, f);
+            }
+            catch (Exception)
+            {
+                // A fault in one event handler must not end the reading of the connection.
+            }
+        }
+
+        void Handle(string command, string[] f)
+        {
+            Contact c;
+            switch (command)
+            {
+                case "LOGIN":
+                    if (f[0] == "OK")
+                        Owner.Name = f[1];
+                    break;
+                case "CONTACT":     // id group nick status text blocked
+                    c = ContactList.Get(f[0]);
+                    c.Name = f[2];
+                    c.Lists |= MSNLists.ForwardList | (f[5] == "1" ? MSNLists.BlockedList : MSNLists.AllowedList);
+                    c.Status = Parse(f[3]);
+                    if (!listLoaded)
+                        break;
+                    // The answer to ADD: the new contact, then its presence (a new entry starts offline).
+                    Nameserver.OnContactAdded(c, MSNLists.ForwardList);
+                    if (c.Online)
+                        Nameserver.OnContactStatusChanged(c, PresenceStatus.Offline);
+                    break;
+                case "BLOCKED":
+                    c = ContactList.Get(f[0]);
+                    c.Lists = (c.Lists | MSNLists.BlockedList) & ~MSNLists.AllowedList;
+                    break;
+                case "LISTEND":
+                    listLoaded = true;
+                    Nameserver.OnSignedIn();
+                    Nameserver.OnSynchronizationCompleted();
+                    foreach (Contact contact in ContactList.Forward)
+                        if (contact.Online)
+                            Nameserver.OnContactStatusChanged(contact, PresenceStatus.Offline);
+                    break;
+                case "MAIL":
+                    Nameserver.OnMailboxStatus(int.Parse(f[0]));
+                    break;
+                case "PRESENCE":    // id status text nick
+                    c = ContactList[f[0]];
+                    if (c == null)
+                        break;
+                    PresenceStatus old = c.Status;
+                    c.Name = f[3];
+                    c.Status = Parse(f[1]);
+                    Nameserver.OnContactStatusChanged(c, old);
+                    break;
+                case "MSG":         // from text
+                    c = ContactList.Get(f[0]);
+                    Conversation conversation = With(c.Mail);
+                    if (conversation == null)
+                    {
+                        conversation = Open(new Conversation(this));
+                        conversation.Invite(c.Mail);
+                        if (ConversationCreated != null) ConversationCreated(this, new ConversationCreatedEventArgs(conversation, null));
+                    }
+                    conversation.Switchboard.OnTextMessage(c, new TextMessage(f[1]) { Color = Color.Black, Font = "" });
+                    break;
+                case "TYPING":      // from 1|0; only into an open conversation
+                    conversation = With(f[0]);
+                    if (conversation != null && f[1] == "1")
+                        conversation.Switchboard.OnUserTyping(ContactList.Get(f[0]));
+                    break;
+                case "ADDREQ":      // from message
+                    c = ContactList.Get(f[0]);
+                    c.Lists |= MSNLists.ReverseList;
+                    Nameserver.OnReverseAdded(c);
+                    break;
+                case "LOGOUT":
+                    signingOff = true;
+                    NameserverProcessor.Connected = false;
+                    Nameserver.OnSignedOff(SignedOffReason.OtherClient);
+                    break;
+            }
+        }
     }
 
     /// <summary>The notification server side of a session.</summary>
     public class Nameserver
     {
+        readonly Messenger messenger;
         public event EventHandler SignedIn, SynchronizationCompleted;
         public event SignedOffEventHandler SignedOff;
         public event ContactStatusChangedEventHandler ContactStatusChanged;
@@ -130,39 +342,129 @@ namespace MSNLibrary
         public event ListMutatedAddedEventHandler ContactAdded;
         public event ContactChangedEventHandler ReverseAdded;
 
-        // List changes are sent to the server, which answers with the events above (comes later).
-        public void AddNewContact(string mail) { }
-        public void AddContactToList(Contact contact, MSNLists list) { }
-        public void RemoveContactFromList(Contact contact, MSNLists list) { }
-        public void BlockContact(Contact contact) { }
-        public void UnBlockContact(Contact contact) { }
+        internal Nameserver(Messenger messenger) { this.messenger = messenger; }
+
+        /// <summary>Adds the address to the forward list; the server's answer raises ContactAdded.</summary>
+        public void AddNewContact(string mail)
+        {
+            if (messenger.Client != null) messenger.Client.Add(mail, "", "");
+        }
+
+        /// <summary>Forward list: added as by AddNewContact. Allowed list: an add request of the contact is accepted. Blocked list: blocked.</summary>
+        public void AddContactToList(Contact contact, MSNLists list)
+        {
+            if (list == MSNLists.BlockedList)
+                BlockContact(contact);
+            else if (list == MSNLists.ForwardList)
+                AddNewContact(contact.Mail);
+            else if (list == MSNLists.AllowedList && messenger.Client != null)
+            {
+                if ((contact.Lists & MSNLists.ReverseList) != 0)
+                    messenger.Client.Answer(contact.Mail, true, "");
+                if (!contact.OnBlockedList)
+                    contact.Lists |= MSNLists.AllowedList;
+            }
+        }
+
+        public void RemoveContactFromList(Contact contact, MSNLists list)
+        {
+            if (list == MSNLists.BlockedList)
+                UnBlockContact(contact);
+            else if (messenger.Client != null)
+            {
+                // The server keeps one list: a contact it no longer holds is not allowed either.
+                if (list == MSNLists.ForwardList)
+                {
+                    messenger.Client.Remove(contact.Mail);
+                    contact.Lists &= ~MSNLists.AllowedList;
+                }
+                contact.Lists &= ~list;
+            }
+        }
+
+        /// <summary>Blocks (or unblocks) the contact; ContactStatusChanged follows so that its look is redrawn.</summary>
+        public void BlockContact(Contact contact) { Block(contact, true); }
+        public void UnBlockContact(Contact contact) { Block(contact, false); }
+
+        void Block(Contact contact, bool block)
+        {
+            if (messenger.Client == null)
+                return;
+            messenger.Client.Block(contact.Mail, block);
+            contact.Lists = block ? (contact.Lists | MSNLists.BlockedList) & ~MSNLists.AllowedList
+                : (contact.Lists & ~MSNLists.BlockedList) | MSNLists.AllowedList;
+            if (contact.OnForwardList)
+                OnContactStatusChanged(contact, contact.Status);
+        }
+
+        internal void OnSignedIn() { if (SignedIn != null) SignedIn(messenger, EventArgs.Empty); }
+        internal void OnSynchronizationCompleted() { if (SynchronizationCompleted != null) SynchronizationCompleted(messenger, EventArgs.Empty); }
+        internal void OnSignedOff(SignedOffReason reason) { if (SignedOff != null) SignedOff(messenger, new SignedOffEventArgs(reason)); }
+        internal void OnAuthenticationError(Exception e) { if (AuthenticationError != null) AuthenticationError(messenger, new ExceptionEventArgs(e)); }
+        internal void OnMailboxStatus(int unread) { if (MailboxStatusReceived != null) MailboxStatusReceived(messenger, new MailboxStatusEventArgs(unread)); }
+        internal void OnContactAdded(Contact c, MSNLists list) { if (ContactAdded != null) ContactAdded(messenger, new ListMutateEventArgs(c, list)); }
+        internal void OnReverseAdded(Contact c) { if (ReverseAdded != null) ReverseAdded(messenger, new ContactEventArgs(c)); }
+        internal void OnContactStatusChanged(Contact c, PresenceStatus old)
+        {
+            if (ContactStatusChanged != null) ContactStatusChanged(messenger, new ContactStatusChangeEventArgs(c, old));
+        }
     }
 
     public class Conversation
     {
         public readonly Messenger Messenger;
-        public readonly Switchboard Switchboard = new Switchboard();
+        public readonly Switchboard Switchboard;
         public readonly SocketMessageProcessor SwitchboardProcessor = new SocketMessageProcessor();
         internal readonly List<string> Invited = new List<string>();
 
-        public Conversation(Messenger messenger) { Messenger = messenger; }
+        public Conversation(Messenger messenger)
+        {
+            Messenger = messenger;
+            Switchboard = new Switchboard(this);
+        }
 
-        public void Invite(string mail) { if (!Invited.Contains(mail)) Invited.Add(mail); }
+        public void Invite(string mail) { lock (Invited) if (!Invited.Contains(mail)) Invited.Add(mail); }
     }
 
-    /// <summary>The chat server side of a conversation.</summary>
+    /// <summary>The chat server side of a conversation: messages and typing notices go to each invited contact.</summary>
     public class Switchboard
     {
+        readonly Conversation conversation;
         public event TextMessageReceivedEventHandler TextMessageReceived;
         public event ContactChangedEventHandler ContactLeft, ContactJoined;
         public event UserTypingEventHandler UserTyping;
         public event HandlerExceptionEventHandler ExceptionOccurred;
         public event ErrorReceivedEventHandler ServerErrorReceived;
 
-        // Sent through the switchboard connection (comes later).
-        public void SendTextMessage(TextMessage message) { }
-        public void SendTypingMessage() { }
-        public void Close() { }
+        internal Switchboard(Conversation conversation) { this.conversation = conversation; }
+
+        public void SendTextMessage(TextMessage message)
+        {
+            StandIn.LineClient client = conversation.Messenger.Client;
+            if (client != null)
+                foreach (string mail in conversation.Invited.ToArray())
+                    client.Message(mail, message.Text);
+        }
+
+        public void SendTypingMessage()
+        {
+            StandIn.LineClient client = conversation.Messenger.Client;
+            if (client != null)
+                foreach (string mail in conversation.Invited.ToArray())
+                    client.Typing(mail, true);
+        }
+
+        public void Close() { conversation.SwitchboardProcessor.Disconnect(); }
+
+        internal void OnTextMessage(Contact sender, TextMessage message)
+        {
+            if (TextMessageReceived != null) TextMessageReceived(this, new TextMessageEventArgs(sender, message));
+        }
+
+        internal void OnUserTyping(Contact contact)
+        {
+            if (UserTyping != null) UserTyping(this, new ContactEventArgs(contact));
+        }
     }
 
     public class TextMessage
@@ -251,10 +553,20 @@ namespace MSNLibrary.Core
     /// <summary>One server connection (nameserver or switchboard).</summary>
     public class SocketMessageProcessor
     {
+        volatile bool connected;
         public event EventHandler ConnectionEstablished;
         public event ProcessorExceptionEventHandler ConnectionException, ConnectingException;
-        public bool Connected { get; internal set; }
+        public bool Connected { get { return connected; } internal set { connected = value; } }
         public void Disconnect() { Connected = false; }
+
+        internal void OnConnectionEstablished() { if (ConnectionEstablished != null) ConnectionEstablished(this, EventArgs.Empty); }
+
+        /// <summary>connecting: the connection could not be made; otherwise an open one failed.</summary>
+        internal void OnException(bool connecting, Exception e)
+        {
+            ProcessorExceptionEventHandler handler = connecting ? ConnectingException : ConnectionException;
+            if (handler != null) handler(this, new ExceptionEventArgs(e));
+        }
     }
 }
 

@@ -1,8 +1,11 @@
-// Stand-in for the OSCAR (ICQ) client library, namespaces optlynxntc.OscarLib.*: called members only, local state; the server work comes later.
+// Stand-in for the OSCAR (ICQ) client library, namespaces optlynxntc.OscarLib.*: called members only, working through the stand-in server (StandIn.LineClient).
 using System;
 using System.Collections.Generic;
 using System.IO;
+using System.Net.Sockets;
 using System.Text;
+using System.Threading;
+using StandIn;
 using optlynxntc.OscarLib.ChatHelper;
 using optlynxntc.OscarLib.Network.ProxySocket;
 
@@ -71,13 +74,14 @@ namespace optlynxntc.OscarLib
     public class SSIBuddy
     {
         public string Name, Email, DisplayName;
-        /// <summary>Group ID and item ID.</summary>
+        /// <summary>ID: the buddy's group; ItemID: the buddy's own item.</summary>
         public ushort ID, ItemID;
         public bool AwaitingAuthorization;
     }
 
     public class SSIGroup
     {
+        public string Name;
         public ushort ID;
         /// <summary>Item IDs of the buddies in the group.</summary>
         public ushort[] Children = new ushort[0];
@@ -91,11 +95,21 @@ namespace optlynxntc.OscarLib
 
         public List<SSIBuddy> Buddies { get { return session.buddies; } }
         public List<SSIGroup> Groups { get { return session.groups; } }
-        public SSIBuddy[] GetBuddies() { return session.buddies.ToArray(); }
+        public SSIBuddy[] GetBuddies() { lock (session.buddies) return session.buddies.ToArray(); }
 
-        // Edits go to the server, which answers with SSIEditComplete (comes later).
-        public void AddGroup(string name, int index) { }
-        public void ModifyBuddy(SSIBuddy buddy) { }
+        /// <summary>Adds an empty group on the server (ID: the next free one).</summary>
+        public void AddGroup(string name, int index)
+        {
+            session.Group(name);
+            session.client.Send("ADDGROUP", name);
+        }
+
+        /// <summary>Stores the buddy's DisplayName on the server.</summary>
+        public void ModifyBuddy(SSIBuddy buddy)
+        {
+            session.client.Rename(buddy.Name, buddy.DisplayName);
+            session.EditComplete();
+        }
     }
 
     public delegate void LoginCompletedHandler(Session sess);
@@ -131,12 +145,22 @@ namespace optlynxntc.OscarLib
     public delegate void AuthorizationRequestHandler(Session sess, string screenname, string reason);
     public delegate void ICQAccountInforHandler(Session sess, ICQInfo info);
 
-    /// <summary>One signed-in ICQ account.</summary>
+    /// <summary>One ICQ account, signed in through the stand-in server's line protocol (network "icq").</summary>
     public class Session
     {
+        /// <summary>The server's status words and the ICQ status each stands for.</summary>
+        static readonly string[] Words = { "online", "away", "dnd", "na", "occupied", "ffc", "invisible" };
+        static readonly ICQStatus[] Codes = { ICQStatus.Online, ICQStatus.Away, ICQStatus.DoNotDisturb, ICQStatus.NotAvailable, ICQStatus.Occupied, ICQStatus.FreeForChat, ICQStatus.Invisible };
+
         readonly string password;
+        internal readonly LineClient client = new LineClient();
         internal readonly List<SSIBuddy> buddies = new List<SSIBuddy>();
         internal readonly List<SSIGroup> groups = new List<SSIGroup>();
+        /// <summary>What the server last said of each contact: {status word, text}.</summary>
+        readonly Dictionary<string, string[]> presence = new Dictionary<string, string[]>();
+        readonly List<string> found = new List<string>();
+        ushort lastID;
+        bool listDone, activated, loggingOff;
         internal string Host, ProxyHost, ProxyUser, ProxyPass;
         internal int Port, ProxyPort;
         internal ProxySocket.ProxyTypes? ProxyType;
@@ -187,16 +211,19 @@ namespace optlynxntc.OscarLib
             ScreenName = screenname;
             this.password = password;
             SSI = new SSIManager(this);
+            client.Received += Received;
+            client.Closed += Closed;
         }
 
-        /// <summary>Signs in at the login server host:port (server work comes later).</summary>
+        /// <summary>Signs in at the server host:port; the answer comes as LoginCompleted (then the list) or LoginFailed.</summary>
         public void Logon(string host, int port)
         {
             Host = host;
             Port = port;
+            new Thread(Connect) { IsBackground = true }.Start();
         }
 
-        /// <summary>Signs in through a SOCKS proxy.</summary>
+        /// <summary>Signs in through a SOCKS proxy (the stand-in keeps its settings and connects straight to the server).</summary>
         public void Logon(string proxyHost, int proxyPort, string proxyUser, string proxyPass, string host, int port, ProxySocket.ProxyTypes proxyType)
         {
             ProxyHost = proxyHost;
@@ -207,32 +234,300 @@ namespace optlynxntc.OscarLib
             Logon(host, port);
         }
 
-        public void Logoff() { LoggedIn = false; }
+        void Connect()
+        {
+            try
+            {
+                client.Connect(Host, Port);
+            }
+            catch (SocketException)
+            {
+                LoginFailed?.Invoke(this, LoginErrorCode.CantReachAuthServer);
+                return;
+            }
+            if (client.SignIn("icq", ScreenName, password))
+                return;
+            client.Close();
+            LoginFailed?.Invoke(this, client.RefusedReason == "wrong password" ? LoginErrorCode.IncorrectPassword
+                : client.RefusedReason == "unknown user" ? LoginErrorCode.IncorrectScreennameOrPassword : LoginErrorCode.CantReachAuthServer);
+        }
 
-        public void SetExtendedICQStatus(ICQFlags flags, ICQStatus status) { Flags = flags; Status = status; }
-        public void SetAwayMessage(string message, Encoding encoding) { AwayMessage = message; }
-        public void DropAwayMessage() { AwayMessage = null; }
-        public void SetProfile(string profile, Encoding encoding) { Profile = profile; }
-        public void SetBuddyIcon(string fileName) { BuddyIconFile = fileName; }
+        public void Logoff()
+        {
+            loggingOff = true;
+            LoggedIn = false;
+            client.SignOut();
+        }
 
-        // Requests to the server; the answers come back as the events above (comes later).
+        public void SetExtendedICQStatus(ICQFlags flags, ICQStatus status)
+        {
+            Flags = flags;
+            Status = status;
+            SendStatus();
+        }
+
+        public void SetAwayMessage(string message, Encoding encoding)
+        {
+            AwayMessage = message;
+            SendStatus();
+        }
+
+        public void DropAwayMessage()
+        {
+            AwayMessage = null;
+            SendStatus();
+        }
+
+        void SendStatus() => client.SetStatus(Words[Math.Max(Array.IndexOf(Codes, Status), 0)], AwayMessage);
+
+        public void SetProfile(string profile, Encoding encoding)
+        {
+            Profile = profile;
+            client.SetProfile("Profile", profile);
+        }
+
+        public void SetBuddyIcon(string fileName)
+        {
+            BuddyIconFile = fileName;
+            client.SetAvatar(File.ReadAllBytes(fileName));
+            BuddyIconUploadCompleted?.Invoke(this);
+        }
+
+        /// <summary>The server hands on what waited for this account when it signs in; nothing is left to ask for.</summary>
         public void RequestOfflineMessages() { }
-        public void GetAliasICQ(string screenname) { }
-        public void RequestUserInfo(string screenname, UserInfoRequest type) { }
-        public void GetBuddyIcon(string screenname, IconInfo icon) { }
-        public void ActivateBuddyList() { }
-        public void AddBuddy(string screenname, ushort groupID, int index, string alias, string email, string comment, string sms, string soundFile, bool authorizationRequired) { }
-        public void RemoveBuddy(ushort itemID) { }
-        public void SendAuthorizationRequest(string screenname) { }
-        public void SendAcceptOrDenieAuthorRequest(string screenname, Authorization answer, string reason) { }
-        public void SearchUsersByEmail(string email) { }
-        public void SendMessage(string screenname, string message, Encoding encoding, MessageFlags flags) { }
-        public void SendTypingNotification(string screenname, TypingNotification tn) { }
+
+        /// <summary>Asks for the user's nickname: ICQAccountInfo.</summary>
+        public void GetAliasICQ(string screenname) { client.RequestProfile(screenname); }
+
+        /// <summary>Answers (UserInfoReceived) with the status and away text the server last gave for the contact.</summary>
+        public void RequestUserInfo(string screenname, UserInfoRequest type)
+        {
+            string[] p;
+            lock (presence)
+                if (!presence.TryGetValue(screenname, out p))
+                    p = new[] { "offline", "" };
+            UserInfoReceived?.Invoke(this, new UserInfoResponse { Info = Info(screenname, p[0]), AwayMessage = p[1] });
+        }
+
+        public void GetBuddyIcon(string screenname, IconInfo icon) { client.RequestAvatar(screenname); }
+
+        /// <summary>From now on the contacts' presence is reported; the ones online are reported at once (from another thread).</summary>
+        public void ActivateBuddyList()
+        {
+            activated = true;
+            List<string> online = new List<string>();
+            lock (presence)
+                foreach (KeyValuePair<string, string[]> p in presence)
+                    if (p.Value[0] != "offline")
+                        online.Add(p.Key);
+            ThreadPool.QueueUserWorkItem(delegate
+            {
+                foreach (string id in online)
+                    Presence(id);
+            });
+        }
+
+        /// <summary>Adds the buddy to the group on the server, which asks the buddy for authorization; the server's answer adds it here (BuddyItemReceived, SSIEditComplete).</summary>
+        public void AddBuddy(string screenname, ushort groupID, int index, string alias, string email, string comment, string sms, string soundFile, bool authorizationRequired)
+        {
+            SSIGroup g = groups.Find(x => x.ID == groupID);
+            client.Add(screenname, g == null ? "Others" : g.Name, comment);
+        }
+
+        public void RemoveBuddy(ushort itemID)
+        {
+            SSIBuddy b;
+            lock (buddies)
+            {
+                b = buddies.Find(x => x.ItemID == itemID);
+                if (b == null)
+                    return;
+                buddies.Remove(b);
+                SSIGroup g = groups.Find(x => x.ID == b.ID);
+                if (g != null)
+                    g.Children = Array.FindAll(g.Children, x => x != itemID);
+            }
+            lock (presence)
+                presence.Remove(b.Name);
+            client.Remove(b.Name);
+            EditComplete();
+        }
+
+        /// <summary>Asks the buddy again to authorize this account.</summary>
+        public void SendAuthorizationRequest(string screenname)
+        {
+            SSIBuddy b = Buddy(screenname);
+            SSIGroup g = b == null ? null : groups.Find(x => x.ID == b.ID);
+            client.Add(screenname, g == null ? "Others" : g.Name, "");
+        }
+
+        public void SendAcceptOrDenieAuthorRequest(string screenname, Authorization answer, string reason)
+        {
+            if (!LoggedIn)
+                throw new NotLoggedInException();
+            client.Answer(screenname, answer == Authorization.Granted, answer == Authorization.Granted ? null : reason);
+        }
+
+        /// <summary>Searches the users (number, nickname or profile): SearchByEmailResults.</summary>
+        public void SearchUsersByEmail(string email) { client.Search(email); }
+
+        public void SendMessage(string screenname, string message, Encoding encoding, MessageFlags flags) { client.Message(screenname, message); }
+
+        public void SendTypingNotification(string screenname, TypingNotification tn) { client.Typing(screenname, tn == OscarLib.TypingNotification.Started); }
+
+        // The stand-in server keeps no ICQ chat rooms.
         public void CreateChatRoom(string roomName, ushort exchange, string language, string charset) { }
         public void InviteToChatRoom(ChatRoomInfo room, string screenname, string message) { }
         public void LeaveChatRoom(ChatRoomInfo room) { }
         public void SendMessageToChatroom(ChatRoomInfo room, string message, Encoding encoding, string language) { }
         public void SendChatInvitation(string screenname, string message, ChatRoomInfo room) { }
+
+        /// <summary>The group of that name; a new one is added to the list and reported (GroupItemReceived).</summary>
+        internal SSIGroup Group(string name)
+        {
+            SSIGroup g = groups.Find(x => x.Name == name);
+            if (g != null)
+                return g;
+            groups.Add(g = new SSIGroup { Name = name, ID = (ushort)(groups.Count + 1) });
+            GroupItemReceived?.Invoke(this, g);
+            return g;
+        }
+
+        SSIBuddy Buddy(string name)
+        {
+            lock (buddies)
+                return buddies.Find(x => x.Name == name);
+        }
+
+        /// <summary>The server has taken the list edit (it sends no answer of its own).</summary>
+        internal void EditComplete() => ThreadPool.QueueUserWorkItem(delegate { SSIEditComplete?.Invoke(this); });
+
+        static UserInfo Info(string id, string word)
+        {
+            int i = Array.IndexOf(Words, word);
+            return new UserInfo { ScreenName = id, Icon = new IconInfo(), ICQUserStatus = word == "offline" ? (ushort)0xFFFF : (ushort)(i < 0 ? ICQStatus.Online : Codes[i]) };
+        }
+
+        void Presence(string id)
+        {
+            string[] p;
+            lock (presence)
+                p = presence[id];
+            if (p[0] == "offline")
+                UserOffline?.Invoke(this, Info(id, p[0]));
+            else
+                UserStatusReceived?.Invoke(this, Info(id, p[0]));
+        }
+
+        void Received(string cmd, string[] f)
+        {
+            try
+            {
+                Line(cmd, f);
+            }
+            catch (Exception e)
+            {
+                Console.Error.WriteLine("OscarLib: " + cmd + ": " + e);
+            }
+        }
+
+        /// <summary>One line from the server (on the reader thread).</summary>
+        void Line(string cmd, string[] f)
+        {
+            string id = f.Length > 0 ? f[0] : "", text = f.Length > 1 ? f[1] : "";
+            switch (cmd)
+            {
+                case "LOGIN":
+                    if (id != "OK")
+                        return;
+                    LoggedIn = true;
+                    LoginCompleted?.Invoke(this);
+                    break;
+                case "GROUP":
+                    Group(id);
+                    break;
+                case "CONTACT":
+                    SSIBuddy b = Buddy(id);
+                    bool added = b == null;
+                    if (added)
+                    {
+                        SSIGroup g = Group(text);
+                        b = new SSIBuddy { Name = id, ID = g.ID, ItemID = ++lastID, AwaitingAuthorization = listDone };
+                        lock (buddies)
+                            buddies.Add(b);
+                        Array.Resize(ref g.Children, g.Children.Length + 1);
+                        g.Children[g.Children.Length - 1] = b.ItemID;
+                    }
+                    b.DisplayName = f[2];
+                    lock (presence)
+                        presence[id] = new[] { f[3], f[4] };
+                    if (added)
+                        BuddyItemReceived?.Invoke(this, b);
+                    if (added && listDone)
+                        SSIEditComplete?.Invoke(this);
+                    if (activated && f[3] != "offline")
+                        Presence(id);
+                    break;
+                case "LISTEND":
+                    listDone = true;
+                    ContactListFinished?.Invoke(this);
+                    break;
+                case "PRESENCE":
+                    lock (presence)
+                        presence[id] = new[] { text, f[2] };
+                    if (activated && Buddy(id) != null)
+                        Presence(id);
+                    break;
+                case "MSG":
+                    MessageReceived?.Invoke(this, new IM { ScreenName = id, Message = text });
+                    break;
+                case "TYPING":
+                    TypingNotification?.Invoke(this, id, text == "1" ? OscarLib.TypingNotification.Started : OscarLib.TypingNotification.Finished);
+                    break;
+                case "ADDREQ":
+                    AuthorizationRequest?.Invoke(this, id, text);
+                    break;
+                case "ACCEPTED":
+                case "DENIED":
+                    SSIBuddy asked = Buddy(id);
+                    if (asked != null && cmd == "ACCEPTED")
+                        asked.AwaitingAuthorization = false;
+                    AuthorizationRequestRespone?.Invoke(this, cmd == "ACCEPTED" ? Authorization.Granted : Authorization.Denied, id);
+                    break;
+                case "PROFILE":
+                    if (id == ScreenName)
+                        ICQAccountInfo?.Invoke(this, new ICQInfo { Nickname = text });
+                    break;
+                case "AVATAR":
+                    BuddyIconDownloadCompleted?.Invoke(this, id, new MemoryStream(Convert.FromBase64String(text)));
+                    break;
+                case "FOUND":
+                    found.Add(id);
+                    break;
+                case "SEARCHEND":
+                    SearchByEmailResults?.Invoke(this, id, found.ToArray());
+                    found.Clear();
+                    break;
+                case "ERR":
+                    if (id == "ADD")
+                        WarningMessage?.Invoke(this, ServerErrorCode.regIssueNotExistThisContact);
+                    else if (id == "AVATAR")
+                        BuddyIconDownloadFailed?.Invoke(this, text, f.Length > 2 ? f[2] : "");
+                    break;
+                case "LOGOUT":
+                    LoggedIn = false;
+                    ErrorMessage?.Invoke(this, ServerErrorCode.YouWereSignedOff);
+                    break;
+            }
+        }
+
+        void Closed()
+        {
+            if (!LoggedIn || loggingOff)
+                return;
+            LoggedIn = false;
+            ErrorMessage?.Invoke(this, ServerErrorCode.NetworkFailure);
+        }
     }
 }
 

@@ -1,11 +1,14 @@
-// Stand-in for the XMPP (Google Talk) client library, namespaces XMPP.*: called members only, local state; the server work comes later.
+// Stand-in for the XMPP (Google Talk) client library, namespaces XMPP.*: called members only, working through the stand-in server's line protocol (StandIn.LineClient, network "gtalk").
 using System;
 using System.Collections;
 using System.Collections.Generic;
 using System.Drawing;
 using System.Drawing.Imaging;
+using System.IO;
+using System.Threading;
 using XMPP.net;
 using XMPP.protocol.client;
+using XMPP.protocol.extensions.chatstates;
 using XMPP.protocol.iq.roster;
 using XMPP.protocol.iq.vcard;
 using XMPP.Xml.Dom;
@@ -62,7 +65,7 @@ namespace XMPP
 
         /// <summary>XMPP domain of the account, and the host actually dialled.</summary>
         public string Server, ConnectServer;
-        internal int Port = 5222;
+        public int Port = 5222;
         internal string Resource = "GARVAVIK";
         public bool UseStartTLS;
         public readonly ClientSocket ClientSocket = new ClientSocket();
@@ -83,6 +86,13 @@ namespace XMPP
         public event PresenceHandler OnPresence;
         public event RosterHandler OnRosterItem;
 
+        StandIn.LineClient client;
+        bool listEnded, presenceSent;
+        /// <summary>The contacts with a two-way subscription: bare JID -> nick.</summary>
+        readonly Dictionary<string, string> roster = new Dictionary<string, string>();
+        /// <summary>The last status word and text the server gave for each contact.</summary>
+        readonly Dictionary<string, string[]> seen = new Dictionary<string, string[]>();
+
         public XmppClientConnection()
         {
             IqGrabber = new IqGrabber(this);
@@ -90,34 +100,244 @@ namespace XMPP
             PresenceManager = new PresenceManager(this);
         }
 
-        /// <summary>Signs in as username@Server at ConnectServer:Port (server work comes later).</summary>
+        /// <summary>Signs in as username@Server at ConnectServer:Port on a thread of its own; the events tell how it went.</summary>
         public void Open(string username, string password)
         {
             Username = username;
             Password = password;
             MyJID = new Jid(username + "@" + Server + "/" + Resource);
+            client = new StandIn.LineClient();
+            client.Received += Received;
+            client.Closed += delegate
+            {
+                Authenticated = false;
+                OnClose?.Invoke(this);
+            };
+            new Thread(delegate ()
+            {
+                try { client.Connect(ConnectServer, Port); }
+                catch (Exception ex)
+                {
+                    OnError?.Invoke(this, ex);
+                    return;
+                }
+                client.Send("LOGIN", "gtalk", MyJID.Bare, password);
+            }) { IsBackground = true }.Start();
         }
 
-        public void Close() { Authenticated = false; }
+        public void Close()
+        {
+            if (client != null) client.SignOut();
+        }
 
-        /// <summary>Sends Show and Status.</summary>
-        public void SendMyPresence() { }
+        /// <summary>Sends Show and Status; the first time also hands on the presences of the contacts already online.</summary>
+        public void SendMyPresence()
+        {
+            if (client == null) return;
+            client.SetStatus(Show == ShowType.dnd ? "busy" : "online", Status);
+            if (presenceSent) return;
+            presenceSent = true;
+            foreach (string id in new List<string>(roster.Keys))
+                if (seen.ContainsKey(id) && seen[id][0] != "offline")
+                    RaisePresence(id);
+        }
 
-        /// <summary>Writes the element to the stream (comes later).</summary>
-        public void Send(Element e) { }
+        /// <summary>Writes the element to the server as the line protocol's command.</summary>
+        public void Send(Element e)
+        {
+            if (client == null) return;
+            if (e is XMPP.protocol.client.Message m)
+            {
+                if (m.Body != null)
+                    client.Message(m.To.Bare, m.Body);
+                else
+                    client.Typing(m.To.Bare, m.Chatstate == Chatstate.composing);
+            }
+            else if (e is Presence p)
+            {
+                if (p.Type == PresenceType.subscribe)
+                    client.Add(p.To.Bare, "Others", "");
+                else if (p.Type == PresenceType.subscribed)
+                {
+                    client.Answer(p.To.Bare, true, "Others");
+                    AddToRoster(p.To.Bare, null);
+                }
+                else if (p.Type == PresenceType.unsubscribed)
+                    client.Answer(p.To.Bare, false, "");
+            }
+            else if (e is RosterIq r)
+            {
+                foreach (RosterItem item in r.Query.Items)
+                    if (item.Subscription == SubscriptionType.remove)
+                    {
+                        client.Remove(item.Jid.Bare);
+                        roster.Remove(item.Jid.Bare);
+                    }
+            }
+            else if (e is VcardIq v)
+            {
+                if (v.Type == IqType.get)
+                    client.RequestAvatar(v.To.Bare);
+                else if (v.Vcard != null && v.Vcard.Photo != null && v.Vcard.Photo.Image != null)
+                    using (MemoryStream png = new MemoryStream())
+                    {
+                        v.Vcard.Photo.Image.Save(png, ImageFormat.Png);
+                        client.SetAvatar(png.ToArray());
+                    }
+            }
+        }
+
+        void AddToRoster(string id, string nick)
+        {
+            roster[id] = nick;
+            RosterItem item = new RosterItem();
+            item.Jid = new Jid(id);
+            item.Name = nick;
+            item.Subscription = SubscriptionType.both;
+            OnRosterItem?.Invoke(this, item);
+        }
+
+        void RaisePresence(string id)
+        {
+            Presence p = new Presence();
+            p.From = new Jid(id);
+            string[] s = seen.ContainsKey(id) ? seen[id] : new[] { "offline", "" };
+            p.Type = s[0] == "offline" ? PresenceType.unavailable : PresenceType.available;
+            p.Show = s[0] == "busy" ? ShowType.dnd : ShowType.NONE;
+            p.Status = s[1];
+            OnPresence?.Invoke(this, p);
+        }
+
+        void RaiseMessage(XMPP.protocol.client.Message m)
+        {
+            m.Type = MessageType.chat;
+            m.To = MyJID;
+            foreach (MessageGrabber.Entry g in MesagageGrabber.Matching(m.From))
+                g.Callback(this, m, g.Data);
+            OnMessage?.Invoke(this, m);
+        }
+
+        /// <summary>A line from the server, on the reader thread.</summary>
+        void Received(string cmd, string[] f)
+        {
+            string id = f.Length > 0 ? f[0] : "";
+            switch (cmd)
+            {
+                case "LOGIN":
+                    if (id == "OK")
+                    {
+                        Authenticated = true;
+                        OnLogin?.Invoke(this);
+                    }
+                    else
+                    {
+                        OnAuthError?.Invoke(this, new Element());
+                        client.Close();
+                    }
+                    break;
+                case "CONTACT":     // id group nick status text blocked
+                    seen[id] = new[] { f[3], f[4] };
+                    if (!listEnded)
+                        AddToRoster(id, f[2]);
+                    else if (presenceSent && roster.ContainsKey(id))
+                        RaisePresence(id);
+                    break;
+                case "LISTEND":
+                    listEnded = true;
+                    OnRosterEnd?.Invoke(this);
+                    break;
+                case "PRESENCE":    // id status text nick
+                    seen[id] = new[] { f[1], f[2] };
+                    if (presenceSent && roster.ContainsKey(id))
+                        RaisePresence(id);
+                    break;
+                case "MSG":
+                case "TYPING":
+                    XMPP.protocol.client.Message m = new XMPP.protocol.client.Message();
+                    m.From = new Jid(id);
+                    if (cmd == "MSG")
+                    {
+                        m.Body = f[1];
+                        m.Chatstate = Chatstate.active;
+                    }
+                    else
+                        m.Chatstate = f[1] == "1" ? Chatstate.composing : Chatstate.paused;
+                    RaiseMessage(m);
+                    break;
+                case "ADDREQ":
+                    // Someone already in the list asks back (he accepted this user's request): granted at once.
+                    if (roster.ContainsKey(id))
+                        client.Answer(id, true, "");
+                    else
+                    {
+                        Presence p = new Presence();
+                        p.Type = PresenceType.subscribe;
+                        p.From = new Jid(id);
+                        OnPresence?.Invoke(this, p);
+                    }
+                    break;
+                case "ACCEPTED":
+                    if (!roster.ContainsKey(id))
+                        AddToRoster(id, null);
+                    break;
+                case "DENIED":
+                    Presence d = new Presence();
+                    d.Type = PresenceType.unsubscribed;
+                    d.From = new Jid(id);
+                    OnPresence?.Invoke(this, d);
+                    break;
+                case "AVATAR":      // id base64-png: the answer to a vCard get, or a contact's new picture
+                    if (!IqGrabber.Answer(id, Convert.FromBase64String(f[1])) && presenceSent && roster.ContainsKey(id))
+                        RaisePresence(id);
+                    break;
+                case "ERR":         // command [id] reason
+                    if (id == "AVATAR" && f.Length > 2)
+                        IqGrabber.Answer(f[1], null);
+                    break;
+            }
+        }
     }
 
     /// <summary>Sends IQs and hands each answer to its callback.</summary>
     public class IqGrabber
     {
         readonly XmppClientConnection conn;
-        internal readonly Dictionary<IQ, KeyValuePair<IqCB, object>> Pending = new Dictionary<IQ, KeyValuePair<IqCB, object>>();
+        /// <summary>The callbacks of the vCard gets waiting for their answer, by bare JID, oldest first.</summary>
+        readonly Dictionary<string, Queue<KeyValuePair<IqCB, object>>> pending = new Dictionary<string, Queue<KeyValuePair<IqCB, object>>>();
         internal IqGrabber(XmppClientConnection conn) { this.conn = conn; }
 
         public void SendIq(IQ iq, IqCB cb, object cbArg)
         {
-            Pending[iq] = new KeyValuePair<IqCB, object>(cb, cbArg);
+            lock (pending)
+            {
+                string id = iq.To.Bare;
+                if (!pending.ContainsKey(id))
+                    pending[id] = new Queue<KeyValuePair<IqCB, object>>();
+                pending[id].Enqueue(new KeyValuePair<IqCB, object>(cb, cbArg));
+            }
             conn.Send(iq);
+        }
+
+        /// <summary>Hands a vCard answer (null: an error) to the oldest waiting callback for id; false when none waits.</summary>
+        internal bool Answer(string id, byte[] png)
+        {
+            KeyValuePair<IqCB, object> cb;
+            lock (pending)
+            {
+                if (!pending.ContainsKey(id) || pending[id].Count == 0)
+                    return false;
+                cb = pending[id].Dequeue();
+            }
+            IQ iq = new IQ();
+            iq.From = new Jid(id);
+            iq.Type = png == null ? IqType.error : IqType.result;
+            if (png != null)
+            {
+                iq.Vcard = new Vcard();
+                iq.Vcard.Photo = new Photo(Image.FromStream(new MemoryStream(png)), ImageFormat.Png);
+            }
+            cb.Key(conn, iq, cb.Value);
+            return true;
         }
     }
 
@@ -125,16 +345,24 @@ namespace XMPP
     public class MessageGrabber
     {
         internal class Entry { public Jid Jid; public IComparer Comparer; public MessageCB Callback; public object Data; }
-        internal readonly List<Entry> Entries = new List<Entry>();
+        readonly List<Entry> entries = new List<Entry>();
 
         public void Add(Jid jid, IComparer comparer, MessageCB cb, object cbArg)
         {
-            Entries.Add(new Entry { Jid = jid, Comparer = comparer, Callback = cb, Data = cbArg });
+            lock (entries)
+                entries.Add(new Entry { Jid = jid, Comparer = comparer, Callback = cb, Data = cbArg });
         }
 
         public void Remove(Jid jid)
         {
-            Entries.RemoveAll(e => e.Comparer.Compare(e.Jid, jid) == 0);
+            lock (entries)
+                entries.RemoveAll(e => e.Comparer.Compare(e.Jid, jid) == 0);
+        }
+
+        internal List<Entry> Matching(Jid from)
+        {
+            lock (entries)
+                return entries.FindAll(e => e.Comparer.Compare(e.Jid, from) == 0);
         }
     }
 
@@ -198,7 +426,7 @@ namespace XMPP.protocol.client
     public enum ShowType { NONE = -1, dnd = 3 }
     public enum PresenceType { available, subscribe, subscribed, unsubscribe, unsubscribed, error, unavailable }
     public enum MessageType { normal, chat, error }
-    public enum IqType { get, set, result }
+    public enum IqType { get, set, result, error }
 
     public class Presence : Element
     {
@@ -228,7 +456,7 @@ namespace XMPP.protocol.client
         public IqType Type;
         public Jid From;
         internal Jid To;
-        public Vcard Vcard { get; internal set; }
+        public Vcard Vcard;
     }
 }
 
@@ -284,5 +512,5 @@ namespace XMPP.protocol.x.data
 
 namespace XMPP.protocol.extensions.chatstates
 {
-    public enum Chatstate { None, active, gone }
+    public enum Chatstate { None, active, composing, paused, gone }
 }

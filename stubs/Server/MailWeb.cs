@@ -152,7 +152,7 @@ namespace StandIn
             catch (FormatException) { return null; }
             int colon = pair.IndexOf(':');
             string id = colon < 0 ? pair : pair.Substring(0, colon), password = colon < 0 ? "" : pair.Substring(colon + 1);
-            User u = srv.Find("gtalk", id) ?? (id.Contains("@") ? srv.Find("gtalk", id.Substring(0, id.IndexOf('@'))) : null);
+            User u = srv.Find("gtalk", id) ?? (id.Contains("@") ? srv.Find("gtalk", id.Substring(0, id.IndexOf('@'))) : srv.Find("gtalk", id + "@gmail.com"));
             return u != null && u.Password == password ? u : null;
         }
 

@@ -185,9 +185,8 @@ namespace GARVAVIK.BaseModule
                 fsDecrypted.Dispose();
                 fsread.Close();
                 fsread.Dispose();
-                cryptostreamDecr.Clear();
-                cryptostreamDecr.Close();
-                cryptostreamDecr.Dispose();
+                // The crypto stream is not closed here: closing it transforms the final block
+                // again and throws this same exception; its file is closed above.
 
                 if (File.Exists(Program.PathApp + "\\accountsConfig.xml"))
                     File.Delete(Program.PathApp + "\\accountsConfig.xml");

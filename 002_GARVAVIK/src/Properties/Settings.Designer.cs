@@ -88,5 +88,41 @@ namespace GARVAVIK.Properties {
                 this["GroupList"] = value;
             }
         }
+
+        [global::System.Configuration.UserScopedSettingAttribute()]
+        [global::System.Diagnostics.DebuggerNonUserCodeAttribute()]
+        [global::System.Configuration.DefaultSettingValueAttribute("talk.google.com")]
+        public string GTalkServer {
+            get {
+                return ((string)(this["GTalkServer"]));
+            }
+            set {
+                this["GTalkServer"] = value;
+            }
+        }
+
+        [global::System.Configuration.UserScopedSettingAttribute()]
+        [global::System.Diagnostics.DebuggerNonUserCodeAttribute()]
+        [global::System.Configuration.DefaultSettingValueAttribute("5222")]
+        public int GTalkPort {
+            get {
+                return ((int)(this["GTalkPort"]));
+            }
+            set {
+                this["GTalkPort"] = value;
+            }
+        }
+
+        [global::System.Configuration.UserScopedSettingAttribute()]
+        [global::System.Diagnostics.DebuggerNonUserCodeAttribute()]
+        [global::System.Configuration.DefaultSettingValueAttribute("https://mail.google.com/mail/feed/atom")]
+        public string GmailFeed {
+            get {
+                return ((string)(this["GmailFeed"]));
+            }
+            set {
+                this["GmailFeed"] = value;
+            }
+        }
     }
 }

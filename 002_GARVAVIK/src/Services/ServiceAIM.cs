@@ -55,30 +55,86 @@ namespace GARVAVIK.Services
         private AIMType _type;
 
         /// <summary>
-        /// Keeps the account and the main form, creates the session with its preference hook and
-        /// attaches the session event handlers below.
+        /// Keeps the account and the main form, creates the session with its preference hook
+        /// (which holds the server of the AIM settings page), attaches the session event handlers
+        /// below and starts signing on; s_OnStateChange gets the outcome. Errors are reported to
+        /// the user rather than thrown to the caller.
         /// </summary>
         public ServiceAIM(FrmMain _mainForm, string _accountAIM, string _passAIM)
         {
-            this.mainForm = _mainForm;
-            this.accountAIM = _accountAIM;
-            this.passAIM = _passAIM;
-            this.aSession = new AccSession();
-            this.aSession.PrefsHook = new PreHooks();
-            this.aSession.OnUserChange += s_OnUserChange;
-            this.aSession.OnSessionChange += aSession_OnSessionChange;
-            this.aSession.BeforeImSend += s_BeforeImSend;
-            this.aSession.BeforeImReceived += s_BeforeImReceived;
-            this.aSession.OnAlertReceived += s_OnAlertReceived;
-            this.aSession.OnBuddyListChange += s_OnBuddyListChange;
-            this.aSession.OnBuddyAdded += s_OnBuddyAdded;
-            this.aSession.OnBuddyRemoved += s_OnBuddyRemoved;
-            this.aSession.OnImSendResult += s_OnImSendResult;
-            this.aSession.OnUserRequestPropertyResult += s_OnUserRequestPropertyResult;
-            this.aSession.OnBartItemRequestPropertyResult += aSession_OnBartItemRequestPropertyResult;
-            this.aSession.OnNewSecondarySession += s_OnNewSecondarySession;
-            this.aSession.OnSecondarySessionChange += s_OnSecondarySessionChange;
-            this.aSession.OnSecondarySessionStateChange += s_OnSecondarySessionStateChange;
+            try
+            {
+                this.mainForm = _mainForm;
+                this.accountAIM = _accountAIM;
+                this.passAIM = _passAIM;
+                this.aSession = new AccSession();
+                this.aSession.PrefsHook = new PreHooks();
+                this.aSession.OnStateChange += s_OnStateChange;
+                this.aSession.OnUserChange += s_OnUserChange;
+                this.aSession.OnSessionChange += aSession_OnSessionChange;
+                this.aSession.BeforeImSend += s_BeforeImSend;
+                this.aSession.BeforeImReceived += s_BeforeImReceived;
+                this.aSession.OnInputStateChange += s_OnInputStateChange;
+                this.aSession.OnAlertReceived += s_OnAlertReceived;
+                this.aSession.OnBuddyListChange += s_OnBuddyListChange;
+                this.aSession.OnBuddyAdded += s_OnBuddyAdded;
+                this.aSession.OnBuddyRemoved += s_OnBuddyRemoved;
+                this.aSession.OnImSendResult += s_OnImSendResult;
+                this.aSession.OnUserRequestPropertyResult += s_OnUserRequestPropertyResult;
+                this.aSession.OnBartItemRequestPropertyResult += aSession_OnBartItemRequestPropertyResult;
+                this.aSession.OnNewSecondarySession += s_OnNewSecondarySession;
+                this.aSession.OnSecondarySessionChange += s_OnSecondarySessionChange;
+                this.aSession.OnSecondarySessionStateChange += s_OnSecondarySessionStateChange;
+
+                // Sign-on needs both the AIM host and port.
+                if (string.IsNullOrEmpty(Program.configInfo.PageAIM.AuHost) || string.IsNullOrEmpty(Program.configInfo.PageAIM.AuPort))
+                    throw new Exception(Program.Language["CantNotConnectToServerPlease"]);
+                IAccPreferencesHook prefs = this.aSession.PrefsHook;
+                prefs.SetValue("aimcc.connect.host.address", Program.configInfo.PageAIM.AuHost);
+                prefs.SetValue("aimcc.connect.host.port", int.Parse(Program.configInfo.PageAIM.AuPort));
+                this.aSession.Identity = accountAIM;
+                this.status = AIMAccountStatus.Connecting;
+                this.aSession.SignOn(passAIM);
+            }
+            catch (Exception ex)
+            {
+                OMMessageBox msgBox = new OMMessageBox();
+                msgBox.Show(mainForm, ex.Message, "AIM" + Program.Language["Service"]);
+                if (Program.account.Contains(Service.AIM, _accountAIM))
+                {
+                    Program.account[_accountAIM, Service.AIM].ConnectionState = ConnectionState.Disconnected;
+                    mainForm.ServiceOnClose(Service.AIM, _accountAIM);
+                }
+            }
+        }
+
+        /// <summary>
+        /// Online: the service joins chattingAIMAccount, the account is Connected and the buddy
+        /// list is shown; the contacts' states follow as user changes. Offline: the reason, if it
+        /// is an error, is shown and the service is closed.
+        /// </summary>
+        private void s_OnStateChange(AccSession session, AccSessionState state, AccResult hr)
+        {
+            if (state == AccSessionState.ACCSTATE_ONLINE)
+            {
+                if (!mainForm.chattingAIMAccount.ContainsKey(accountAIM))
+                    mainForm.chattingAIMAccount.Add(accountAIM, this);
+                Program.account[accountAIM, Service.AIM].ConnectionState = ConnectionState.Connected;
+                status = AIMAccountStatus.Available;
+                DisplayBuddyLocations(0);
+                SetBuddyIcon();
+            }
+            else if (state == AccSessionState.ACCSTATE_OFFLINE)
+            {
+                status = AIMAccountStatus.Offline;
+                mainForm.ServiceOnClose(Service.AIM, accountAIM);
+                string strMess = ErrorReturn(hr);
+                if (strMess != null)
+                {
+                    OMMessageBox msgBox = new OMMessageBox();
+                    msgBox.Show(mainForm, strMess, "AIM" + Program.Language["Service"]);
+                }
+            }
         }
         
         /// <summary>
@@ -243,12 +299,52 @@ namespace GARVAVIK.Services
         }
 
         /// <summary>
-        /// Same as for sending: a received IM also turns typing notices on.
+        /// Same as for sending: a received IM also turns typing notices on. The IM is shown in the
+        /// sender's tab, keyed account + sender as FrmMain.Chat keys it: an open tab, a tab kept in
+        /// tabItemCollection, or a new one; the conversation window is shown if it is hidden.
         /// </summary>
         private void s_BeforeImReceived(AccCoreLib.IAccSession session, AccCoreLib.IAccImSession imSession, AccCoreLib.IAccParticipant recipient, AccCoreLib.IAccIm im)
         {
             ims = imSession;
             intNumTyping = 1;
+            try
+            {
+                string key = accountAIM + recipient.Name;
+                string name = recipient.Name;
+                if (Program.contact.Contains(recipient.Name, Program.account[accountAIM, Service.AIM]) && !string.IsNullOrEmpty(Program.contact[recipient.Name, Program.account[accountAIM, Service.AIM]].ScreenName))
+                    name = Program.contact[recipient.Name, Program.account[accountAIM, Service.AIM]].ScreenName;
+                if (mainForm.formConversation.tabItemCollection.Items.ContainsKey(key) && !mainForm.formConversation.tabConversation.Items.ContainsKey(key))
+                {
+                    mainForm.formConversation.tabConversation.Items.Add(mainForm.formConversation.tabItemCollection.Items[key]);
+                    mainForm.formConversation.tabItemCollection.Items.RemoveByKey(key);
+                }
+                if (mainForm.formConversation.tabConversation.Items.ContainsKey(key))
+                    messageForm = (GARVAVIK.Controls.TabPageAIM)mainForm.formConversation.tabConversation.Items[key];
+                else
+                {
+                    messageForm = new GARVAVIK.Controls.TabPageAIM(this, mainForm, accountAIM, recipient.Name, name);
+                    messageForm.Title = name + " (AIM)";
+                    messageForm.Name = key;
+                    mainForm.formConversation.tabConversation.Items.Add(messageForm);
+                    mainForm.formConversation.tabConversation.SelectedItem = messageForm;
+                }
+                messageForm.AddMessage(name, im.Text);
+                if (!mainForm.formConversation.Visible)
+                    mainForm.formConversation.Show();
+            }
+            catch (Exception oExc)
+            {
+                Program.SaveExceptionError("s_BeforeImReceived", "Service AIM", oExc.ToString());
+            }
+        }
+
+        /// <summary>
+        /// The sender's tab, if open, shows that he is typing until his input is empty again.
+        /// </summary>
+        private void s_OnInputStateChange(AccSession session, IAccImSession imSession, string userName, AccImInputState state)
+        {
+            if (mainForm.formConversation.tabConversation.Items.ContainsKey(accountAIM + userName))
+                ((UsCtrTabpage)mainForm.formConversation.tabConversation.Items[accountAIM + userName].Controls[0]).SetStatusOnline(state != AccImInputState.ACCIMINPUTSTATE_EMPTY);
         }
 
         /// <summary>
@@ -587,8 +683,9 @@ namespace GARVAVIK.Services
 
         
         /// <summary>
-        /// Rebuilds the local contact set from the server buddy list. Every buddy starts Offline;
-        /// the state request lets later change events set the real state. Existing entries are
+        /// Rebuilds the local contact set from the server buddy list. At sign-on (index 0) every
+        /// buddy starts Offline; the change events that follow set the real state. After an add
+        /// (any other index) the buddies already known keep their state. Existing entries are
         /// updated in place, and the block marker is stored in NickName. New buddies go to "Others"
         /// with the marker as the fifth constructor argument. index 0 builds the tree with mode 0,
         /// any other value with mode 1. Like s_OnBuddyListChange, it leaves group at the last
@@ -610,7 +707,8 @@ namespace GARVAVIK.Services
                         if ((bool)buddys.get_Property(AccUserProp.ACCUSER_PROP_BLOCKED)) _Block = "Blocked"; else _Block = "UnBlock";
                         if (Program.contact.Contains(buddys.Name, Program.account[accountAIM, Service.AIM]))
                         {
-                            Program.contact[buddys.Name, Program.account[accountAIM, Service.AIM]].Status = ContactStatus.Offline;
+                            if (index == 0)
+                                Program.contact[buddys.Name, Program.account[accountAIM, Service.AIM]].Status = ContactStatus.Offline;
                             Program.contact[buddys.Name, Program.account[accountAIM, Service.AIM]].ScreenName = buddys.Name;
                             Program.contact[buddys.Name, Program.account[accountAIM, Service.AIM]].OnServer = true;
                             Program.contact[buddys.Name, Program.account[accountAIM, Service.AIM]].Tag = buddys;

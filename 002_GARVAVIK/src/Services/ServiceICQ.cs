@@ -80,7 +80,6 @@ namespace GARVAVIK.Services
 				this.sessICQ.MessageAccepted += new MessageAcceptedHandler(sessICQ_MessageAccepted);
 				this.sessICQ.SearchByEmailResults += new SearchByEmailResultsHandler(sessICQ_SearchByEmailResults);
 				this.sessICQ.UserOffline += new UserOfflineHandler(sessICQ_UserOffline);
-				this.sessICQ.SearchByEmailResults += new SearchByEmailResultsHandler(sessICQ_SearchByEmailResults);
 				this.sessICQ.TypingNotification += new TypingNotificationHandler(sessICQ_TypingNotification);
 				
 				this.sessICQ.MessageOfTheDayReceived += new MessageOfTheDayReceivedHandler(sessICQ_MessageOfTheDayReceived);
@@ -94,7 +93,6 @@ namespace GARVAVIK.Services
 				this.sessICQ.ChatRoomMessageReceived += new ChatRoomMessageReceivedHandler(sessICQ_ChatRoomMessageReceived);
 				this.sessICQ.ChatRoomUserJoined += new ChatRoomUserJoinedHandler(sessICQ_ChatRoomUserJoined);
 				this.sessICQ.ChatRoomUserLeft += new ChatRoomUserLeftHandler(sessICQ_ChatRoomUserLeft);
-				this.sessICQ.PopupMessage += new PopupMessageHandler(sessICQ_PopupMessage); 
 				this.sessICQ.BuddyIconUploadCompleted += new BuddyIconUploadCompletedHandler(sessICQ_BuddyIconUploadCompleted);
 				this.sessICQ.BuddyIconUploadFailed += new BuddyIconUploadFailedHandler(sessICQ_BuddyIconUploadFailed);
 				this.sessICQ.StatusUpdate += new InformationMessageHandler(sessICQ_StatusUpdate);
@@ -385,9 +383,8 @@ namespace GARVAVIK.Services
 			string errorStr = null;
 			switch (error)
 			{
-				// Both codes are combined into one case value, so this branch matches only that
-				// exact bitwise OR.
-				case (LoginErrorCode.IncorrectPassword | LoginErrorCode.IncorrectScreennameOrPassword):
+				case LoginErrorCode.IncorrectPassword:
+				case LoginErrorCode.IncorrectScreennameOrPassword:
 					errorStr = Program.Language["IncorrectScreennameOrPass"];
 					break;
 				case LoginErrorCode.ServiceTemporarilyUnavailable:
@@ -893,9 +890,7 @@ namespace GARVAVIK.Services
 					{
 						sessICQ_BuddyItemReceived(_sessICQ, ssiBuddy);
 					}
-					this.sessICQ.BuddyItemReceived += new BuddyItemReceivedHandler(sessICQ_BuddyItemReceived);
 					this.sessICQ.GroupItemReceived += new GroupItemReceivedHandler(sessICQ_GroupItemReceived);
-					this.sessICQ.SSIEditComplete += new SSIEditCompleteHandler(this.sessICQ_SSIEditComplete);
 					
 					// The buddy list is activated only after every stored buddy has been copied
 					// into Program.contact, so presence updates find their contacts.
@@ -998,11 +993,11 @@ namespace GARVAVIK.Services
 							default:
 								if (mainForm.tvContacts.Nodes.ContainsKey(screename + "@" + accountICQ + ".ICQ") == true)
 								{
-									mainForm.tvContacts.Nodes[screename].Remove();
+									mainForm.tvContacts.Nodes[screename + "@" + accountICQ + ".ICQ"].Remove();
 								}
 								break;
 						}
-						if (mainForm.tvContacts.Nodes[strGroup].Nodes.ContainsKey(screename + "@" + accountICQ + ".ICQ") == true)
+						if (mainForm.tvContacts.Nodes.ContainsKey(strGroup) && mainForm.tvContacts.Nodes[strGroup].Nodes.ContainsKey(screename + "@" + accountICQ + ".ICQ") == true)
 						{
 							mainForm.tvContacts.Nodes[strGroup].Nodes[screename + "@" + accountICQ + ".ICQ"].Remove();
 						}
