@@ -264,7 +264,7 @@ namespace GARVAVIK
                                 // Each search builds a fresh YahooProfile and subscribes its
                                 // handlers. The Completed handler then reads this.yProfile, so the
                                 // last search started is the one whose result gets shown.
-                                yProfile = new YahooProfile("profiles.yahoo.com", 80, "US");
+                                yProfile = new YahooProfile(Properties.Settings.Default.YahooProfileHost, Properties.Settings.Default.YahooProfilePort, "US");
                                 yProfile.OnError += new YahooProfile.OnErrorEventHandler(this.yProfile_OnError);
                                 yProfile.Completed += new YahooProfile.CompletedEventHandler(this.yProfile_Completed);
                                 yProfile.BuddyID = this.tbUserID.Text;
@@ -285,7 +285,7 @@ namespace GARVAVIK
                             {
                                 // Same flow as the Yahoo branch, but with the Japanese profile
                                 // host and region "JP".
-                                yProfile = new YahooProfile("profiles.yahoo.co.jp", 80, "JP");
+                                yProfile = new YahooProfile(Properties.Settings.Default.YahooJapanProfileHost, Properties.Settings.Default.YahooProfilePort, "JP");
                                 yProfile.OnError += new YahooProfile.OnErrorEventHandler(this.yProfile_OnError);
                                 yProfile.Completed += new YahooProfile.CompletedEventHandler(this.yProfile_Completed);
                                 yProfile.BuddyID = this.tbUserID.Text;

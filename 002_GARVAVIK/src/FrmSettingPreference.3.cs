@@ -432,12 +432,13 @@ namespace GARVAVIK
                     // begin with their own separator.
                     if (File.Exists(this.pathImageAvatar+"\\Avatar" + s))
                     {
-                        this.ilAccountIcon.Images.Add(Image.FromFile(this.pathImageAvatar + "\\Avatar" + s));
+                        // GDI+ opens the file itself, so the path is given with this system's separator.
+                        this.ilAccountIcon.Images.Add(Image.FromFile((this.pathImageAvatar + "\\Avatar" + s).Replace('\\', Path.DirectorySeparatorChar)));
                         ListViewItem item = new ListViewItem("");
                         item.Tag = this.ilAccountIcon.Images[this.ilAccountIcon.Images.Count - 1];
                         item.ImageIndex = this.ilAccountIcon.Images.Count - 1;
                         this.lvAccountIcon.Items.Add(item);
-                        this.pathImage.Add(this.pathImageAvatar+"\\Avatar" + s);
+                        this.pathImage.Add((this.pathImageAvatar+"\\Avatar" + s).Replace('\\', Path.DirectorySeparatorChar));
                     }
                 }
             }

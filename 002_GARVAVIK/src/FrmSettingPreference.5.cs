@@ -583,11 +583,11 @@ namespace GARVAVIK
 			{
 				try
 				{
-					// fileNameTemp keeps the leading backslash, e.g. "C:\Pics\me.png" gives
+					// fileNameTemp keeps the leading separator, e.g. "C:\Pics\me.png" gives
 					// "\me.png", so paths below are built as pathImageAvatar + "\\Avatar" +
 					// fileNameTemp with no separator of their own. The same string is what gets
 					// stored in ImageName.
-					string fileNameTemp = ofdSettingPreference.FileName.Substring(ofdSettingPreference.FileName.LastIndexOf("\\"));
+					string fileNameTemp = ofdSettingPreference.FileName.Substring(ofdSettingPreference.FileName.LastIndexOf(Path.DirectorySeparatorChar));
 					// Support for copy file to current folder
 					if(Program.configInfo.ImageName == null)
 					{
@@ -626,7 +626,8 @@ namespace GARVAVIK
 					Program.configInfo.ImageName.Add(fileNameTemp);
 					// Image.FromFile keeps the file open while the image is alive, so later
 					// attempts in this session to delete or overwrite that avatar file can fail.
-					ilAccountIcon.Images.Add(this.pathImageAvatar + "\\Avatar" + fileNameTemp, Image.FromFile(this.pathImageAvatar + "\\Avatar" + fileNameTemp));
+					// GDI+ opens the file itself, so it and pathImage get this system's separator.
+					ilAccountIcon.Images.Add(this.pathImageAvatar + "\\Avatar" + fileNameTemp, Image.FromFile((this.pathImageAvatar + "\\Avatar" + fileNameTemp).Replace('\\', Path.DirectorySeparatorChar)));
 					// The new picture becomes the current one. Its index is the last slot of the
 					// image list, and the same index is used for the list view item and pathImage.
 					currentImage = ilAccountIcon.Images.Count - 1;
@@ -638,7 +639,7 @@ namespace GARVAVIK
 					lvAccountIcon.Items.Add( lvIndex);
 
 					pbAccountIcon.Image = (System.Drawing.Image)(this.ilAccountIcon.Images[currentImage]);
-					this.pathImage.Add(this.pathImageAvatar + "\\Avatar" + fileNameTemp);
+					this.pathImage.Add((this.pathImageAvatar + "\\Avatar" + fileNameTemp).Replace('\\', Path.DirectorySeparatorChar));
 				}
 				catch(Exception err)
 				{

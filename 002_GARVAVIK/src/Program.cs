@@ -67,7 +67,10 @@ namespace GARVAVIK
             {
                 if (!File.Exists(file))
                     file = PathApp + "\\" + file;
-                new System.Media.SoundPlayer(file).Play();
+                System.Media.SoundPlayer player = new System.Media.SoundPlayer(file);
+                // Loaded here, so a bad file is caught below (Mono's Play loads on a pool thread).
+                player.Load();
+                player.Play();
             }
             catch (Exception ex)
             {

@@ -565,6 +565,8 @@ namespace GARVAVIK
 
                 Stream stream = request.GetResponse().GetResponseStream();
                 AtomFeed inbox = AtomFeed.Load(stream);
+                // Closed at once, so the early return below does not keep the connection.
+                stream.Close();
                 DateTime last = inbox.Modified.DateTime;
                 // The feed is parsed only when its modified time is later than the last one seen.
                 // The starting value is earlier than any real feed time, so the first check always
@@ -599,7 +601,6 @@ namespace GARVAVIK
                 if (!firstCheckMail && inbox.FullCount != newMail)
                     newMail = inbox.FullCount;
 
-                stream.Close();
                 // This format must round-trip through the DateTime.Parse above with the invariant
                 // culture. Changing one without the other breaks the early-return test or makes it
                 // throw, and the catch below swallows that throw on every tick.

@@ -215,7 +215,7 @@ namespace GARVAVIK
                 {
                     strUpdate = strUpdate.Remove(timeToStop);
                 }
-                if (splitString.Length >= 3)
+                if (splitString.Length > 3)
                 {
                     strUpdate = strUpdate + " - ( ";
                     for (int i = 3; i < splitString.Length; i++)
@@ -1028,6 +1028,14 @@ namespace GARVAVIK
         {
             User user = skype.GetUser(contactName);
             user.DisplayName = newName;
+            // The contact list redraws a contact from its ScreenName, so the contact takes the
+            // new name too.
+            ContactInfo contact = Program.contact[contactName, Program.account[skypeUsername, Service.Skype]];
+            if (contact != null)
+            {
+                contact.NickName = newName;
+                contact.ScreenName = user.MoodText != "" ? newName + " - ( " + user.MoodText + " )" : newName;
+            }
             if (user.MoodText != "")
             {
                 return newName + " - ( " + user.MoodText + " )";

@@ -79,6 +79,7 @@ namespace GARVAVIK
                 tabpageYahoo.btSend.Click += new EventHandler(btSend_Click);
                 tabpageYahoo.rtbInput.KeyDown += new KeyEventHandler(rtbInput_KeyDown);
                 tabpageYahoo.ImageSetMine(Program.imgCurrentAvatar);
+                tabpageYahoo.ImageSetFriend(ci.Avatar);
                 tabpageYahoo.btSend.Enabled = false;
 
                 SetupTimer();

@@ -6,7 +6,7 @@
  * Login: 0x4C -> 0x4C; 0x57 (1 = id) -> 0x57 (94 = seed, session bytes); 0x54 (6, 96 = Yahoo.Crypt answers) -> refused: 0x54;
  *        accepted: 0x55 list "Group:id,id\n", 0x01 online contacts, 0x12 list done, 0x0B mail count, then what waited (0x06, 0x0F).
  * Then: 0x06 message, 0x4B typing, 0xC6 status, 0xC5 invisible/visible, 0x83 add, 0x84 remove, 0x85 ignore, 0x43 accept,
- *        0x86 deny, 0xBE avatar link, 0x98 chat room join, 0x02 sign off.
+ *        0x86 deny, 0xBE avatar link, 0x98 chat room join, 0x02 sign off. Unblocking a contact sends his presence again.
  */
 using System;
 using System.Collections.Generic;
@@ -99,7 +99,13 @@ namespace StandIn
                     case 0xC5: Srv.SetStatus(Me, Me.Status, Me.Text, Me.Busy, V(f, "13") == "2"); break;
                     case 0x83: Srv.Add(Me, V(f, "7"), V(f, "65"), V(f, "14")); break;
                     case 0x84: Srv.Remove(Me, V(f, "7")); break;
-                    case 0x85: Srv.Block(Me, V(f, "7"), V(f, "13") == "1"); break;
+                    case 0x85:
+                        Srv.Block(Me, V(f, "7"), V(f, "13") == "1");
+                        // Unblocked: the contact's presence again, as the client shows him offline until told.
+                        User o = Srv.Find(net, V(f, "7"));
+                        if (V(f, "13") != "1" && o != null && Me.Find(o.Id) != null && Server.Sees(o, Me))
+                            Presence(o, true);
+                        break;
                     case 0x43: Srv.Answer(Me, V(f, "7"), true, V(f, "65")); break;
                     case 0x86: Srv.Answer(Me, V(f, "7"), false, V(f, "14")); break;
                     case 0x98: Me.Room = V(f, "104"); break;

@@ -142,8 +142,8 @@ namespace GARVAVIK.BaseModule
             {
                 case PopupState.Hidden:
                     SetHeight(1);
-                    base.Show();
                     state = PopupState.Appearing;
+                    base.Show();
                     timer.Interval = Step;
                     timer.Start();
                     break;
@@ -158,6 +158,12 @@ namespace GARVAVIK.BaseModule
                     timer.Interval = Step;
                     break;
             }
+        }
+
+        /// <summary>The callers set Visible while they fill it in: the pop-up only appears through Show.</summary>
+        protected override void SetVisibleCore(bool value)
+        {
+            base.SetVisibleCore(value && state != PopupState.Hidden);
         }
 
         /// <summary>Each pop-up is shown once: when it has gone it is closed (and disposed).</summary>

@@ -124,5 +124,65 @@ namespace GARVAVIK.Properties {
                 this["GmailFeed"] = value;
             }
         }
+
+        [global::System.Configuration.UserScopedSettingAttribute()]
+        [global::System.Diagnostics.DebuggerNonUserCodeAttribute()]
+        [global::System.Configuration.DefaultSettingValueAttribute("profiles.yahoo.com")]
+        public string YahooProfileHost {
+            get {
+                return ((string)(this["YahooProfileHost"]));
+            }
+            set {
+                this["YahooProfileHost"] = value;
+            }
+        }
+
+        [global::System.Configuration.UserScopedSettingAttribute()]
+        [global::System.Diagnostics.DebuggerNonUserCodeAttribute()]
+        [global::System.Configuration.DefaultSettingValueAttribute("profiles.yahoo.co.jp")]
+        public string YahooJapanProfileHost {
+            get {
+                return ((string)(this["YahooJapanProfileHost"]));
+            }
+            set {
+                this["YahooJapanProfileHost"] = value;
+            }
+        }
+
+        [global::System.Configuration.UserScopedSettingAttribute()]
+        [global::System.Diagnostics.DebuggerNonUserCodeAttribute()]
+        [global::System.Configuration.DefaultSettingValueAttribute("80")]
+        public int YahooProfilePort {
+            get {
+                return ((int)(this["YahooProfilePort"]));
+            }
+            set {
+                this["YahooProfilePort"] = value;
+            }
+        }
+
+        [global::System.Configuration.UserScopedSettingAttribute()]
+        [global::System.Diagnostics.DebuggerNonUserCodeAttribute()]
+        [global::System.Configuration.DefaultSettingValueAttribute("insider.msg.yahoo.com")]
+        public string YahooRoomListHost {
+            get {
+                return ((string)(this["YahooRoomListHost"]));
+            }
+            set {
+                this["YahooRoomListHost"] = value;
+            }
+        }
+
+        [global::System.Configuration.UserScopedSettingAttribute()]
+        [global::System.Diagnostics.DebuggerNonUserCodeAttribute()]
+        [global::System.Configuration.DefaultSettingValueAttribute("80")]
+        public int YahooRoomListPort {
+            get {
+                return ((int)(this["YahooRoomListPort"]));
+            }
+            set {
+                this["YahooRoomListPort"] = value;
+            }
+        }
     }
 }

@@ -383,8 +383,7 @@ namespace GARVAVIK.Services
 			string errorStr = null;
 			switch (error)
 			{
-				case LoginErrorCode.IncorrectPassword:
-				case LoginErrorCode.IncorrectScreennameOrPassword:
+				case (LoginErrorCode.IncorrectPassword | LoginErrorCode.IncorrectScreennameOrPassword):
 					errorStr = Program.Language["IncorrectScreennameOrPass"];
 					break;
 				case LoginErrorCode.ServiceTemporarilyUnavailable:
@@ -993,7 +992,7 @@ namespace GARVAVIK.Services
 							default:
 								if (mainForm.tvContacts.Nodes.ContainsKey(screename + "@" + accountICQ + ".ICQ") == true)
 								{
-									mainForm.tvContacts.Nodes[screename + "@" + accountICQ + ".ICQ"].Remove();
+									mainForm.tvContacts.Nodes[screename].Remove();
 								}
 								break;
 						}

@@ -279,6 +279,7 @@ namespace GARVAVIK.Services
                             // avatar only once it is known to be non-empty, so a broken transfer
                             // never replaces a good picture.
                             File.Copy(Program.PathApp + "\\Image\\YahooAvatar\\" + url[4] + "_Temp.png", Program.PathApp + "\\Image\\YahooAvatar\\" + url[4] + ".png", true);
+                            Program.contact[url[4], Program.account[yahooID, Service.Yahoo]].Avatar = Image.FromStream(new MemoryStream(File.ReadAllBytes(Program.PathApp + "\\Image\\YahooAvatar\\" + url[4] + ".png")));
 
                             // The avatar image's Tag carries the file path of the saved picture;
                             // elsewhere a Tag of "0" marks the default no-avatar image and null
@@ -410,7 +411,7 @@ namespace GARVAVIK.Services
 
         public void YahooConnection_InitRoomList()
         {
-            yaRoomList = new YRoomList("insider.msg.yahoo.com", 80);
+            yaRoomList = new YRoomList(Settings.Default.YahooRoomListHost, Settings.Default.YahooRoomListPort);
             yaRoomList.CatRoom = "1600004725";
             yaRoomList.OnError += new YRoomList.OnErrorEventHandler(yaRoomList_OnError);
             yaRoomList.Completed += new YRoomList.CompletedEventHandler(yaRoomList_Completed);

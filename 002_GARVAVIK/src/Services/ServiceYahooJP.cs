@@ -250,11 +250,11 @@ namespace GARVAVIK.Services
                 // the URL segment, not from the name that passed the check when the download
                 // started.
                 if (!string.IsNullOrEmpty(modifyUrl[4]) && IsInAvatarFolder(modifyUrl[4] + "JP.png") && IsInAvatarFolder(modifyUrl[4] + "JP_Temp.png"))
-                    if (File.Exists(Program.PathApp + @"\Image\YahooAvatar\" + modifyUrl[4] + "JP.png"))
+                    if (File.Exists(Program.PathApp + @"\Image\YahooAvatar\" + modifyUrl[4] + "JP_Temp.png"))
                     {
-                        FileInfo fileInfo = new FileInfo(Program.PathApp + @"\Image\YahooAvatar\" + modifyUrl[4] + "JP.png");
-                        // A zero-length JP.png is not overwritten. Instead the avatar is requested
-                        // again, and the new temp file is left in place for the next completion.
+                        FileInfo fileInfo = new FileInfo(Program.PathApp + @"\Image\YahooAvatar\" + modifyUrl[4] + "JP_Temp.png");
+                        // A zero-length temp file does not overwrite JP.png. Instead the avatar is
+                        // requested again, and the temp file is left in place for the next completion.
                         if (fileInfo.Length > 0)
                         {
                             // The temp file is copied over JP.png and then deleted. A failure
@@ -262,6 +262,7 @@ namespace GARVAVIK.Services
                             // download overwrites it.
                             File.Copy(Program.PathApp + @"\Image\YahooAvatar\" + modifyUrl[4] + "JP_Temp.png", Program.PathApp + @"\Image\YahooAvatar\" + modifyUrl[4] + "JP.png", true);
                             File.Delete(Program.PathApp + @"\Image\YahooAvatar\" + modifyUrl[4] + "JP_Temp.png");
+                            Program.contact[modifyUrl[4], Program.account[yahooID, Service.YahooJapan]].Avatar = Image.FromStream(new MemoryStream(File.ReadAllBytes(Program.PathApp + @"\Image\YahooAvatar\" + modifyUrl[4] + "JP.png")));
                             Program.contact[modifyUrl[4], Program.account[yahooID, Service.YahooJapan]].Avatar.Tag = Program.PathApp + @"\Image\YahooAvatar\" + modifyUrl[4] + "JP.png";
                             if (mainForm.formConversation.tabConversation.Items.ContainsKey(yahooID + modifyUrl[4]))
                             {
@@ -365,9 +366,9 @@ namespace GARVAVIK.Services
 
         public void YahooConnection_InitRoomList()
         {
-            // Room list fetch uses fixed host, port 80 and category id; errors are shown in a
+            // Room list fetch uses the host and port of the settings and a fixed category id; errors are shown in a
             // message box, and completion and disconnect are ignored.
-            yaRoomList = new YRoomList("insider.msg.Yahoo.com", 80);
+            yaRoomList = new YRoomList(Settings.Default.YahooRoomListHost, Settings.Default.YahooRoomListPort);
             yaRoomList.CatRoom = "1600004725";
             yaRoomList.OnError += new YRoomList.OnErrorEventHandler(yaRoomList_OnError);
             yaRoomList.Completed += new YRoomList.CompletedEventHandler(yaRoomList_Completed);

@@ -1,0 +1,373 @@
+using System;
+using System.Collections;
+using System.Collections.Generic;
+using System.Drawing;
+using System.Drawing.Imaging;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Threading;
+using System.Windows.Forms;
+using FarsiLibrary.Win;
+using GARVAVIK.BaseModule;
+using Microsoft.Win32;
+using StandIn;
+using Xunit;
+
+namespace GARVAVIK.Tests
+{
+    /// <summary>
+    /// FrmMain made as the program makes it (Skype installed: HKCU\Software\Skype\Phone\SkypePath
+    /// names the stand-in client's settings file), on its own UI thread, with the Skype account
+    /// alice.s; the stand-in server runs for the whole class.
+    /// </summary>
+    public class SkypeFixture : IDisposable
+    {
+        public const BindingFlags All = BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance | BindingFlags.Static;
+        public static readonly Type Program = typeof(FrmMain).Assembly.GetType("GARVAVIK.Program");
+        public readonly Server Server;
+        public readonly AccountInfo Alice = new AccountInfo(Service.Skype, "alice.s", "apple", true, false, false);
+        public FrmMain Main;
+        private readonly string dir = Path.Combine(Path.GetTempPath(), "SkypeTests" + Guid.NewGuid().ToString("N"));
+        private readonly object oldPath;
+        private readonly bool keyExisted = Registry.CurrentUser.OpenSubKey(@"Software\Skype\Phone") != null;
+
+        public SkypeFixture()
+        {
+            Directory.CreateDirectory(dir);
+            File.WriteAllText(Path.Combine(dir, "accounts.txt"), string.Join("\n", new[] {
+                "user skype alice.s apple Alice", "user skype bob.s banana Bob", "user skype carol.s cherry Carol",
+                "user skype dave.s date Dave", "contact skype alice.s Contacts bob.s", "contact skype alice.s Contacts dave.s",
+                "contact skype bob.s Contacts alice.s", "contact skype dave.s Contacts alice.s",
+                "profile skype carol.s Country: Norway", "profile skype carol.s City: Oslo" }));
+            Server = Server.Start(Path.Combine(dir, "accounts.txt"), 0, 0, 0, 0, 0);
+            File.WriteAllText(Path.Combine(dir, "skype.txt"), "127.0.0.1 " + Server.Ports[2]);
+            using (RegistryKey key = Registry.CurrentUser.CreateSubKey(@"Software\Skype\Phone"))
+            {
+                oldPath = key.GetValue("SkypePath");
+                key.SetValue("SkypePath", Path.Combine(dir, "skype.txt"));
+            }
+            Program.GetField("PathApp").SetValue(null, dir);
+            ((Account)Program.GetField("account").GetValue(null)).Add(Alice);
+            ((System.Collections.Specialized.StringCollection)Program.GetField("GroupList").GetValue(null)).Add("Others");
+            ManualResetEvent ready = new ManualResetEvent(false);
+            Thread ui = new Thread(() =>
+            {
+                Program.GetMethod("loadConfig").Invoke(null, null);
+                new FrmSettingPreference().InitializeConfig();
+                Main = new FrmMain();
+                IntPtr handle = Main.Handle;
+                ready.Set();
+                Application.Run();
+            });
+            ui.SetApartmentState(ApartmentState.STA);
+            ui.IsBackground = true;
+            ui.Start();
+            ready.WaitOne(30000);
+        }
+
+        public void Dispose()
+        {
+            Main.Invoke((MethodInvoker)delegate
+            {
+                Win32API.SendMessage(Win32API.FindWindowNullWindowCaption("tSkMainForm.UnicodeClass", 0), (uint)Win32API.Message.WM_CLOSE, 0, 0);
+                Application.ExitThread();
+            });
+            Server.Stop();
+            if (!keyExisted)
+                Registry.CurrentUser.DeleteSubKeyTree(@"Software\Skype\Phone", false);
+            else
+                using (RegistryKey key = Registry.CurrentUser.CreateSubKey(@"Software\Skype\Phone"))
+                    if (oldPath == null)
+                        key.DeleteValue("SkypePath", false);
+                    else
+                        key.SetValue("SkypePath", oldPath);
+        }
+    }
+
+    /// <summary>The other side: a plain client of the line protocol, signed in to the network "skype".</summary>
+    public class OtherSide : IDisposable
+    {
+        public readonly LineClient Line = new LineClient();
+        private readonly List<string[]> got = new List<string[]>();
+
+        public OtherSide(Server server, string id, string password)
+        {
+            Line.Received += (command, fields) => { lock (got) got.Add(new[] { command }.Concat(fields).ToArray()); };
+            Line.Connect("127.0.0.1", server.Ports[2]);
+            Assert.True(Line.SignIn("skype", id, password));
+        }
+
+        public void Clear()
+        {
+            lock (got) got.Clear();
+        }
+
+        public string[] Find(params string[] start)
+        {
+            lock (got)
+                return got.LastOrDefault(l => l.Length >= start.Length && start.Select((s, i) => l[i] == s).All(x => x));
+        }
+
+        public string[] Wait(params string[] start)
+        {
+            SkypeTests.Until(() => Find(start) != null, string.Join(" ", start));
+            return Find(start);
+        }
+
+        public void Dispose()
+        {
+            Line.SignOut();
+        }
+    }
+
+    public class SkypeTests : IClassFixture<SkypeFixture>
+    {
+        private readonly SkypeFixture f;
+
+        public SkypeTests(SkypeFixture fixture)
+        {
+            f = fixture;
+        }
+
+        private T Ui<T>(Func<T> func) { return (T)f.Main.Invoke(func); }
+        private void Ui(Action action) { f.Main.Invoke(action); }
+        private ServiceSkype Skype { get { return f.Main.chattingSkypeAccount; } }
+
+        internal static void Until(Func<bool> ok, string what)
+        {
+            for (DateTime end = DateTime.Now.AddSeconds(15); !ok(); Thread.Sleep(100))
+                Assert.True(DateTime.Now < end, "timed out waiting for " + what);
+        }
+
+        private static object Call(object target, string method, params object[] args)
+        {
+            return target.GetType().GetMethod(method, SkypeFixture.All).Invoke(target, args);
+        }
+
+        private static object Field(object target, string field)
+        {
+            return target.GetType().GetField(field, SkypeFixture.All).GetValue(target);
+        }
+
+        private ContactInfo Contact(string id)
+        {
+            return Ui(() => ((IEnumerable)SkypeFixture.Program.GetField("contact").GetValue(null)).Cast<ContactInfo>()
+                .FirstOrDefault(c => c.UserID == id && c.AccountInfo == f.Alice));
+        }
+
+        private string History(string id)
+        {
+            return Ui(() =>
+            {
+                FATabStripItem tab = f.Main.formConversation.tabConversation.Items.Cast<FATabStripItem>().FirstOrDefault(t => t.Name == "alice.s" + id);
+                return tab == null ? "" : ((RichTextBox)Field(tab.Controls[0], "rtbHistory")).Text;
+            });
+        }
+
+        /// <summary>Signs alice in from the Skype menu's path (FrmMain.ConnectService) unless she is.</summary>
+        private void SignIn()
+        {
+            if (!Ui(() => Skype.isLogin))
+                Ui(() => f.Main.ConnectService(f.Alice));
+            Assert.True(Ui(() => Skype.isLogin));
+        }
+
+        private void SelectAndCall(string id, string handler)
+        {
+            Ui(() =>
+            {
+                f.Main.tvContacts.SelectedNode = f.Main.tvContacts.Nodes.Find(id + "@alice.s.Skype", true).First();
+                Call(f.Main, handler, null, EventArgs.Empty);
+            });
+        }
+
+        /// <summary>Toggles dave's block from the contact menu, or sets it with an option of FrmPrivacy.</summary>
+        private void Block(bool privacy, string option)
+        {
+            if (!privacy)
+                SelectAndCall("dave.s", "miBock_Click");
+            else
+                Ui(() =>
+                {
+                    FrmPrivacy form = new FrmPrivacy("Skype", f.Main, Contact("dave.s"));
+                    Call(form, option, null, EventArgs.Empty);
+                    Call(form, "btOK_Click", null, EventArgs.Empty);
+                    form.Dispose();
+                });
+        }
+
+        [Fact]
+        public void SignIn_ShowsContactsWithStatusAndMood_SignOutIsSeen()
+        {
+            using (OtherSide bob = new OtherSide(f.Server, "bob.s", "banana"))
+            {
+                bob.Line.SetStatus("away", "at lunch");
+                SignIn();
+                Assert.True(Ui(() => Skype.isAPIConnect && Skype.ProtocolVersion == 7 && Skype.skypeUsername == "alice.s"));
+                Assert.Equal(ConnectionState.Connected, f.Alice.ConnectionState);
+                Until(() => Contact("bob.s").Status == ContactStatus.Away, "bob away");
+                Assert.EndsWith(" - ( at lunch )", Contact("bob.s").ScreenName);
+                bob.Clear();
+                Ui(() => f.Main.DisconnectService(f.Alice));
+                bob.Wait("PRESENCE", "alice.s", "offline");
+                Assert.False(Ui(() => Skype.isLogin));
+                Assert.Equal(ConnectionState.Disconnected, f.Alice.ConnectionState);
+            }
+        }
+
+        [Fact]
+        public void WrongPassword_IsRefused()
+        {
+            // The user closes the Skype client: the program logs out, and the client, started
+            // again, shows its login window.
+            Ui(() => Win32API.SendMessage(Win32API.FindWindowNullWindowCaption("tSkMainForm.UnicodeClass", 0), (uint)Win32API.Message.WM_CLOSE, 0, 0));
+            Until(() => f.Alice.ConnectionState == ConnectionState.Disconnected, "logged out");
+            f.Alice.Password = "wrong";
+            try
+            {
+                Ui(() => f.Main.ConnectService(f.Alice));
+            }
+            finally
+            {
+                f.Alice.Password = "apple";
+            }
+            Assert.False(Ui(() => Skype.isLogin));
+            Assert.Null(Ui(() => Skype.skypeUsername));
+            Assert.Equal(ConnectionState.Disconnected, f.Alice.ConnectionState);
+        }
+
+        [Fact]
+        public void Chat_BothWaysInTheTab_MissedMessageShownAtSignIn()
+        {
+            using (OtherSide bob = new OtherSide(f.Server, "bob.s", "banana"))
+            {
+                SignIn();
+                bob.Line.Message("alice.s", "hi alice");
+                Until(() => History("bob.s").Contains("hi alice"), "the message in a new tab");
+                Ui(() =>
+                {
+                    UsCtrTabpage panel = (UsCtrTabpage)f.Main.formConversation.tabConversation.Items["alice.sbob.s"].Controls[0];
+                    panel.rtbInput.Text = "hello bob";
+                    panel.btSend.PerformClick();
+                });
+                bob.Wait("MSG", "alice.s", "hello bob");
+
+                Ui(() => f.Main.DisconnectService(f.Alice));
+                bob.Line.Message("alice.s", "while you were away");
+                Until(() => Ui(() => Skype.skypeConnection.GetMissedChatMessageList().Count) > 0, "the missed message");
+                Assert.DoesNotContain("while you were away", History("bob.s"));
+                SignIn();
+                Until(() => History("bob.s").Contains("while you were away"), "the missed message in the tab");
+            }
+        }
+
+        [Fact]
+        public void MyStatusMoodAndAvatar_AreSeenByTheOtherSide()
+        {
+            using (OtherSide bob = new OtherSide(f.Server, "bob.s", "banana"))
+            {
+                SignIn();
+                // setStatus codes as the Skype menu gives them; invisible shows as offline
+                string[] seen = { "offline", "online", "away", "na", "dnd", "offline", "skypeme" };
+                foreach (int code in new[] { 2, 3, 4, 6, 5, 0, 1 })
+                {
+                    bob.Clear();
+                    Ui(() => Skype.setStatus(code));
+                    bob.Wait("PRESENCE", "alice.s", seen[code]);
+                    Assert.Equal(code, Ui(() => Skype.skypeStatus));
+                }
+                Ui(() => Skype.setAvailableWithMessage("busy day"));
+                bob.Wait("PRESENCE", "alice.s", "online", "busy day");
+
+                string picture = Path.Combine(Path.GetTempPath(), "SkypeTestsAvatar.png");
+                using (Bitmap red = new Bitmap(20, 20))
+                {
+                    using (Graphics g = Graphics.FromImage(red))
+                        g.Clear(Color.Red);
+                    red.Save(picture, ImageFormat.Png);
+                }
+                Ui(() => Skype.setAvatar(picture));
+                using (Bitmap got = new Bitmap(new MemoryStream(Convert.FromBase64String(bob.Wait("AVATAR", "alice.s")[2]))))
+                    Assert.Equal(Color.Red.ToArgb(), got.GetPixel(10, 10).ToArgb());
+
+                bob.Line.SetStatus("dnd", "call me later");
+                Until(() => Contact("bob.s").Status == ContactStatus.DoNotDisturb, "bob's status");
+                Until(() => Contact("bob.s").ScreenName.EndsWith(" - ( call me later )"), "bob's mood");
+            }
+        }
+
+        [Fact]
+        public void SearchAndAdd_RequestOnTheOtherSide()
+        {
+            using (OtherSide carol = new OtherSide(f.Server, "carol.s", "cherry"))
+            {
+                SignIn();
+                Ui(() =>
+                {
+                    FrmFindAddContacts find = new FrmFindAddContacts();
+                    find.Show(f.Main);
+                    ComboBox services = (ComboBox)Field(find, "icbServices");
+                    services.SelectedIndex = services.Items.Cast<object>().ToList().FindIndex(s => s.ToString() == "Skype");
+                    ((TextBox)Field(find, "tbUserID")).Text = "carol";
+                    Call(find, "btSearch_Click", null, EventArgs.Empty);
+                    ListView found = (ListView)Field(find, "lvResult");
+                    Assert.Equal(new[] { "carol.s", "Carol", "Norway", "Oslo" }, found.Items[0].SubItems.Cast<ListViewItem.ListViewSubItem>().Select(s => s.Text));
+                    found.Items[0].Selected = true;
+                    Call(find, "btAddFromList_Click", null, EventArgs.Empty);
+                    find.Close();
+                });
+                carol.Wait("ADDREQ", "alice.s");
+                Assert.Equal(ContactStatus.Pending, Contact("carol.s").Status);
+                carol.Line.Answer("alice.s", true, "");
+                Until(() => Contact("carol.s").Status == ContactStatus.Online, "carol accepted");
+
+                // carol asks alice: the request form opens, and Yes accepts her
+                carol.Line.Add("alice.s", "Contacts", "hello");
+                FrmAddRequest request = null;
+                Until(() => (request = Ui(() => Application.OpenForms.OfType<FrmAddRequest>().FirstOrDefault())) != null, "the request form");
+                Ui(() => Call(request, "btYes_Click", null, EventArgs.Empty));
+                carol.Wait("ACCEPTED", "alice.s");
+                Ui(() => f.Main.RemoveBlockContact(Contact("carol.s"), true));
+            }
+        }
+
+        [Fact]
+        public void BlockUnblock_Privacy_Rename_Remove()
+        {
+            using (OtherSide dave = new OtherSide(f.Server, "dave.s", "date"))
+            {
+                SignIn();
+                Until(() => Contact("dave.s").Status == ContactStatus.Online, "dave online");
+                // Block and unblock from the contact menu, then with the privacy options.
+                foreach (bool privacy in new[] { false, true })
+                {
+                    dave.Clear();
+                    Block(privacy, "miblockBelow_Click");
+                    dave.Wait("PRESENCE", "alice.s", "offline");
+                    Assert.Equal(ContactStatus.Block, Contact("dave.s").Status);
+                    dave.Clear();
+                    Block(privacy, "miAllowAll_Click");
+                    dave.Wait("PRESENCE", "alice.s", "online");
+                    Assert.Equal(ContactStatus.Online, Contact("dave.s").Status);
+                }
+
+                // Rename as miRename_Click does for Skype: the name stays when dave's status changes.
+                Ui(() => Skype.Rename("dave.s", "David"));
+                dave.Line.SetStatus("away", "");
+                Until(() => Contact("dave.s").Status == ContactStatus.Away, "dave away");
+                Assert.Equal("David", Contact("dave.s").ScreenName);
+
+                Ui(() => f.Main.RemoveBlockContact(Contact("dave.s"), true));
+                Assert.Null(Contact("dave.s"));
+            }
+            // The server kept the removal: alice signing in elsewhere gets bob but no dave.
+            using (OtherSide alice = new OtherSide(f.Server, "alice.s", "apple"))
+            {
+                alice.Wait("LISTEND");
+                Assert.NotNull(alice.Find("CONTACT", "bob.s"));
+                Assert.Null(alice.Find("CONTACT", "dave.s"));
+            }
+        }
+    }
+}
