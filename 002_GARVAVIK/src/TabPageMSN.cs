@@ -555,6 +555,8 @@ namespace GARVAVIK
             {
                 // A tab that handed its conversation to another tab and was disposed stays
                 // subscribed; the tab that took it over shows the text.
+                if (base.IsDisposed)
+                    return;
                 if (base.InvokeRequired)
                 {
                     base.Invoke(new TextReceivedDelegate(this.TextReceived), new object[] { e.Sender, e.Message});

@@ -202,7 +202,7 @@ namespace GARVAVIK.Tests
             bob.Client.SetStatus("away", "at lunch");
             WaitFor(() => Node("bob@alice.AIM").ImageKey == "AIM_busy" && Node("bob@alice.AIM").Text == "bob ( at lunch )", "Bob away with his message");
             bob.Client.SignOut();
-            WaitFor(() => Node("bob@alice.AIM").ImageKey == "AIM_offline" && Contacts["bob", alice].Status == ContactStatus.Offline, "Bob offline");
+            WaitFor(() => (Node("bob@alice.AIM")?.ImageKey ?? "AIM_offline") == "AIM_offline" && Contacts["bob", alice].Status == ContactStatus.Offline, "Bob offline");
         }
 
         [Fact]

@@ -113,7 +113,8 @@ namespace GARVAVIK.Tests
                         foreach (Form f in Application.OpenForms.Cast<Form>().Where(f => f.Modal).ToArray())
                         {
                             lock (boxes)
-                                boxes.Add(string.Join(" ", f.Controls.Cast<Control>().Select(c => c.Text)));
+                                boxes.Add(string.Join(" ", f.GetType().GetFields(Any).Where(x => x.FieldType == typeof(string))
+                                    .Select(x => (string)x.GetValue(f)).ToArray()));
                             f.Close();
                         }
                     };
@@ -165,7 +166,7 @@ namespace GARVAVIK.Tests
         public void SignInListsRosterWithPresenceAndSignOffShowsOffline()
         {
             SignIn(alice);
-            Assert.True(Wait(() => Node(alice, "bob") != null), "bob listed");
+            Assert.True(Wait(() => Contact(alice, "bob") != null), "bob listed");
             Assert.Equal(ContactStatus.Offline, Ui(() => Contact(alice, "bob").Status));
             Assert.Equal("Bob", Ui(() => Contact(alice, "bob").NickName));
             SignIn(bob);
@@ -227,6 +228,7 @@ namespace GARVAVIK.Tests
         public void ContactsAvatarsComeFromTheirVcardAndTheOwnAvatarIsSent()
         {
             SignIn(alice);
+            Ui(() => Config.PageAccount.NotIcon = true);   // bob sends no picture of his own
             SignIn(bob);
             Assert.True(Wait(() => Pixel(Contact(alice, "bob").Avatar).ToArgb() == Color.Blue.ToArgb()), "bob's picture at alice");
             Assert.True(Wait(() => Pixel(Contact(bob, "alice").Avatar).ToArgb() == Color.Red.ToArgb()), "alice's own picture sent");

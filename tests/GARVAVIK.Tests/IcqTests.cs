@@ -112,10 +112,10 @@ namespace GARVAVIK.Tests
             Assert.True(ready.WaitOne(60000));
         }
 
-        // Message boxes are noted and closed; other dialogs go to the test's answer.
+        // Message boxes of this UI thread are noted and closed; other dialogs go to the test's answer.
         static void Answer()
         {
-            foreach (Form f in Application.OpenForms.Cast<Form>().Where(x => x.Visible).ToList())
+            foreach (Form f in Application.OpenForms.Cast<Form>().Where(x => x.Visible && !x.InvokeRequired).ToList())
             {
                 if (answer != null && answer(f))
                     continue;

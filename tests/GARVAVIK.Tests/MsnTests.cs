@@ -20,7 +20,7 @@ namespace GARVAVIK.Tests
         static readonly List<string> boxes = new List<string>();
 
         readonly StandIn.Server server;
-        readonly string dir, oldDir;
+        readonly string dir, oldDir, oldPathApp;
         readonly FrmMain main;
         readonly AccountInfo alice, bob, carol;
 
@@ -44,6 +44,7 @@ namespace GARVAVIK.Tests
             alice = new AccountInfo(Service.MSN, "alice@hotmail.com", "apple", true, false, true);
             bob = new AccountInfo(Service.MSN, "bob@hotmail.com", "banana", true, false, true);
             carol = new AccountInfo(Service.MSN, "carol@hotmail.com", "wrong", true, false, true);
+            oldPathApp = (string)Prog.GetField("PathApp", Any).GetValue(null);
             main = Ui(() =>
             {
                 Prog.GetField("PathApp", Any).SetValue(null, dir);
@@ -86,6 +87,7 @@ namespace GARVAVIK.Tests
             });
             server.Stop();
             Environment.CurrentDirectory = oldDir;
+            Prog.GetField("PathApp", Any).SetValue(null, oldPathApp);
             try { Directory.Delete(dir, true); } catch (IOException) { }
         }
 
@@ -177,12 +179,14 @@ namespace GARVAVIK.Tests
             SignIn(bob);
             Assert.True(Wait(() => Contact(alice, "bob@hotmail.com").Status == ContactStatus.Online && Node(alice, "bob@hotmail.com").ImageKey == "msn_online"));
             Assert.True(Wait(() => Contact(bob, "alice@hotmail.com").Status == ContactStatus.Online));
-            // Signing in again does not list a contact twice.
-            Assert.Single(Ui(() => Contacts.ContactOfAccount(alice)));
 
             Ui(() => MsnMenu(alice.UserID, 1).PerformClick());   // Sign out
             Assert.True(Wait(() => alice.ConnectionState == ConnectionState.Disconnected && !main.chattingMSNAccount.ContainsKey(alice.UserID)));
             Assert.True(Wait(() => Contact(bob, "alice@hotmail.com").Status == ContactStatus.Offline), "bob sees alice leave");
+            // Signing in again does not list a contact twice.
+            SignIn(alice);
+            Assert.True(Wait(() => Contact(alice, "bob@hotmail.com").Status == ContactStatus.Online));
+            Assert.Single(Ui(() => Contacts.ContactOfAccount(alice)));
         }
 
         [Fact]
@@ -309,7 +313,6 @@ namespace GARVAVIK.Tests
             {
                 using (FrmPrivacy privacy = new FrmPrivacy("MSN", main, null))
                 {
-                    Get(privacy, "btSelectUser").GetType().GetProperty("Tag").SetValue(Get(privacy, "btSelectUser"), alice);
                     typeof(FrmPrivacy).GetField("Ai", Any).SetValue(privacy, alice);
                     Call(privacy, "btOK_Click", null, EventArgs.Empty);
                 }

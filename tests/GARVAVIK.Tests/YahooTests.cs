@@ -26,6 +26,7 @@ namespace GARVAVIK.Tests
         readonly string dir;
         readonly FrmMain main;
         readonly AccountInfo alice, bob, carol, dave, eve, hanako, taro;
+        readonly List<LibYahoo.YahooClient> clients = new List<LibYahoo.YahooClient>();
 
         public YahooTests()
         {
@@ -79,6 +80,8 @@ namespace GARVAVIK.Tests
 
         public void Dispose()
         {
+            // The clients' last socket events go to the pump, not to the main form disposed below.
+            Ui(() => clients.ForEach(c => typeof(LibYahoo.YahooClient).GetField("_syncObject", Any).SetValue(c, pump)));
             Ui(() =>
             {
                 foreach (AccountInfo ai in new[] { alice, bob, carol, dave, eve, hanako, taro })
@@ -160,6 +163,8 @@ namespace GARVAVIK.Tests
             foreach (AccountInfo ai in ais)
             {
                 Ui(() => main.ConnectService(ai));
+                Ui(() => clients.Add(ai.Service == Service.Yahoo ? ((ServiceYahoo)main.chattingYahooAccount[ai.UserID]).YahooConnection
+                    : ((ServiceYahooJP)main.chattingYahooAccount[ai.UserID]).YahooConnection));
                 Assert.True(Wait(() => ai.ConnectionState == ConnectionState.Connected), ai.UserID + " signs in");
             }
         }

@@ -383,7 +383,8 @@ namespace GARVAVIK.Services
 			string errorStr = null;
 			switch (error)
 			{
-				case (LoginErrorCode.IncorrectPassword | LoginErrorCode.IncorrectScreennameOrPassword):
+				case LoginErrorCode.IncorrectPassword:
+				case LoginErrorCode.IncorrectScreennameOrPassword:
 					errorStr = Program.Language["IncorrectScreennameOrPass"];
 					break;
 				case LoginErrorCode.ServiceTemporarilyUnavailable:
@@ -992,7 +993,7 @@ namespace GARVAVIK.Services
 							default:
 								if (mainForm.tvContacts.Nodes.ContainsKey(screename + "@" + accountICQ + ".ICQ") == true)
 								{
-									mainForm.tvContacts.Nodes[screename].Remove();
+									mainForm.tvContacts.Nodes[screename + "@" + accountICQ + ".ICQ"].Remove();
 								}
 								break;
 						}

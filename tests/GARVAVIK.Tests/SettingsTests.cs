@@ -1,0 +1,223 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.Threading;
+using System.Windows.Forms;
+using Xunit;
+
+namespace GARVAVIK.Tests
+{
+    /// <summary>
+    /// The main window made as the program makes it, on its own UI thread, over a folder holding a
+    /// saved configuration (not the first run, nickname Neo) and a second language file, "Testish".
+    /// </summary>
+    public class SettingsFixture : IDisposable
+    {
+        public readonly string Dir = App.NewFolder("SettingsTests");
+        public FrmMain Main;
+
+        public SettingsFixture()
+        {
+            Directory.CreateDirectory(Path.Combine(Dir, "language"));
+            File.WriteAllText(Path.Combine(Dir, "language", "Testish.xml"),
+                "<Language language=\"Testish\"><File>Fichier</File><Preference>Préférences</Preference><Save>Enregistrer</Save></Language>");
+            App.Set("account", new Account());
+            ManualResetEvent ready = new ManualResetEvent(false);
+            Thread ui = new Thread(() =>
+            {
+                App.Call(App.Program, "loadConfig");
+                new FrmSettingPreference().InitializeConfig();
+                App.Config.Count = 1;
+                App.Config.PageAccount.NickName = "Neo";
+                App.Call(App.Program, "saveConfig");
+                Main = new FrmMain();
+                Main.Show();
+                ready.Set();
+                Application.Run();
+            });
+            ui.SetApartmentState(ApartmentState.STA);
+            ui.IsBackground = true;
+            ui.Start();
+            ready.WaitOne(30000);
+        }
+
+        public void Dispose()
+        {
+            Main.Invoke((MethodInvoker)Application.ExitThread);
+        }
+    }
+
+    public class SettingsTests : IClassFixture<SettingsFixture>
+    {
+        private readonly SettingsFixture f;
+
+        public SettingsTests(SettingsFixture fixture)
+        {
+            f = fixture;
+            App.Set("PathApp", f.Dir);
+        }
+
+        private void Ui(Action action) { f.Main.Invoke(action); }
+        private T Ui<T>(Func<T> func) { return (T)f.Main.Invoke(func); }
+
+        /// <summary>Opens Preferences from the menu (a modal dialog) and returns it once it is shown.</summary>
+        private FrmSettingPreference OpenPreferences()
+        {
+            f.Main.BeginInvoke((MethodInvoker)(() => App.F<ToolStripMenuItem>(f.Main, "miPreference").PerformClick()));
+            return App.Until(() => App.Shown<FrmSettingPreference>(), "Preferences");
+        }
+
+        private void ClosePreferences(FrmSettingPreference pref)
+        {
+            Ui(() => App.F<Button>(pref, "btNetClose").PerformClick());
+            App.Until(() => pref.IsHandleCreated ? null : pref, "Preferences to close");
+        }
+
+        [Fact]
+        public void Preferences_SavedByOk_AreThereWhenTheConfigurationIsReadAgain()
+        {
+            FrmSettingPreference pref = OpenPreferences();
+            Ui(() =>
+            {
+                App.F<TextBox>(pref, "txtPagerHost").Text = "127.0.0.1";
+                App.F<MaskedTextBox>(pref, "maskPortMSN").Text = "21863";
+                App.F<CheckBox>(pref, "chkVoidChat").Checked = false;
+                App.F<CheckBox>(pref, "chkVoidChatMSN").Checked = true;
+                App.F<TextBox>(pref, "txtNickName").Text = "Trinity";
+                App.F<Button>(pref, "btNetSave").PerformClick();
+            });
+            ClosePreferences(pref);
+
+            App.Call(App.Program, "loadConfig");
+            Assert.Equal("127.0.0.1", App.Config.PageYahoo.HostPage);
+            Assert.Equal("21863", App.Config.PageMSN.Port);
+            Assert.True(App.Config.PageMSN.VoidChat);
+            Assert.False(App.Config.PageYahoo.VoidChat);
+            Assert.Equal("Trinity", App.Config.PageAccount.NickName);
+            Assert.Equal("Trinity", Ui(() => f.Main.lbUser.Text));
+
+            pref = OpenPreferences();
+            Assert.Equal("127.0.0.1", Ui(() => App.F<TextBox>(pref, "txtPagerHost").Text));
+            Assert.True(Ui(() => App.F<CheckBox>(pref, "chkVoidChatMSN").Checked));
+            Assert.False(Ui(() => App.F<CheckBox>(pref, "chkVoidChat").Checked));
+            ClosePreferences(pref);
+        }
+
+        [Fact]
+        public void Check_RefusesAnEmptyPort_AndNothingIsSaved()
+        {
+            App.Call(App.Program, "loadConfig");
+            string port = App.Config.PageMSN.Port;
+            FrmSettingPreference pref = OpenPreferences();
+            Ui(() =>
+            {
+                TreeView tree = App.F<TreeView>(pref, "tvSettings");
+                tree.SelectedNode = tree.Nodes[0].Nodes[0].Nodes[1];
+                App.F<TextBox>(pref, "txtLogServerMSN").Text = "msn.example.com";
+                App.F<MaskedTextBox>(pref, "maskPortMSN").Text = "";
+                App.F<Button>(pref, "btNetSave").PerformClick();
+                Assert.True(App.F<Button>(pref, "btNetSave").Enabled);
+                Assert.Same(App.F<MaskedTextBox>(pref, "maskPortMSN"), pref.ActiveControl);
+                // Leave without saving.
+                App.F<Button>(pref, "btNetSave").Enabled = false;
+            });
+            ClosePreferences(pref);
+            App.Call(App.Program, "loadConfig");
+            Assert.Equal(port, App.Config.PageMSN.Port);
+            Assert.NotEqual("msn.example.com", App.Config.PageMSN.LoginServer);
+        }
+
+        /// <summary>Adds an account through the account manager's Add button; an OMMessageBox that opens is answered OK and its text returned.</summary>
+        private string AddAccount(FrmAccountManager manager, string service, string id, string password, bool autoLogin)
+        {
+            f.Main.BeginInvoke((MethodInvoker)(() => App.F<Button>(manager, "btAdd").PerformClick()));
+            FrmAddAccount add = App.Until(() => App.Shown<FrmAddAccount>(), "the add account window");
+            Ui(() =>
+            {
+                ComboBox services = App.F<ComboBox>(add, "icbServices");
+                services.SelectedIndex = services.Items.Cast<object>().Select(i => i.ToString()).ToList().IndexOf(service);
+                App.F<TextBox>(add, "tbUserID").Text = id;
+                App.F<TextBox>(add, "tbPassword").Text = password;
+                App.F<CheckBox>(add, "chbAutoLogin").Checked = autoLogin;
+            });
+            f.Main.BeginInvoke((MethodInvoker)(() => App.F<Button>(add, "btSave").PerformClick()));
+            string message = null;
+            for (DateTime end = DateTime.Now.AddSeconds(10); add.IsHandleCreated && message == null && DateTime.Now < end; Thread.Sleep(100))
+            {
+                OMMessageBox box = App.Shown<OMMessageBox>();
+                if (box != null)
+                    Ui(() => { message = App.F<Label>(box, "lblMessage").Text; box.DialogResult = DialogResult.OK; });
+            }
+            if (add.IsHandleCreated)
+                Ui(() => add.Close());
+            return message;
+        }
+
+        [Fact]
+        public void AddAccount_RefusesAnEmptyOrWrongFormId()
+        {
+            FrmAccountManager manager = f.Main.formAccountManager;
+            Ui(() => manager.Show());
+            f.Main.BeginInvoke((MethodInvoker)(() => App.F<Button>(manager, "btAdd").PerformClick()));
+            FrmAddAccount add = App.Until(() => App.Shown<FrmAddAccount>(), "the add account window");
+            Ui(() =>
+            {
+                Assert.False(App.F<Button>(add, "btSave").Enabled);
+                App.F<Button>(add, "btSave").PerformClick();
+                Assert.True(add.Visible);
+                add.Close();
+            });
+            Assert.Equal(Program_Language("MSNEmaiIsWrong"), AddAccount(manager, "MSN", "bob", "pw", false));
+            Assert.Null(AddAccount(manager, "MSN", "Bob@Hotmail.com", "pw", false));
+            Assert.Equal(Program_Language("ThisAccountAlreadyExisted"), AddAccount(manager, "MSN", "bob@hotmail.com", "pw2", false));
+            Account accounts = (Account)App.Get("account");
+            Assert.Equal(new[] { "bob@hotmail.com" }, accounts.Cast<AccountInfo>().Where(a => a.Service == Service.MSN).Select(a => a.UserID));
+            Ui(() => manager.Close());
+        }
+
+        private static string Program_Language(string key) => ((System.Collections.Specialized.StringDictionary)App.Get("Language"))[key];
+
+        [Fact]
+        public void AccountList_IsSavedEncryptedOnClose_AndReadBackAtStart()
+        {
+            FrmAccountManager manager = f.Main.formAccountManager;
+            Ui(() => manager.Show());
+            Assert.Null(AddAccount(manager, "Yahoo", "Alice_Y", "ypw", true));
+            Assert.Null(AddAccount(manager, "GTalk", "gina@gmail.com", "gpw", false));
+            Ui(() => manager.Close());
+
+            Assert.True(File.Exists(Path.Combine(f.Dir, "accounts.acm")));
+            Assert.False(File.Exists(Path.Combine(f.Dir, "accountsConfig.xml")));
+            Assert.False(File.Exists(Path.Combine(f.Dir, "accounts.xml")));
+            Assert.DoesNotContain("gina", File.ReadAllText(Path.Combine(f.Dir, "accounts.acm")));
+
+            App.Set("account", new Account());
+            App.Call(App.Program, "loadAccounts");
+            Account accounts = (Account)App.Get("account");
+            AccountInfo yahoo = accounts["alice_y", Service.Yahoo];
+            Assert.Equal("ypw", yahoo.Password);
+            Assert.True(yahoo.AutoLogin);
+            Assert.Equal("gpw", accounts["gina@gmail.com", Service.GTalk].Password);
+        }
+
+        [Fact]
+        public void Language_ChosenFromTheMenu_ChangesMainWindowAndPreferences()
+        {
+            ToolStripMenuItem testish = Ui(() => App.F<ToolStripMenuItem>(f.Main, "miLanguage").DropDownItems.Cast<ToolStripMenuItem>().First(i => i.Text == "Testish"));
+            try
+            {
+                Ui(() => testish.PerformClick());
+                Assert.Equal("Fichier", Ui(() => App.F<ToolStripMenuItem>(f.Main, "miFile").Text));
+                Assert.Equal("Préférences", Ui(() => f.Main.formSettingPreference.Text));
+                Assert.Equal("Enregistrer", Ui(() => App.F<Button>(f.Main.formSettingPreference, "btNetSave").Text));
+                Assert.Equal((short)testish.MergeIndex, App.Settings["UsingLanguage"]);
+            }
+            finally
+            {
+                Ui(() => App.F<ToolStripMenuItem>(f.Main, "miDefaultLanguage").PerformClick());
+            }
+            Assert.Equal("File", Ui(() => App.F<ToolStripMenuItem>(f.Main, "miFile").Text));
+            Assert.Equal((short)0, App.Settings["UsingLanguage"]);
+        }
+    }
+}
