@@ -4,6 +4,7 @@ using System.Collections.Generic;
 using System.Net.Sockets;
 using System.Runtime.InteropServices;
 using System.Threading;
+using System.Windows.Forms;
 using StandIn;
 
 namespace AccCoreLib
@@ -137,9 +138,9 @@ namespace AccCoreLib
     /// <summary>
     /// One AIM session. The events pass the session first as AccSession, so handlers declared
     /// with AccSession or with IAccSession both bind. As with the COM object, events are raised
-    /// on the thread that created the session (through its SynchronizationContext, when it has
-    /// one), after the call that caused them has returned; an exception a handler throws stays
-    /// in that handler's event.
+    /// on the thread that created the session (through a hidden window of that thread, whose
+    /// messages it must pump), after the call that caused them has returned; an exception a
+    /// handler throws stays in that handler's event.
     /// SignOn reads the server from the preferences "aimcc.connect.host.address" and
     /// "aimcc.connect.host.port" of PrefsHook.
     /// </summary>
@@ -149,7 +150,10 @@ namespace AccCoreLib
         private readonly Dictionary<string, User> users = new Dictionary<string, User>(StringComparer.OrdinalIgnoreCase);
         private readonly Dictionary<User, int> iconRequests = new Dictionary<User, int>();
         private readonly BuddyListImpl buddyList;
-        private readonly SynchronizationContext context;
+        /// <summary>The hidden window of each thread that creates sessions.</summary>
+        [ThreadStatic]
+        private static Control threadInvoker;
+        private readonly Control invoker;
         private LineClient client;
         private bool listDone;
         private int lastTransId;
@@ -174,7 +178,12 @@ namespace AccCoreLib
         public AccSession()
         {
             buddyList = new BuddyListImpl(this);
-            context = SynchronizationContext.Current;
+            if (threadInvoker == null)
+            {
+                threadInvoker = new Control();
+                threadInvoker.CreateControl();
+            }
+            invoker = threadInvoker;
         }
 
         public IAccBuddyList BuddyList { get { return buddyList; } }
@@ -269,10 +278,7 @@ namespace AccCoreLib
 
         private void Post(Action action)
         {
-            if (context != null)
-                context.Post(state => Raise(action), null);
-            else
-                Raise(action);
+            invoker.BeginInvoke(new MethodInvoker(() => Raise(action)));
         }
 
         private static void Raise(Action action)

@@ -16,8 +16,54 @@ namespace GARVAVIK.Tests
 {
     // The ICQ jobs of account 111111 in FrmMain (ConnectService, ServiceICQ, TabPageICQ, the menus), against the stand-in
     // server; the other side (222222, 333333) is a plain line-protocol client. Dialogs FrmMain opens are answered by a timer.
-    public class IcqTests : IDisposable
+    public class IcqTests : IDisposable, IClassFixture<IcqTests.Ui>
     {
+        // FrmMain on its own STA thread for the class; at the end its forms are disposed and the thread ends.
+        public class Ui : IDisposable
+        {
+            Thread thread;
+
+            public Ui()
+            {
+                string dir = Path.Combine(Path.GetTempPath(), "icqtests" + Guid.NewGuid().ToString("N"));
+                Directory.CreateDirectory(Path.Combine(dir, "language"));
+                ManualResetEvent ready = new ManualResetEvent(false);
+                thread = new Thread(() =>
+                {
+                    Prog.GetField("PathApp").SetValue(null, dir);
+                    Prog.GetField("configInfo").SetValue(null, new ConfigInfo());
+                    ((System.Collections.Specialized.StringCollection)Prog.GetField("GroupList").GetValue(null)).Add("Others");
+                    System.Windows.Forms.Timer timer = new System.Windows.Forms.Timer { Interval = 100 };
+                    timer.Tick += delegate { Answer(); };
+                    timer.Start();
+                    main = new FrmMain();
+                    IntPtr handle = main.Handle;
+                    main.formSettingPreference.InitializeConfig();
+                    ready.Set();
+                    Application.Run();
+                    timer.Dispose();
+                });
+                thread.SetApartmentState(ApartmentState.STA);
+                thread.IsBackground = true;
+                thread.Start();
+                Assert.True(ready.WaitOne(60000));
+            }
+
+            public void Dispose()
+            {
+                OnUi(() =>
+                {
+                    foreach (Form f in Application.OpenForms.Cast<Form>().Where(x => !x.InvokeRequired).ToList())
+                        f.Dispose();
+                    main.Dispose();
+                    Application.ExitThread();
+                });
+                thread.Join(10000);
+                GC.Collect();
+                GC.WaitForPendingFinalizers();
+            }
+        }
+
         const BindingFlags Any = BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance | BindingFlags.Static;
         static readonly Type Prog = typeof(FrmMain).Assembly.GetType("GARVAVIK.Program");
         static FrmMain main;
@@ -46,15 +92,12 @@ namespace GARVAVIK.Tests
             public bool Got(string line) { lock (lines) return lines.Any(l => l.StartsWith(line)); }
         }
 
-        public IcqTests()
+        public IcqTests(Ui ui)
         {
-            string dir = Path.Combine(Path.GetTempPath(), "icqtests" + Guid.NewGuid().ToString("N"));
-            Directory.CreateDirectory(Path.Combine(dir, "language"));
+            string dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "icqtests" + Guid.NewGuid().ToString("N"))).FullName;
             File.WriteAllText(Path.Combine(dir, "accounts.txt"), "user icq 111111 apple Alice\nuser icq 222222 banana Bob\n" +
                 "user icq 333333 cherry Carol\ncontact icq 111111 General 222222\ncontact icq 222222 General 111111\n");
             server = Server.Start(Path.Combine(dir, "accounts.txt"), 0, 0, 0, 0, 0);
-            if (main == null)
-                StartUi(dir);
             OnUi(() =>
             {
                 PageICQ page = ((ConfigInfo)Prog.GetField("configInfo").GetValue(null)).PageICQ;
@@ -80,36 +123,16 @@ namespace GARVAVIK.Tests
                         Contacts.Remove(ci);
                 }
                 foreach (FarsiLibrary.Win.FATabStripItem item in main.formConversation.tabConversation.Items.ToList())
+                {
                     main.formConversation.tabConversation.Items.Remove(item);
+                    item.Dispose();
+                }
                 main.formConversation.tabItemCollection.Items.Clear();
                 ((ToolStripMenuItem)Field(main, "miByService")).PerformClick();
             });
             foreach (Peer p in peers)
                 p.Client.Close();
             server.Stop();
-        }
-
-        static void StartUi(string dir)
-        {
-            ManualResetEvent ready = new ManualResetEvent(false);
-            Thread ui = new Thread(() =>
-            {
-                Prog.GetField("PathApp").SetValue(null, dir);
-                Prog.GetField("configInfo").SetValue(null, new ConfigInfo());
-                ((System.Collections.Specialized.StringCollection)Prog.GetField("GroupList").GetValue(null)).Add("Others");
-                System.Windows.Forms.Timer timer = new System.Windows.Forms.Timer { Interval = 100 };
-                timer.Tick += delegate { Answer(); };
-                timer.Start();
-                main = new FrmMain();
-                IntPtr handle = main.Handle;
-                main.formSettingPreference.InitializeConfig();
-                ready.Set();
-                Application.Run();
-            });
-            ui.SetApartmentState(ApartmentState.STA);
-            ui.IsBackground = true;
-            ui.Start();
-            Assert.True(ready.WaitOne(60000));
         }
 
         // Message boxes of this UI thread are noted and closed; other dialogs go to the test's answer.

@@ -19,19 +19,21 @@ namespace GARVAVIK.Tests
         static readonly System.Configuration.ApplicationSettingsBase Settings = (System.Configuration.ApplicationSettingsBase)Prog.Assembly
             .GetType("GARVAVIK.Properties.Settings").GetProperty("Default").GetValue(null);
         static Form pump;
+        static Thread pumpThread;
 
         readonly StandIn.Server server;
         readonly string dir, oldDir = Environment.CurrentDirectory;
         readonly AccountInfo alice = new AccountInfo(Service.Yahoo, "alice", "apple", true, false, true);
         readonly AccountInfo bob = new AccountInfo(Service.Yahoo, "bob", "banana", true, false, true);
         FrmMain main;
+        readonly List<LibYahoo.YahooClient> clients = new List<LibYahoo.YahooClient>();
 
         public MainWindowTests()
         {
             if (pump == null)
             {
                 ManualResetEvent ready = new ManualResetEvent(false);
-                Thread t = new Thread(() => { pump = new Form(); IntPtr h = pump.Handle; ready.Set(); Application.Run(); }) { IsBackground = true };
+                Thread t = pumpThread = new Thread(() => { pump = new Form(); IntPtr h = pump.Handle; ready.Set(); Application.Run(); }) { IsBackground = true };
                 t.SetApartmentState(ApartmentState.STA);
                 t.Start();
                 ready.WaitOne();
@@ -70,6 +72,7 @@ namespace GARVAVIK.Tests
 
         public void Dispose()
         {
+            Unhook();
             Ui(() =>
             {
                 foreach (AccountInfo ai in new[] { alice, bob })
@@ -116,21 +119,26 @@ namespace GARVAVIK.Tests
             List<string> texts = new List<string>();
             HashSet<Form> done = new HashSet<Form>();
             DateTime end = DateTime.Now.AddSeconds(15);
-            Action poll = null;
-            poll = () =>
+            System.Windows.Forms.Timer timer = new System.Windows.Forms.Timer { Interval = 10 };
+            EventHandler check = null;
+            check = (sender, e) =>
             {
-                Form f = Application.OpenForms.Cast<Form>().FirstOrDefault(x => x.Modal && x.IsHandleCreated && !done.Contains(x));
+                if (Thread.CurrentThread != pumpThread)
+                    return;
+                Form f = Application.OpenForms.Cast<Form>().FirstOrDefault(x => x.Modal && x.Visible && !done.Contains(x));
                 if (f != null)
                 {
-                    Console.Error.WriteLine("DBG modal " + f.GetType().Name + " visible " + f.Visible);
                     done.Add(f);
                     texts.Add(f.Text + ": " + string.Join(" ", f.GetType().GetFields(Any).Where(x => x.FieldType == typeof(string)).Select(x => (string)x.GetValue(f))));
                     answers[texts.Count - 1](f);
                 }
-                if (texts.Count < answers.Length && DateTime.Now < end)
-                    pump.BeginInvoke(poll);
+                if (texts.Count == answers.Length || DateTime.Now > end)
+                {
+                    Application.Idle -= check;
+                    timer.Dispose();
+                }
             };
-            Ui(() => { pump.BeginInvoke(poll); handler(); });
+            Ui(() => { timer.Tick += check; timer.Start(); Application.Idle += check; handler(); });
             Assert.True(Wait(() => texts.Count == answers.Length), "dialogs: " + string.Join(" | ", texts));
             return texts;
         }
@@ -151,10 +159,14 @@ namespace GARVAVIK.Tests
             foreach (AccountInfo ai in ais)
             {
                 Ui(() => main.ConnectService(ai));
+                Ui(() => clients.Add(((Services.ServiceYahoo)main.chattingYahooAccount[ai.UserID]).YahooConnection));
                 Assert.True(Wait(() => ai.ConnectionState == ConnectionState.Connected), ai.UserID + " signs in");
             }
             Assert.True(Wait(() => Node(ais[0], "bob") != null || Node(ais[0], "alice") != null), "contacts listed");
         }
+
+        /// <summary>The clients' last socket events go to the pump, not to a main window that is closed.</summary>
+        void Unhook() { Ui(() => clients.ForEach(c => typeof(LibYahoo.YahooClient).GetField("_syncObject", Any).SetValue(c, pump))); }
 
         TreeNode Node(AccountInfo of, string id) { return main.tvContacts.Nodes.Find(id + "@" + of.UserID + "." + of.Service, true).FirstOrDefault(); }
         string Roots() { return Ui(() => string.Join(",", main.tvContacts.Nodes.Cast<TreeNode>().Select(n => n.Name))); }
@@ -181,6 +193,7 @@ namespace GARVAVIK.Tests
             Assert.NotNull(Ui(() => Node(alice, "carol")));
 
             Click("miAllSignOff_Click");
+            Unhook();
             Click("miExit_Click");
             Settings.Reload();
             Assert.Equal(2, Settings["MenuCheck"]);
@@ -368,7 +381,7 @@ namespace GARVAVIK.Tests
             Assert.Equal("Loading...", Ui(() => main.frmLoginAlert.lbLoad.Text));
             SignIn(alice);
             Assert.True(Wait(() => Popups().Contains("alice: You have")), "mail alert");
-            Ui(() => main.ConnectService(bob));
+            SignIn(bob);
             Assert.True(Wait(() => Popups().Contains("bob: is online")), Popups());
             Assert.True(SpinWait.SpinUntil(() => ErrorLog(dir).Contains("no-online.wav") && ErrorLog(dir).Contains("no-mail.wav"), 5000), "both sounds asked for");
             Assert.True(Wait(() => Popups() == ""), "the pop-ups go by themselves");
@@ -400,9 +413,11 @@ namespace GARVAVIK.Tests
             Assert.True(Ui(() => item("miOut_").Enabled) == false);
             Click("miAllSignIn_Click");
             Assert.True(Wait(() => alice.ConnectionState == ConnectionState.Connected && bob.ConnectionState == ConnectionState.Connected));
+            Ui(() => clients.AddRange(main.chattingYahooAccount.Values.Cast<Services.ServiceYahoo>().Select(y => y.YahooConnection)));
             Click("miAllSignOff_Click");
             Assert.True(Wait(() => alice.ConnectionState == ConnectionState.Disconnected && bob.ConnectionState == ConnectionState.Disconnected));
 
+            Unhook();
             Ui(() => { main.Location = new System.Drawing.Point(44, 55); item("miExit_").PerformClick(); });
             Assert.True(Ui(() => main.IsDisposed));
             foreach (string saved in new[] { "config.xml", "contacts.xml" })

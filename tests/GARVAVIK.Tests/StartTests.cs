@@ -57,6 +57,12 @@ namespace GARVAVIK.Tests
             try { return (bool)form.Invoke((Func<bool>)(() => form.Visible)) ? form : null; } catch (Exception) { return null; }
         }
 
+        public static string Open()
+        {
+            try { return string.Join(", ", Application.OpenForms.Cast<Form>().Select(f => f.GetType().Name + (f.Visible ? "" : " hidden") + (f.Enabled ? "" : " disabled") + " " + f.Text)); }
+            catch (Exception e) { return e.Message; }
+        }
+
         public static Thread StartProgram()
         {
             Thread main = new Thread(() => Program.GetMethod("Main", All).Invoke(null, null));
@@ -93,7 +99,7 @@ namespace GARVAVIK.Tests
                 main.Location = new Point(31, 17);
                 App.F<ToolStripMenuItem>(main, "miExit").PerformClick();
             });
-            Assert.True(run.Join(20000), "File > Exit ends the program");
+            Assert.True(run.Join(20000), "File > Exit ends the first run; open: " + App.Open());
             Assert.True(File.Exists(Path.Combine(dir, "config.xml")));
             App.Settings.Reload();
             Assert.Equal(new Size(321, 543), App.Settings["FormSize"]);
@@ -111,7 +117,7 @@ namespace GARVAVIK.Tests
                 Assert.Equal(new Size(321, 543), main.Size);
                 App.F<ToolStripMenuItem>(main, "miExit").PerformClick();
             });
-            Assert.True(run.Join(20000), "File > Exit ends the program");
+            Assert.True(run.Join(20000), "File > Exit ends the second run; open: " + App.Open());
         }
     }
 }
