@@ -81,9 +81,9 @@ namespace GARVAVIK.Tests
             string dir = App.NewFolder("StartTests");
             Thread run = App.StartProgram();
             FrmSettingPreference pref = App.Until(() => App.Shown<FrmSettingPreference>(), "Preferences at the first start");
+            App.Until(() => (bool)pref.Invoke((Func<bool>)(() => App.F<Control>(pref, "grNorlefen").Visible)) ? pref : null, "the first-run page");
             pref.Invoke((MethodInvoker)delegate
             {
-                Assert.True(App.F<Control>(pref, "grNorlefen").Visible);
                 Assert.False(App.F<TreeView>(pref, "tvSettings").Visible);
                 App.F<TextBox>(pref, "txtNickName").Text = "Neo";
                 App.F<Button>(pref, "btNextFirstTime").PerformClick();
