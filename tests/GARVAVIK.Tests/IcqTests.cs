@@ -1,5 +1,4 @@
 using System;
-using System.Collections;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
@@ -22,17 +21,20 @@ namespace GARVAVIK.Tests
         public class Ui : IDisposable
         {
             Thread thread;
+            readonly string dir;
 
             public Ui()
             {
-                string dir = Path.Combine(Path.GetTempPath(), "icqtests" + Guid.NewGuid().ToString("N"));
+                dir = Path.Combine(Path.GetTempPath(), "icqtests" + Guid.NewGuid().ToString("N"));
                 Directory.CreateDirectory(Path.Combine(dir, "language"));
                 ManualResetEvent ready = new ManualResetEvent(false);
                 thread = new Thread(() =>
                 {
                     Prog.GetField("PathApp").SetValue(null, dir);
                     Prog.GetField("configInfo").SetValue(null, new ConfigInfo());
-                    ((System.Collections.Specialized.StringCollection)Prog.GetField("GroupList").GetValue(null)).Add("Others");
+                    System.Collections.Specialized.StringCollection groups = (System.Collections.Specialized.StringCollection)Prog.GetField("GroupList").GetValue(null);
+                    if (!groups.Contains("Others"))
+                        groups.Add("Others");
                     System.Windows.Forms.Timer timer = new System.Windows.Forms.Timer { Interval = 10 };
                     timer.Tick += delegate { Answer(); };
                     timer.Start();
@@ -57,8 +59,7 @@ namespace GARVAVIK.Tests
                         {
                             foreach (Form f in Application.OpenForms.Cast<Form>().Where(x => x.GetType().Name == "MessageBoxForm").ToList())
                                 if (seen.Add(f))
-                                    lock (shown)
-                                        shown.Add((string)f.GetType().GetField("msgbox_text", Any).GetValue(f));
+                                    Note(f);
                         }
                         catch (InvalidOperationException) { }
                         Thread.Sleep(2);
@@ -78,6 +79,7 @@ namespace GARVAVIK.Tests
                 thread.Join(10000);
                 GC.Collect();
                 GC.WaitForPendingFinalizers();
+                Directory.Delete(dir, true);
             }
         }
 
@@ -88,6 +90,7 @@ namespace GARVAVIK.Tests
         static Func<Form, bool> answer;
 
         readonly Server server;
+        readonly string dir;
         readonly List<Peer> peers = new List<Peer>();
         AccountInfo alice;
 
@@ -111,7 +114,7 @@ namespace GARVAVIK.Tests
 
         public IcqTests(Ui ui)
         {
-            string dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "icqtests" + Guid.NewGuid().ToString("N"))).FullName;
+            dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "icqtests" + Guid.NewGuid().ToString("N"))).FullName;
             File.WriteAllText(Path.Combine(dir, "accounts.txt"), "user icq 111111 apple Alice\nuser icq 222222 banana Bob\n" +
                 "user icq 333333 cherry Carol\ncontact icq 111111 General 222222\ncontact icq 222222 General 111111\n");
             server = Server.Start(Path.Combine(dir, "accounts.txt"), 0, 0, 0, 0, 0);
@@ -150,6 +153,7 @@ namespace GARVAVIK.Tests
             foreach (Peer p in peers)
                 p.Client.Close();
             server.Stop();
+            Directory.Delete(dir, true);
         }
 
         // Message boxes of this UI thread are closed; other dialogs go to the test's answer.
@@ -160,8 +164,17 @@ namespace GARVAVIK.Tests
                 if (answer != null && answer(f))
                     continue;
                 if (f.GetType().Name == "MessageBoxForm")
+                {
+                    Note(f);
                     f.Close();
+                }
             }
+        }
+
+        static void Note(Form box)
+        {
+            lock (shown)
+                shown.Add((string)box.GetType().GetField("msgbox_text", Any).GetValue(box));
         }
 
         static void OnUi(Action a) => main.Invoke(a);

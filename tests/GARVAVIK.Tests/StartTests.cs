@@ -108,12 +108,11 @@ namespace GARVAVIK.Tests
             App.Set("configInfo", null);
             run = App.StartProgram();
             main = App.Until(() => App.Shown<FrmMain>(), "the main window at the second start");
-            Thread.Sleep(500);
+            App.Until(() => (string)main.Invoke((Func<string>)(() => main.lbUser.Text)) == "Neo" ? main : null, "the saved nickname on the main window");
             main.Invoke((MethodInvoker)delegate
             {
                 Assert.Null(App.Shown<FrmSettingPreference>());
                 Assert.Equal(1, App.Config.Count);
-                Assert.Equal("Neo", main.lbUser.Text);
                 Assert.Equal(new Size(321, 543), main.Size);
                 App.F<ToolStripMenuItem>(main, "miExit").PerformClick();
             });

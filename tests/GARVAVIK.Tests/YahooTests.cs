@@ -215,12 +215,13 @@ namespace GARVAVIK.Tests
             });
             ListView result = (ListView)Get(find, "lvResult");
             Assert.True(Wait(() => result.Items.Count == 1 && result.Items[0].Text == id), "profile of " + id + " found");
-            Ui(() =>
+            // Not waited for: the "added" box may still be open when the add request (same program) comes.
+            pump.BeginInvoke((Action)(() =>
             {
                 result.Items[0].Selected = true;
                 Call(find, "btAddFromList_Click", null, EventArgs.Empty);
                 find.Close();
-            });
+            }));
         }
 
         /// <summary>Answers the add request whose text names the asker.</summary>
@@ -322,7 +323,7 @@ namespace GARVAVIK.Tests
         {
             SignIn(alice, bob, dave);
             FindAndAdd(alice, "dave");
-            Assert.Equal("waiting for authentication", Ui(() => Contact(alice, "dave").NickName));
+            Assert.True(Wait(() => Contact(alice, "dave") != null && Contact(alice, "dave").NickName == "waiting for authentication"));
             Answer("alice", true);
             Assert.True(Wait(() => Contact(alice, "dave").NickName == "Online" && Node(alice, "dave").ImageKey == "Yahoo_online"), "alice sees dave");
             Answer("dave", true);   // dave asks back when he accepts
