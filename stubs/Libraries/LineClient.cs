@@ -128,7 +128,8 @@ namespace StandIn
                         loginAnswer = fields;
                         answered.Set();
                     }
-                    Received?.Invoke(all[0], fields);
+                    try { Received?.Invoke(all[0], fields); }
+                    catch (Exception e) { Console.Error.WriteLine("LineClient: " + all[0] + ": " + e); } // a handler's fault must not end the connection
                 }
             }
             catch (IOException) { }

@@ -101,7 +101,7 @@ namespace GARVAVIK.Tests
                 System.Collections.Specialized.StringCollection groups = (System.Collections.Specialized.StringCollection)Prog.GetField("GroupList").GetValue(null);
                 if (!groups.Contains("Others"))
                     groups.Add("Others");
-                System.Windows.Forms.Timer timer = new System.Windows.Forms.Timer { Interval = 100 };
+                System.Windows.Forms.Timer timer = new System.Windows.Forms.Timer { Interval = 10 };
                 timer.Tick += delegate { Answer(); };
                 timer.Start();
                 main = new FrmMain();

@@ -47,11 +47,14 @@ namespace GARVAVIK.Tests
             }
         }
 
-        /// <summary>The open form of type T that is shown (or, with hidden, that has a window at all).</summary>
+        /// <summary>Forms opened before the last StartProgram (by other tests), which Shown leaves out.</summary>
+        static Form[] before = new Form[0];
+
+        /// <summary>The newest open form of type T if it is shown (or, with hidden, if it has a window at all).</summary>
         public static T Shown<T>(bool hidden = false) where T : Form
         {
             T form = null;
-            try { form = Application.OpenForms.OfType<T>().FirstOrDefault(f => f.IsHandleCreated && !f.IsDisposed); } catch (InvalidOperationException) { }
+            try { form = Application.OpenForms.OfType<T>().LastOrDefault(f => f.IsHandleCreated && !f.IsDisposed && !before.Contains(f)); } catch (InvalidOperationException) { }
             if (form == null || hidden)
                 return form;
             try { return (bool)form.Invoke((Func<bool>)(() => form.Visible)) ? form : null; } catch (Exception) { return null; }
@@ -65,6 +68,7 @@ namespace GARVAVIK.Tests
 
         public static Thread StartProgram()
         {
+            before = Application.OpenForms.Cast<Form>().ToArray();
             Thread main = new Thread(() => Program.GetMethod("Main", All).Invoke(null, null));
             main.SetApartmentState(ApartmentState.STA);
             main.IsBackground = true;
@@ -79,6 +83,10 @@ namespace GARVAVIK.Tests
         public void Start_WithoutConfigShowsPreferences_WithOneTheMainWindowLoadsIt()
         {
             string dir = App.NewFolder("StartTests");
+            // As in a new process: no accounts, contacts or groups from the tests before.
+            App.Set("account", new Account());
+            App.Set("contact", new ContactStore());
+            App.Set("GroupList", new System.Collections.Specialized.StringCollection());
             Thread run = App.StartProgram();
             FrmSettingPreference pref = App.Until(() => App.Shown<FrmSettingPreference>(), "Preferences at the first start");
             App.Until(() => (bool)pref.Invoke((Func<bool>)(() => App.F<Control>(pref, "grNorlefen").Visible)) ? pref : null, "the first-run page");
