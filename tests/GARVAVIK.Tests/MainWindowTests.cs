@@ -165,8 +165,15 @@ namespace GARVAVIK.Tests
             Assert.True(Wait(() => Node(ais[0], "bob") != null || Node(ais[0], "alice") != null), "contacts listed");
         }
 
-        /// <summary>The clients' last socket events go to the pump, not to a main window that is closed.</summary>
-        void Unhook() { Ui(() => clients.ForEach(c => typeof(LibYahoo.YahooClient).GetField("_syncObject", Any).SetValue(c, pump))); }
+        /// <summary>
+        /// The clients' last socket events go to the pump, not to a main window that is closed (an event already on
+        /// its way to the window gets there while it is still open).
+        /// </summary>
+        void Unhook()
+        {
+            Ui(() => clients.ForEach(c => typeof(LibYahoo.YahooClient).GetField("_syncObject", Any).SetValue(c, pump)));
+            Thread.Sleep(500);
+        }
 
         TreeNode Node(AccountInfo of, string id) { return main.tvContacts.Nodes.Find(id + "@" + of.UserID + "." + of.Service, true).FirstOrDefault(); }
         string Roots() { return Ui(() => string.Join(",", main.tvContacts.Nodes.Cast<TreeNode>().Select(n => n.Name))); }
