@@ -837,6 +837,9 @@ namespace GARVAVIK
                     Settings.Default.MiShowOffline = 1;
 
                 Settings.Default.GroupList = Program.GroupList;
+                // Mono writes a setting still at its default as an empty value; each is set to itself so its value is written.
+                foreach (System.Configuration.SettingsProperty property in Settings.Default.Properties)
+                    Settings.Default[property.Name] = Settings.Default[property.Name];
                 Settings.Default.Save();
 
                 // Silent mode is turned off in the Skype client only when a Skype process is

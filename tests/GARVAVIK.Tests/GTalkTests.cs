@@ -209,6 +209,9 @@ namespace GARVAVIK.Tests
             Ui(() => Call(theirs(), "sendMessage"));
             Assert.True(Wait(() => history(mine).Contains("Hi") && typing(mine) == ""));
             Assert.Contains("Hello Bob", Ui(() => history(mine)));
+            // Both sides log the chat where View log reads it.
+            foreach (string log in new[] { Path.Combine("Messages", "GTalk", "alice", "bob"), Path.Combine("Messages", "GTalk", "bob", "alice") })
+                Assert.Contains("Hello Bob", File.ReadAllText(Directory.GetFiles(log).Single()));
         }
 
         [Fact]

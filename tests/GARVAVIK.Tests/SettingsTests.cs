@@ -60,11 +60,17 @@ namespace GARVAVIK.Tests
         private void Ui(Action action) { f.Main.Invoke(action); }
         private T Ui<T>(Func<T> func) { return (T)f.Main.Invoke(func); }
 
-        /// <summary>Opens Preferences from the menu (a modal dialog) and returns it once it is shown.</summary>
+        /// <summary>Opens Preferences from the menu (a modal dialog) and returns it once its Load has filled it.</summary>
         private FrmSettingPreference OpenPreferences()
         {
+            FrmSettingPreference pref = f.Main.formSettingPreference;
+            ManualResetEvent loaded = new ManualResetEvent(false);
+            EventHandler done = (sender, e) => loaded.Set();
+            Ui(() => pref.Load += done);
             f.Main.BeginInvoke((MethodInvoker)(() => App.F<ToolStripMenuItem>(f.Main, "miPreference").PerformClick()));
-            return App.Until(() => App.Shown<FrmSettingPreference>(), "Preferences");
+            Assert.True(loaded.WaitOne(20000), "Preferences opened");
+            Ui(() => pref.Load -= done);
+            return pref;
         }
 
         private void ClosePreferences(FrmSettingPreference pref)
@@ -132,14 +138,17 @@ namespace GARVAVIK.Tests
         {
             f.Main.BeginInvoke((MethodInvoker)(() => App.F<Button>(manager, "btAdd").PerformClick()));
             FrmAddAccount add = App.Until(() => App.Shown<FrmAddAccount>(), "the add account window");
-            Ui(() =>
+            // Filled again until the values stay: Mono can run this while Load still sets the form up.
+            App.Until(() => Ui(() =>
             {
                 ComboBox services = App.F<ComboBox>(add, "icbServices");
+                bool kept = services.Text == service && App.F<TextBox>(add, "tbUserID").Text == id;
                 services.SelectedIndex = services.Items.Cast<object>().Select(i => i.ToString()).ToList().IndexOf(service);
                 App.F<TextBox>(add, "tbUserID").Text = id;
                 App.F<TextBox>(add, "tbPassword").Text = password;
                 App.F<CheckBox>(add, "chbAutoLogin").Checked = autoLogin;
-            });
+                return kept ? add : null;
+            }), "the account typed in");
             f.Main.BeginInvoke((MethodInvoker)(() => App.F<Button>(add, "btSave").PerformClick()));
             string message = null;
             for (DateTime end = DateTime.Now.AddSeconds(10); add.IsHandleCreated && message == null && DateTime.Now < end; Thread.Sleep(100))

@@ -43,7 +43,7 @@ namespace GARVAVIK.Tests
                 T value = get();
                 if (value != null)
                     return value;
-                Assert.True(DateTime.Now < end, "timed out waiting for " + what);
+                Assert.True(DateTime.Now < end, "timed out waiting for " + what + "; open: " + Open());
             }
         }
 
@@ -66,9 +66,15 @@ namespace GARVAVIK.Tests
             catch (Exception e) { return e.Message; }
         }
 
+        /// <summary>Runs Program.Main on a new UI thread, with Program's data and the settings as a new process has them.</summary>
         public static Thread StartProgram()
         {
             before = Application.OpenForms.Cast<Form>().ToArray();
+            Set("account", new Account());
+            Set("contact", new ContactStore());
+            Set("GroupList", new System.Collections.Specialized.StringCollection());
+            Set("configInfo", null);
+            Settings.Reload();
             Thread main = new Thread(() => Program.GetMethod("Main", All).Invoke(null, null));
             main.SetApartmentState(ApartmentState.STA);
             main.IsBackground = true;
@@ -79,52 +85,74 @@ namespace GARVAVIK.Tests
 
     public class StartTests
     {
+        private Thread run;
+
+        /// <summary>The nickname page of the first-run wizard, once Load has laid it out.</summary>
+        private static FrmSettingPreference Wizard()
+        {
+            FrmSettingPreference pref = App.Shown<FrmSettingPreference>();
+            return pref != null && (bool)pref.Invoke((Func<bool>)(() => App.F<Control>(pref, "grNorlefen").Visible
+                && !App.F<TreeView>(pref, "tvSettings").Visible && App.F<Button>(pref, "btNextFirstTime").Visible)) ? pref : null;
+        }
+
+        private void Exit(FrmMain main)
+        {
+            main.BeginInvoke((MethodInvoker)(() => App.F<ToolStripMenuItem>(main, "miExit").PerformClick()));
+            Assert.True(run.Join(20000), "File > Exit ends the program; open: " + App.Open());
+        }
+
         [Fact]
         public void Start_WithoutConfigShowsPreferences_WithOneTheMainWindowLoadsIt()
         {
-            string dir = App.NewFolder("StartTests");
-            // As in a new process: no accounts, contacts or groups from the tests before.
-            App.Set("account", new Account());
-            App.Set("contact", new ContactStore());
-            App.Set("GroupList", new System.Collections.Specialized.StringCollection());
-            Thread run = App.StartProgram();
-            FrmSettingPreference pref = App.Until(() => App.Shown<FrmSettingPreference>(), "Preferences at the first start");
-            App.Until(() => (bool)pref.Invoke((Func<bool>)(() => App.F<Control>(pref, "grNorlefen").Visible)) ? pref : null, "the first-run page");
-            pref.Invoke((MethodInvoker)delegate
+            try
             {
-                Assert.False(App.F<TreeView>(pref, "tvSettings").Visible);
-                App.F<TextBox>(pref, "txtNickName").Text = "Neo";
-                App.F<Button>(pref, "btNextFirstTime").PerformClick();
-            });
-            FrmAccountManager manager = App.Until(() => App.Shown<FrmAccountManager>(), "the account manager after Next");
-            FrmMain main = App.Until(() => App.Shown<FrmMain>(true), "the main window");
-            App.Until(() => pref.IsHandleCreated ? null : pref, "Preferences to close");
-            Thread.Sleep(500);
-            main.Invoke((MethodInvoker)delegate
-            {
-                manager.Close();
-                main.Size = new Size(321, 543);
-                main.Location = new Point(31, 17);
-                App.F<ToolStripMenuItem>(main, "miExit").PerformClick();
-            });
-            Assert.True(run.Join(20000), "File > Exit ends the first run; open: " + App.Open());
-            Assert.True(File.Exists(Path.Combine(dir, "config.xml")));
-            App.Settings.Reload();
-            Assert.Equal(new Size(321, 543), App.Settings["FormSize"]);
-            Assert.Equal(new Point(31, 17), App.Settings["FormLocation"]);
+                string dir = App.NewFolder("StartTests");
+                run = App.StartProgram();
+                FrmSettingPreference pref = App.Until(Wizard, "the first-run page of Preferences");
+                // Typed again until it stays: Mono can run this while Load still fills the page.
+                App.Until(() => (bool)pref.Invoke((Func<bool>)(() =>
+                {
+                    bool kept = App.F<TextBox>(pref, "txtNickName").Text == "Neo" && App.F<Button>(pref, "btNextFirstTime").Enabled;
+                    App.F<TextBox>(pref, "txtNickName").Text = "Neo";
+                    return kept;
+                })) ? pref : null, "the nickname to stay typed");
+                pref.BeginInvoke((MethodInvoker)(() => App.F<Button>(pref, "btNextFirstTime").PerformClick()));
+                FrmAccountManager manager = App.Until(() => App.Shown<FrmAccountManager>(), "the account manager after Next");
+                FrmMain main = App.Until(() => App.Shown<FrmMain>(true), "the main window");
+                App.Until(() => pref.IsHandleCreated ? null : pref, "Preferences to close");
+                Thread.Sleep(500);
+                main.Invoke((MethodInvoker)delegate
+                {
+                    manager.Close();
+                    main.Size = new Size(321, 543);
+                    main.Location = new Point(31, 17);
+                });
+                Exit(main);
+                Assert.True(File.Exists(Path.Combine(dir, "config.xml")));
+                App.Settings.Reload();
+                Assert.Equal(new Size(321, 543), App.Settings["FormSize"]);
+                Assert.Equal(new Point(31, 17), App.Settings["FormLocation"]);
+                // Settings the run never changed keep their values (Mono wrote them empty).
+                Assert.DoesNotContain(App.Settings.Properties.Cast<SettingsProperty>(), p => "".Equals(App.Settings[p.Name]));
 
-            App.Set("configInfo", null);
-            run = App.StartProgram();
-            main = App.Until(() => App.Shown<FrmMain>(), "the main window at the second start");
-            App.Until(() => (string)main.Invoke((Func<string>)(() => main.lbUser.Text)) == "Neo" ? main : null, "the saved nickname on the main window");
-            main.Invoke((MethodInvoker)delegate
+                run = App.StartProgram();
+                main = App.Until(() => App.Shown<FrmMain>(), "the main window at the second start");
+                App.Until(() => (string)main.Invoke((Func<string>)(() => main.lbUser.Text)) == "Neo" ? main : null, "the saved nickname on the main window");
+                main.Invoke((MethodInvoker)delegate
+                {
+                    Assert.Null(App.Shown<FrmSettingPreference>());
+                    Assert.Equal(1, App.Config.Count);
+                    Assert.Equal(new Size(321, 543), main.Size);
+                });
+                Exit(main);
+            }
+            finally
             {
-                Assert.Null(App.Shown<FrmSettingPreference>());
-                Assert.Equal(1, App.Config.Count);
-                Assert.Equal(new Size(321, 543), main.Size);
-                App.F<ToolStripMenuItem>(main, "miExit").PerformClick();
-            });
-            Assert.True(run.Join(20000), "File > Exit ends the second run; open: " + App.Open());
+                // A program left running by a failure is ended, so the runner can exit.
+                FrmMain left = App.Shown<FrmMain>(true);
+                if (run != null && run.IsAlive && left != null)
+                    try { left.Invoke((MethodInvoker)Application.ExitThread); } catch (Exception) { }
+            }
         }
     }
 }
