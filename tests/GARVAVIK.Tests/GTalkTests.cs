@@ -33,6 +33,7 @@ namespace GARVAVIK.Tests
             StartUi();
             dir = Path.Combine(Path.GetTempPath(), "gtalktests" + Guid.NewGuid().ToString("N"));
             Directory.CreateDirectory(dir);
+            Environment.CurrentDirectory = dir;   // where the chat logs are written
             Picture(Color.Blue).Save(Path.Combine(dir, "bob.png"), ImageFormat.Png);
             Picture(Color.Red).Save(Path.Combine(dir, "alice.png"), ImageFormat.Png);
             string file = Path.Combine(dir, "accounts.txt");

@@ -26,6 +26,8 @@ namespace GARVAVIK.BaseModule
         private string contentText = string.Empty;
 
         private PopupState state = PopupState.Hidden;
+        /// <summary>The height last set: a window manager may keep the window's own Height from following it.</summary>
+        private int shownHeight;
         private Timer timer = new Timer();
         private int showIncrement, hideIncrement, timeToStay;
         private bool mouseOverPopup, mouseOverClose, mouseOverTitle, mouseOverContent, mouseDown;
@@ -179,6 +181,7 @@ namespace GARVAVIK.BaseModule
         {
             Rectangle area = Screen.PrimaryScreen.WorkingArea;
             Size full = FullSize;
+            shownHeight = height;
             SetBounds(area.Right - full.Width - 1, area.Bottom - height - 1, full.Width, height);
         }
 
@@ -188,8 +191,8 @@ namespace GARVAVIK.BaseModule
             switch (state)
             {
                 case PopupState.Appearing:
-                    if (Height + showIncrement < full)
-                        SetHeight(Height + showIncrement);
+                    if (shownHeight + showIncrement < full)
+                        SetHeight(shownHeight + showIncrement);
                     else
                     {
                         SetHeight(full);
@@ -206,8 +209,8 @@ namespace GARVAVIK.BaseModule
                 case PopupState.Disappearing:
                     if (ReShowOnMouseOver && mouseOverPopup)
                         state = PopupState.Appearing;
-                    else if (Height - hideIncrement > 0)
-                        SetHeight(Height - hideIncrement);
+                    else if (shownHeight - hideIncrement > 0)
+                        SetHeight(shownHeight - hideIncrement);
                     else
                         Finish();
                     break;
