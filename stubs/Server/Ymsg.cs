@@ -26,7 +26,8 @@ namespace StandIn
         static readonly Dictionary<string, string> Named = new Dictionary<string, string>
         { { "3", "Not At Home" }, { "5", "Not In The Office" }, { "7", "On Vacation" }, { "8", "Out To Lunch" }, { "999", "Idle" } };
 
-        readonly string net, seed = Guid.NewGuid().ToString("N").Substring(0, 12);
+        // Letters only: the client takes the seed from the first "94" and delimiter in the packet, so a seed ending in 94 was cut.
+        readonly string net, seed = string.Concat(Guid.NewGuid().ToByteArray().Take(12).Select(b => (char)('a' + b % 26)));
         readonly byte[] sessionId = Encoding.ASCII.GetBytes(Guid.NewGuid().ToString("N").Substring(0, 4));
         string id;
 

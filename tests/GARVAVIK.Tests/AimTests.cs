@@ -89,6 +89,7 @@ namespace GARVAVIK.Tests
             foreach (Peer p in peers)
                 p.Client.Close();
             server.Stop();
+            try { Directory.Delete(dir, true); } catch (IOException) { }
         }
 
         static void StartUi(string dir)

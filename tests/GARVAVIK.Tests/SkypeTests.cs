@@ -82,6 +82,7 @@ namespace GARVAVIK.Tests
                         key.DeleteValue("SkypePath", false);
                     else
                         key.SetValue("SkypePath", oldPath);
+            try { Directory.Delete(dir, true); } catch (IOException) { }
         }
     }
 
