@@ -12,6 +12,7 @@ using System.Windows.Forms;
 using GARVAVIK.BaseModule;
 using XMPP.protocol.client;
 using Xunit;
+using static GARVAVIK.Tests.UiThread;
 
 namespace GARVAVIK.Tests
 {
@@ -19,9 +20,6 @@ namespace GARVAVIK.Tests
     {
         const BindingFlags Any = BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance | BindingFlags.Static;
         static readonly Type Prog = typeof(FrmMain).Assembly.GetType("GARVAVIK.Program");
-        static Form pump;
-        /// <summary>Texts of the message boxes closed so far.</summary>
-        static readonly List<string> boxes = new List<string>();
 
         readonly StandIn.Server server;
         readonly string dir;
@@ -78,7 +76,7 @@ namespace GARVAVIK.Tests
                 foreach (AccountInfo ai in new[] { alice, bob, carol })
                     if (ai.ConnectionState != ConnectionState.Disconnected)
                         main.DisconnectService(ai);
-                foreach (Form f in Application.OpenForms.Cast<Form>().Where(f => f != pump).ToArray())
+                foreach (Form f in Application.OpenForms.Cast<Form>().Where(f => f != Pump).ToArray())
                     f.Dispose();
             });
             server.Stop();
@@ -95,55 +93,6 @@ namespace GARVAVIK.Tests
 
         static ConfigInfo Config { get { return (ConfigInfo)Prog.GetField("configInfo", Any).GetValue(null); } }
         static ContactStore Contacts { get { return (ContactStore)Prog.GetField("contact", Any).GetValue(null); } }
-
-        static void StartUi()
-        {
-            lock (boxes)
-            {
-                if (pump != null)
-                    return;
-                ManualResetEvent ready = new ManualResetEvent(false);
-                Thread t = new Thread(() =>
-                {
-                    pump = new Form();
-                    pump.Handle.ToString();
-                    // Message boxes are modal: closed (and their texts kept) as a user would.
-                    System.Windows.Forms.Timer closer = new System.Windows.Forms.Timer { Interval = 100 };
-                    closer.Tick += delegate
-                    {
-                        foreach (Form f in Application.OpenForms.Cast<Form>().Where(f => f.Modal).ToArray())
-                        {
-                            lock (boxes)
-                                boxes.Add(string.Join(" ", f.GetType().GetFields(Any).Where(x => x.FieldType == typeof(string))
-                                    .Select(x => (string)x.GetValue(f)).ToArray()));
-                            f.Close();
-                        }
-                    };
-                    closer.Start();
-                    ready.Set();
-                    Application.Run();
-                }) { IsBackground = true };
-                t.SetApartmentState(ApartmentState.STA);
-                t.Start();
-                ready.WaitOne();
-            }
-        }
-
-        static T Ui<T>(Func<T> f) { return (T)pump.Invoke(f); }
-        static void Ui(Action a) { pump.Invoke(a); }
-        static object Call(object o, string method, params object[] args)
-        {
-            return o.GetType().GetMethods(Any).First(m => m.Name == method && m.GetParameters().Length == args.Length).Invoke(o, args);
-        }
-        static object Get(object o, string field) { return o.GetType().GetField(field, Any).GetValue(o); }
-
-        static bool Wait(Func<bool> done)
-        {
-            for (DateTime end = DateTime.Now.AddSeconds(10); DateTime.Now < end; Thread.Sleep(50))
-                if (Ui(done))
-                    return true;
-            return false;
-        }
 
         ServiceGTalk SignIn(AccountInfo ai)
         {
@@ -182,10 +131,10 @@ namespace GARVAVIK.Tests
         [Fact]
         public void WrongPasswordShowsItsMessageAndLeavesTheAccountSignedOff()
         {
-            lock (boxes) boxes.Clear();
+            lock (Boxes) Boxes.Clear();
             carol.Password = "wrong";
             Ui(() => main.ConnectService(carol));
-            Assert.True(Wait(() => { lock (boxes) return boxes.Any(b => b.Contains("Wrong user or password") && b.Contains("\"carol\"")); }));
+            Assert.True(Wait(() => { lock (Boxes) return Boxes.Any(b => b.Contains("Wrong user or password") && b.Contains("\"carol\"")); }));
             Assert.True(Wait(() => carol.ConnectionState == ConnectionState.Disconnected && !main.chattingGTalkAccount.ContainsKey("carol")));
         }
 

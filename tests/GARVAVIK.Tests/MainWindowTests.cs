@@ -9,6 +9,7 @@ using System.Windows.Forms;
 using GARVAVIK.BaseModule;
 using Microsoft.Win32;
 using Xunit;
+using static GARVAVIK.Tests.UiThread;
 
 namespace GARVAVIK.Tests
 {
@@ -18,8 +19,6 @@ namespace GARVAVIK.Tests
         static readonly Type Prog = typeof(FrmMain).Assembly.GetType("GARVAVIK.Program");
         static readonly System.Configuration.ApplicationSettingsBase Settings = (System.Configuration.ApplicationSettingsBase)Prog.Assembly
             .GetType("GARVAVIK.Properties.Settings").GetProperty("Default").GetValue(null);
-        static Form pump;
-        static Thread pumpThread;
 
         readonly StandIn.Server server;
         readonly string dir, oldDir = Environment.CurrentDirectory;
@@ -30,14 +29,7 @@ namespace GARVAVIK.Tests
 
         public MainWindowTests()
         {
-            if (pump == null)
-            {
-                ManualResetEvent ready = new ManualResetEvent(false);
-                Thread t = pumpThread = new Thread(() => { pump = new Form(); IntPtr h = pump.Handle; ready.Set(); Application.Run(); }) { IsBackground = true };
-                t.SetApartmentState(ApartmentState.STA);
-                t.Start();
-                ready.WaitOne();
-            }
+            StartUi(false);   // the tests answer their own dialogs
             dir = Path.Combine(Path.GetTempPath(), "mainwindowtests" + Guid.NewGuid().ToString("N"));
             Directory.CreateDirectory(dir);
             string file = Path.Combine(dir, "accounts.txt");
@@ -78,7 +70,7 @@ namespace GARVAVIK.Tests
                 foreach (AccountInfo ai in new[] { alice, bob })
                     if (ai.ConnectionState != ConnectionState.Disconnected && main != null && !main.IsDisposed)
                         main.DisconnectService(ai);
-                foreach (Form f in Application.OpenForms.Cast<Form>().Where(f => f != pump).ToArray())
+                foreach (Form f in Application.OpenForms.Cast<Form>().Where(f => f != Pump).ToArray())
                     f.Dispose();
                 Settings["MenuCheck"] = 0;
                 Settings["MiShowOffline"] = 0;
@@ -93,22 +85,7 @@ namespace GARVAVIK.Tests
         static ContactStore Contacts { get { return (ContactStore)Prog.GetField("contact", Any).GetValue(null); } }
         static System.Collections.Specialized.StringCollection Groups { get { return (System.Collections.Specialized.StringCollection)Prog.GetField("GroupList", Any).GetValue(null); } }
 
-        static T Ui<T>(Func<T> f) { return (T)pump.Invoke(f); }
-        static void Ui(Action a) { pump.Invoke(a); }
-        static object Call(object o, string method, params object[] args)
-        {
-            return o.GetType().GetMethods(Any).First(m => m.Name == method && m.GetParameters().Length == args.Length).Invoke(o, args);
-        }
-        static T Get<T>(object o, string field) { return (T)o.GetType().GetField(field, Any).GetValue(o); }
         void Click(string handler) { Ui(() => Call(main, handler, main, EventArgs.Empty)); }
-
-        static bool Wait(Func<bool> done, int seconds = 10)
-        {
-            for (DateTime end = DateTime.Now.AddSeconds(seconds); DateTime.Now < end; Thread.Sleep(50))
-                if (Ui(done))
-                    return true;
-            return false;
-        }
 
         /// <summary>
         /// Runs a handler on the UI thread and answers, in turn, the modal forms it opens as soon as each is up
@@ -123,13 +100,13 @@ namespace GARVAVIK.Tests
             EventHandler check = null;
             check = (sender, e) =>
             {
-                if (Thread.CurrentThread != pumpThread)
+                if (Thread.CurrentThread != PumpThread)
                     return;
                 Form f = Application.OpenForms.Cast<Form>().FirstOrDefault(x => x.Modal && x.Visible && !done.Contains(x));
                 if (f != null)
                 {
                     done.Add(f);
-                    texts.Add(f.Text + ": " + string.Join(" ", f.GetType().GetFields(Any).Where(x => x.FieldType == typeof(string)).Select(x => (string)x.GetValue(f))));
+                    texts.Add(Texts(f));
                     answers[texts.Count - 1](f);
                 }
                 if (texts.Count == answers.Length || DateTime.Now > end)
@@ -166,12 +143,12 @@ namespace GARVAVIK.Tests
         }
 
         /// <summary>
-        /// The clients' last socket events go to the pump, not to a main window that is closed (an event already on
+        /// The clients' last socket events go to the pump form, not to a main window that is closed (an event already on
         /// its way to the window gets there while it is still open).
         /// </summary>
         void Unhook()
         {
-            Ui(() => clients.ForEach(c => typeof(LibYahoo.YahooClient).GetField("_syncObject", Any).SetValue(c, pump)));
+            Ui(() => clients.ForEach(c => typeof(LibYahoo.YahooClient).GetField("_syncObject", Any).SetValue(c, Pump)));
             Thread.Sleep(500);
         }
 

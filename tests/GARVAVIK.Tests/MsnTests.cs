@@ -8,6 +8,7 @@ using System.Reflection;
 using System.Threading;
 using System.Windows.Forms;
 using Xunit;
+using static GARVAVIK.Tests.UiThread;
 
 namespace GARVAVIK.Tests
 {
@@ -15,9 +16,6 @@ namespace GARVAVIK.Tests
     {
         const BindingFlags Any = BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance | BindingFlags.Static;
         static readonly Type Prog = typeof(FrmMain).Assembly.GetType("GARVAVIK.Program");
-        static Form pump;
-        /// <summary>Texts of the message boxes closed so far.</summary>
-        static readonly List<string> boxes = new List<string>();
 
         readonly StandIn.Server server;
         readonly string dir, oldDir, oldPathApp;
@@ -82,7 +80,7 @@ namespace GARVAVIK.Tests
                 foreach (AccountInfo ai in new[] { alice, bob, carol })
                     if (ai.ConnectionState != ConnectionState.Disconnected)
                         main.DisconnectService(ai);
-                foreach (Form f in Application.OpenForms.Cast<Form>().Where(f => f != pump).ToArray())
+                foreach (Form f in Application.OpenForms.Cast<Form>().Where(f => f != Pump).ToArray())
                     f.Dispose();
             });
             server.Stop();
@@ -93,55 +91,6 @@ namespace GARVAVIK.Tests
 
         static ConfigInfo Config { get { return (ConfigInfo)Prog.GetField("configInfo", Any).GetValue(null); } }
         static ContactStore Contacts { get { return (ContactStore)Prog.GetField("contact", Any).GetValue(null); } }
-
-        static void StartUi()
-        {
-            lock (boxes)
-            {
-                if (pump != null)
-                    return;
-                ManualResetEvent ready = new ManualResetEvent(false);
-                Thread t = new Thread(() =>
-                {
-                    pump = new Form();
-                    IntPtr handle = pump.Handle;
-                    // Message boxes are modal: closed (and their texts kept) as a user would.
-                    System.Windows.Forms.Timer closer = new System.Windows.Forms.Timer { Interval = 100 };
-                    closer.Tick += delegate
-                    {
-                        foreach (Form f in Application.OpenForms.Cast<Form>().Where(f => f.Modal).ToArray())
-                        {
-                            lock (boxes)
-                                boxes.Add(f.Text + ": " + string.Join(" ", f.GetType().GetFields(Any).Where(x => x.FieldType == typeof(string))
-                                    .Select(x => (string)x.GetValue(f)).ToArray()));
-                            f.Close();
-                        }
-                    };
-                    closer.Start();
-                    ready.Set();
-                    Application.Run();
-                }) { IsBackground = true };
-                t.SetApartmentState(ApartmentState.STA);
-                t.Start();
-                ready.WaitOne();
-            }
-        }
-
-        static T Ui<T>(Func<T> f) { return (T)pump.Invoke(f); }
-        static void Ui(Action a) { pump.Invoke(a); }
-        static object Call(object o, string method, params object[] args)
-        {
-            return o.GetType().GetMethods(Any).First(m => m.Name == method && m.GetParameters().Length == args.Length).Invoke(o, args);
-        }
-        static object Get(object o, string field) { return o.GetType().GetField(field, Any).GetValue(o); }
-
-        static bool Wait(Func<bool> done)
-        {
-            for (DateTime end = DateTime.Now.AddSeconds(10); DateTime.Now < end; Thread.Sleep(50))
-                if (Ui(done))
-                    return true;
-            return false;
-        }
 
         ServiceMSN SignIn(AccountInfo ai)
         {
@@ -192,9 +141,9 @@ namespace GARVAVIK.Tests
         [Fact]
         public void WrongPasswordShowsItsMessage()
         {
-            lock (boxes) boxes.Clear();
+            lock (Boxes) Boxes.Clear();
             Ui(() => main.ConnectService(carol));
-            Assert.True(Wait(() => { lock (boxes) return boxes.Any(b => b.Contains("Wrong user or password") && b.Contains("carol@hotmail.com")); }));
+            Assert.True(Wait(() => { lock (Boxes) return Boxes.Any(b => b.Contains("Wrong user or password") && b.Contains("carol@hotmail.com")); }));
             Assert.True(Wait(() => carol.ConnectionState == ConnectionState.Disconnected && !main.chattingMSNAccount.ContainsKey(carol.UserID)));
         }
 
@@ -218,13 +167,13 @@ namespace GARVAVIK.Tests
             Ui(() => { theirs().tabPageMSN.rtbInput.Text = "Hi Alice"; Call(theirs(), "sendMessage"); });
             Assert.True(Wait(() => history(mine).Contains("Hi Alice")), "alice's tab shows the reply");
             // Bob's idle switchboard drops: the next texts come in a new conversation, which his open tab takes over.
-            lock (boxes) boxes.Clear();
+            lock (Boxes) Boxes.Clear();
             Ui(() => ((MSNLibrary.Conversation)Get(theirs(), "conversation")).SwitchboardProcessor.Disconnect());
             Ui(() => { mine.tabPageMSN.rtbInput.Text = "Again"; Call(mine, "sendMessage"); });
             Assert.True(Wait(() => history(theirs()).Contains("Again")));
             Ui(() => { mine.tabPageMSN.rtbInput.Text = "Once more"; Call(mine, "sendMessage"); });
             Assert.True(Wait(() => history(theirs()).Contains("Once more")));
-            lock (boxes) Assert.Empty(boxes);
+            lock (Boxes) Assert.Empty(Boxes);
 
             string[] log = Directory.GetFiles(Path.Combine(dir, "Messages", "MSN", "alice", "bob"));
             Assert.Single(log);

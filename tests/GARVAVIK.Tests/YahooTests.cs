@@ -9,6 +9,7 @@ using System.Windows.Forms;
 using GARVAVIK.Services;
 using Microsoft.Win32;
 using Xunit;
+using static GARVAVIK.Tests.UiThread;
 
 namespace GARVAVIK.Tests
 {
@@ -16,9 +17,6 @@ namespace GARVAVIK.Tests
     {
         const BindingFlags Any = BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance | BindingFlags.Static;
         static readonly Type Prog = typeof(FrmMain).Assembly.GetType("GARVAVIK.Program");
-        static Form pump;
-        /// <summary>Texts of the modal boxes closed so far.</summary>
-        static readonly List<string> boxes = new List<string>();
         /// <summary>Text typed into the status message dialog before OK.</summary>
         static string statusText;
 
@@ -30,6 +28,16 @@ namespace GARVAVIK.Tests
 
         public YahooTests()
         {
+            // The status message gets its text and OK; add requests wait for the test; other boxes are closed.
+            UiThread.Answer = f =>
+            {
+                if (f is FrmAvailableMessage)
+                {
+                    ((FrmAvailableMessage)f).txtAvaMess.Text = statusText;
+                    f.DialogResult = DialogResult.OK;
+                }
+                return f is FrmAvailableMessage || f is FrmAddRequest;
+            };
             StartUi();
             dir = Path.Combine(Path.GetTempPath(), "yahootests" + Guid.NewGuid().ToString("N"));
             Directory.CreateDirectory(dir);
@@ -80,14 +88,14 @@ namespace GARVAVIK.Tests
 
         public void Dispose()
         {
-            // The clients' last socket events go to the pump, not to the main form disposed below.
-            Ui(() => clients.ForEach(c => typeof(LibYahoo.YahooClient).GetField("_syncObject", Any).SetValue(c, pump)));
+            // The clients' last socket events go to the pump form, not to the main form disposed below.
+            Ui(() => clients.ForEach(c => typeof(LibYahoo.YahooClient).GetField("_syncObject", Any).SetValue(c, Pump)));
             Ui(() =>
             {
                 foreach (AccountInfo ai in new[] { alice, bob, carol, dave, eve, hanako, taro })
                     if (ai.ConnectionState != ConnectionState.Disconnected)
                         main.DisconnectService(ai);
-                foreach (Form f in Application.OpenForms.Cast<Form>().Where(f => f != pump).ToArray())
+                foreach (Form f in Application.OpenForms.Cast<Form>().Where(f => f != Pump).ToArray())
                     f.Dispose();
             });
             server.Stop();
@@ -97,65 +105,9 @@ namespace GARVAVIK.Tests
         static ConfigInfo Config { get { return (ConfigInfo)Prog.GetField("configInfo", Any).GetValue(null); } }
         static ContactStore Contacts { get { return (ContactStore)Prog.GetField("contact", Any).GetValue(null); } }
 
-        static void StartUi()
-        {
-            lock (boxes)
-            {
-                if (pump != null)
-                    return;
-                ManualResetEvent ready = new ManualResetEvent(false);
-                Thread t = new Thread(() =>
-                {
-                    pump = new Form();
-                    IntPtr handle = pump.Handle;
-                    // Modal boxes are answered as a user would: the status message gets its text and OK, add requests wait
-                    // for the test, the others are closed (their texts kept).
-                    System.Windows.Forms.Timer closer = new System.Windows.Forms.Timer { Interval = 100 };
-                    closer.Tick += delegate
-                    {
-                        foreach (Form f in Application.OpenForms.Cast<Form>().Where(f => f.Modal && !(f is FrmAddRequest)).ToArray())
-                        {
-                            if (f is FrmAvailableMessage)
-                            {
-                                ((FrmAvailableMessage)f).txtAvaMess.Text = statusText;
-                                f.DialogResult = DialogResult.OK;
-                                continue;
-                            }
-                            lock (boxes)
-                                boxes.Add(f.Text + ": " + string.Join(" ", f.GetType().GetFields(Any).Where(x => x.FieldType == typeof(string))
-                                    .Select(x => (string)x.GetValue(f)).ToArray()));
-                            f.Close();
-                        }
-                    };
-                    closer.Start();
-                    ready.Set();
-                    Application.Run();
-                }) { IsBackground = true };
-                t.SetApartmentState(ApartmentState.STA);
-                t.Start();
-                ready.WaitOne();
-            }
-        }
-
-        static T Ui<T>(Func<T> f) { return (T)pump.Invoke(f); }
-        static void Ui(Action a) { pump.Invoke(a); }
-        static object Call(object o, string method, params object[] args)
-        {
-            return o.GetType().GetMethods(Any).First(m => m.Name == method && m.GetParameters().Length == args.Length).Invoke(o, args);
-        }
-        static object Get(object o, string field) { return o.GetType().GetField(field, Any).GetValue(o); }
-
-        static bool Wait(Func<bool> done)
-        {
-            for (DateTime end = DateTime.Now.AddSeconds(10); DateTime.Now < end; Thread.Sleep(50))
-                if (Ui(done))
-                    return true;
-            return false;
-        }
-
         static bool Box(string text)
         {
-            return Wait(() => { lock (boxes) return boxes.Any(b => b.Contains(text)); });
+            return Wait(() => { lock (Boxes) return Boxes.Any(b => b.Contains(text)); });
         }
 
         void SignIn(params AccountInfo[] ais)
@@ -216,7 +168,7 @@ namespace GARVAVIK.Tests
             ListView result = (ListView)Get(find, "lvResult");
             Assert.True(Wait(() => result.Items.Count == 1 && result.Items[0].Text == id), "profile of " + id + " found");
             // Not waited for: the "added" box may still be open when the add request (same program) comes.
-            pump.BeginInvoke((Action)(() =>
+            Pump.BeginInvoke((Action)(() =>
             {
                 result.Items[0].Selected = true;
                 Call(find, "btAddFromList_Click", null, EventArgs.Empty);
@@ -254,7 +206,7 @@ namespace GARVAVIK.Tests
         [Fact]
         public void WrongPasswordShowsIncorrectScreenNameOrPassword()
         {
-            lock (boxes) boxes.Clear();
+            lock (Boxes) Boxes.Clear();
             Ui(() => main.ConnectService(eve));
             Assert.True(Box("Incorrect screen name or password"));
             Assert.True(Wait(() => eve.ConnectionState == ConnectionState.Disconnected && !main.chattingYahooAccount.ContainsKey("eve")));
@@ -329,7 +281,7 @@ namespace GARVAVIK.Tests
             Answer("dave", true);   // dave asks back when he accepts
             Assert.True(Wait(() => Node(dave, "alice") != null && Node(dave, "alice").ImageKey == "Yahoo_online"), "dave sees alice");
 
-            lock (boxes) boxes.Clear();
+            lock (Boxes) Boxes.Clear();
             FindAndAdd(bob, "dave");
             Assert.True(Wait(() => Node(bob, "dave") != null));
             Answer("bob", false);

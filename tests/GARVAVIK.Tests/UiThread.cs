@@ -1,0 +1,80 @@
+// The UI thread that the main-window and network test classes make and drive FrmMain on: a hidden form's message loop on an STA
+// thread, with the helpers that run code there, call private members and wait.
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using System.Reflection;
+using System.Threading;
+using System.Windows.Forms;
+
+namespace GARVAVIK.Tests
+{
+    static class UiThread
+    {
+        const BindingFlags Any = BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance | BindingFlags.Static;
+        public static Form Pump;
+        public static Thread PumpThread;
+        /// <summary>Caption and texts of the modal boxes closed so far.</summary>
+        public static readonly List<string> Boxes = new List<string>();
+        /// <summary>Answers a modal box itself (true) before it would be closed.</summary>
+        public static Func<Form, bool> Answer = f => false;
+
+        /// <summary>Starts the thread once; with closeBoxes, modal boxes are closed (their texts kept) as a user would.</summary>
+        public static void StartUi(bool closeBoxes = true)
+        {
+            lock (Boxes)
+            {
+                if (Pump != null)
+                    return;
+                ManualResetEvent ready = new ManualResetEvent(false);
+                PumpThread = new Thread(() =>
+                {
+                    Pump = new Form();
+                    IntPtr handle = Pump.Handle;
+                    System.Windows.Forms.Timer closer = new System.Windows.Forms.Timer { Interval = 100 };
+                    closer.Tick += delegate
+                    {
+                        foreach (Form f in Application.OpenForms.Cast<Form>().Where(f => f.Modal).ToArray())
+                        {
+                            if (Answer(f))
+                                continue;
+                            lock (Boxes)
+                                Boxes.Add(Texts(f));
+                            f.Close();
+                        }
+                    };
+                    if (closeBoxes)
+                        closer.Start();
+                    ready.Set();
+                    Application.Run();
+                }) { IsBackground = true };
+                PumpThread.SetApartmentState(ApartmentState.STA);
+                PumpThread.Start();
+                ready.WaitOne();
+            }
+        }
+
+        /// <summary>"caption: " and the form's string fields.</summary>
+        public static string Texts(Form f)
+        {
+            return f.Text + ": " + string.Join(" ", f.GetType().GetFields(Any).Where(x => x.FieldType == typeof(string)).Select(x => (string)x.GetValue(f)));
+        }
+
+        public static T Ui<T>(Func<T> f) { return (T)Pump.Invoke(f); }
+        public static void Ui(Action a) { Pump.Invoke(a); }
+        public static object Call(object o, string method, params object[] args)
+        {
+            return o.GetType().GetMethods(Any).First(m => m.Name == method && m.GetParameters().Length == args.Length).Invoke(o, args);
+        }
+        public static object Get(object o, string field) { return o.GetType().GetField(field, Any).GetValue(o); }
+        public static T Get<T>(object o, string field) { return (T)Get(o, field); }
+
+        public static bool Wait(Func<bool> done, int seconds = 10)
+        {
+            for (DateTime end = DateTime.Now.AddSeconds(seconds); DateTime.Now < end; Thread.Sleep(50))
+                if (Ui(done))
+                    return true;
+            return false;
+        }
+    }
+}
