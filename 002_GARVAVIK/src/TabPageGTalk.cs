@@ -270,7 +270,7 @@ namespace GARVAVIK
                 gtalkConnection.Send(msg);
 
                 this.tabPageGTalk.AddSendMessage(conversation.To.User, this.tabPageGTalk.BodyHtmlInput);
-                this.tabPageGTalk.SaveLogFile("<b><font color=Gray>" + conversation.To.User + "(" + DateTime.Now.ToString() + ") :</font>  </b>" + this.tabPageGTalk.BodyHtmlInput + "<br>", conversation.To.User, conversation.From.User);
+                this.tabPageGTalk.SaveLogLine(conversation.To.User, this.tabPageGTalk.BodyHtmlInput, true, conversation.To.User, conversation.From.User);
                 this.tabPageGTalk.Clear();
                 this.tabPageGTalk.setFont();
             }
@@ -299,7 +299,7 @@ namespace GARVAVIK
                 }
 
                 tabPageGTalk.AddReceivedMessage(conversation.From.User, tabPageGTalk.FontHTML + System.Net.WebUtility.HtmlEncode(msg.Body.ToString()));
-                tabPageGTalk.SaveLogFile("<font color=blue><b>" + conversation.From.User + "(" + DateTime.Now.ToString() + ") : </font> </b>" + System.Net.WebUtility.HtmlEncode(msg.Body.ToString()) + "<br>", conversation.To.User, conversation.From.User);
+                tabPageGTalk.SaveLogLine(conversation.From.User, System.Net.WebUtility.HtmlEncode(msg.Body.ToString()), false, conversation.To.User, conversation.From.User);
             }
 
             catch (Exception ex)
@@ -321,7 +321,7 @@ namespace GARVAVIK
             try
             {
                 tabPageGTalk.AddReceivedMessage(conversation.From.User, tabPageGTalk.FontHTML + System.Net.WebUtility.HtmlEncode(msg.Body.ToString()));
-                tabPageGTalk.SaveLogFile("<font color=blue><b>" + conversation.From.User + "(" + DateTime.Now.ToString() + ") : </font> </b>" + System.Net.WebUtility.HtmlEncode(msg.Body.ToString()) + "<br>", conversation.To.User, conversation.From.User);
+                tabPageGTalk.SaveLogLine(conversation.From.User, System.Net.WebUtility.HtmlEncode(msg.Body.ToString()), false, conversation.To.User, conversation.From.User);
                 tabPageGTalk.SetStatusOnline(false);
             }
             catch (Exception ex)

@@ -165,7 +165,7 @@ namespace GARVAVIK
                 // The message is echoed locally and the box cleared before the network send, so a
                 // send that throws is only logged while the echo stays.
                 tabpageSkype.AddSendMessage(skypeUser, msg);
-                tabpageSkype.SaveLogFile("<b><font color=Gray>" + skypeUser + "(" + DateTime.Now.ToString() + ") :</font>  </b>" + tabpageSkype.GetTextBody("Skype", msg, true) + "<br>", skypeChat.CurrentUserHandle, friendHandle);
+                tabpageSkype.SaveLogLine(skypeUser, tabpageSkype.GetTextBody("Skype", msg, true), true, skypeChat.CurrentUserHandle, friendHandle);
                 tabpageSkype.Clear();
                 tabpageSkype.setFont();
 
@@ -206,7 +206,7 @@ namespace GARVAVIK
                 if (body.Length > 0)
                 {
                     tabpageSkype.AddReceivedMessage(userFriend, body);
-                    tabpageSkype.SaveLogFile("<font color=blue><b>" + userFriend + "(" + DateTime.Now.ToString() + ") : </font> </b>" + tabpageSkype.GetTextBody("Skype", body, true) + "<br>", skypeChat.CurrentUserHandle, friendHandle);
+                    tabpageSkype.SaveLogLine(userFriend, tabpageSkype.GetTextBody("Skype", body, true), false, skypeChat.CurrentUserHandle, friendHandle);
                     // Marking the message read makes a second delivery of it return early.
                     msg.Status = SkypeChatMessageStatus.cmsRead;
                 }

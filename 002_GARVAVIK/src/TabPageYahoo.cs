@@ -250,7 +250,7 @@ namespace GARVAVIK
                 #endregion
 
                 tabpageYahoo.AddSendMessage(buddyTo, tabpageYahoo.FontHTML + message);
-                tabpageYahoo.SaveLogFile("<b><font color=Gray>" + buddyTo + "(" + DateTime.Now.ToString() + ") :</font>  </b>" + tabpageYahoo.GetTextBody(_service, " " + message, true) + "<br>", buddyTo, buddyFrom);
+                tabpageYahoo.SaveLogLine(buddyTo, tabpageYahoo.GetTextBody(_service, " " + message, true), true, buddyTo, buddyFrom);
 
                 message = tabpageYahoo.BodyHtmlInputFontYahoo(tabpageYahoo.FontHTML) +
                     tabpageYahoo.messageYahooText + message.Trim().Replace("<BR>", "");
@@ -322,7 +322,7 @@ namespace GARVAVIK
                 }
 
                 tabpageYahoo.AddReceivedMessage(buddyFrom, messageT);
-                tabpageYahoo.SaveLogFile("<font color=blue><b>" + buddyFrom + "(" + DateTime.Now.ToString() + ") : </font> </b>" + messageT + "<br>", buddyTo, buddyFrom);
+                tabpageYahoo.SaveLogLine(buddyFrom, messageT, false, buddyTo, buddyFrom);
             }
             catch (Exception ex)
             {

@@ -211,6 +211,14 @@ namespace GARVAVIK
             }
         }
 
+        /// <summary>Logs one chat line: the sender and the time, grey when sent and blue when received, then the message.</summary>
+        public void SaveLogLine(string from, string html, bool sent, string account, string contact)
+        {
+            string head = sent ? "<b><font color=Gray>" + from + "(" + DateTime.Now.ToString() + ") :</font>  </b>"
+                : "<font color=blue><b>" + from + "(" + DateTime.Now.ToString() + ") : </font> </b>";
+            SaveLogFile(head + html + "<br>", account, contact);
+        }
+
         /// <summary>Adds a line "from (time):" and the message as text; an empty from adds a notice only.</summary>
         private void AddHistory(string from, string html, Color headColor, Color bodyColor)
         {

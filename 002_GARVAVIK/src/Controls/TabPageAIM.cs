@@ -241,7 +241,7 @@ namespace GARVAVIK.Controls
                 }
                 tabPageAIM.setFont();
                 this.tabPageAIM.AddSendMessage(screenName, tabPageAIM.BodyHtmlInput);
-                this.tabPageAIM.SaveLogFile("<b><font color=Gray>" + screenName + "(" + DateTime.Now.ToString() + ") :</font>  </b>" + tabPageAIM.BodyHtmlInput + "<br>", screenName, screenNameBuddy);
+                this.tabPageAIM.SaveLogLine(screenName, tabPageAIM.BodyHtmlInput, true, screenName, screenNameBuddy);
                 string textMessage = tabPageAIM.FontHTML
                     + tabPageAIM.GetTextBody("AIM", "" + tabPageAIM.BodyHtmlInput,false).Replace("&nbsp;", " ");
                 this.tabPageAIM.Clear();
@@ -262,7 +262,7 @@ namespace GARVAVIK.Controls
             try
             {
                 this.tabPageAIM.AddReceivedMessage(from,message);
-                this.tabPageAIM.SaveLogFile("<font color=blue><b>" + from + "(" + DateTime.Now.ToString() + ") : </font> </b>" + message + "<br>", screenName, screenNameBuddy);
+                this.tabPageAIM.SaveLogLine(from, message, false, screenName, screenNameBuddy);
                 this.tabPageAIM.SetStatusOnline(false);
             }
             catch (Exception ex)

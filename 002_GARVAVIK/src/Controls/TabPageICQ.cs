@@ -152,7 +152,7 @@ namespace GARVAVIK.Controls
                 string text = this.tabPageICQ.rtbInput.Text;
                 this.tabPageICQ.setFont();
                 this.tabPageICQ.AddSendMessage(this.displayName, this.tabPageICQ.BodyHtmlInput);
-                this.tabPageICQ.SaveLogFile("<b><font color=Gray>" + this.displayName + "(" + DateTime.Now.ToString() + ") :</font>  </b>" + this.tabPageICQ.BodyHtmlInput + "<br>", this.screenName, this.screenNameBuddy);
+                this.tabPageICQ.SaveLogLine(this.displayName, this.tabPageICQ.BodyHtmlInput, true, this.screenName, this.screenNameBuddy);
                 this.tabPageICQ.Clear();
                 this.tabPageICQ.setFont();
                 this.timer.Stop();
@@ -171,7 +171,7 @@ namespace GARVAVIK.Controls
             try
             {
                 this.tabPageICQ.AddReceivedMessage(from, message);
-                this.tabPageICQ.SaveLogFile("<font color=blue><b>" + from + "(" + DateTime.Now.ToString() + ") : </font> </b>" + message + "<br>", this.screenName, this.screenNameBuddy);
+                this.tabPageICQ.SaveLogLine(from, message, false, this.screenName, this.screenNameBuddy);
                 this.tabPageICQ.SetStatusOnline(false);
             }
             catch (Exception ex)
