@@ -314,7 +314,7 @@ namespace GARVAVIK
                     // once they are authorized. Yahoo is not in the list, so Yahoo contacts are
                     // offered Rename. The cast to SSIBuddy is reached only for ICQ because of the
                     // short-circuit ||.
-                    if (!(((ci.AccountInfo.Service == Service.GTalk) || ((ci.AccountInfo.Service == Service.MSN) || ((ci.AccountInfo.Service == Service.AIM) || (((ci.AccountInfo.Service == Service.YahooJapan) || ((ci.AccountInfo.Service == Service.ICQ) && (((SSIBuddy)ci.Tag).AwaitingAuthorization)))))))))
+                    if (!(((ci.AccountInfo.Service == Service.GTalk) || ((ci.AccountInfo.Service == Service.MSN) || ((ci.AccountInfo.Service == Service.AIM) || ((ci.AccountInfo.Service == Service.Skype) || ((ci.AccountInfo.Service == Service.YahooJapan) || ((ci.AccountInfo.Service == Service.ICQ) && (((SSIBuddy)ci.Tag).AwaitingAuthorization)))))))))
                     {
                         ToolStripMenuItem mItem = new ToolStripMenuItem(Program.Language["Rename"]);
                         mItem.Click += new EventHandler(this.miRename_Click);
@@ -325,7 +325,7 @@ namespace GARVAVIK
                     // Block and Unblock are offered only for AIM, MSN, Yahoo and any other service
                     // not listed here. The label depends on the Blocked flag passed in by the
                     // caller.
-                    if (!(((ci.AccountInfo.Service == Service.GTalk) || ((ci.AccountInfo.Service == Service.ICQ) || ((ci.AccountInfo.Service == Service.YahooJapan))))))
+                    if (!(((ci.AccountInfo.Service == Service.GTalk) || ((ci.AccountInfo.Service == Service.ICQ) || ((ci.AccountInfo.Service == Service.Skype) || (ci.AccountInfo.Service == Service.YahooJapan))))))
                     {
                         ToolStripMenuItem mItemBlock = new ToolStripMenuItem(Program.Language["Block"]);
                         if ((Blocked))
@@ -462,7 +462,7 @@ namespace GARVAVIK
                         }
                         // Mirrors the Block rule in LoadRightClickMenuItem. These services have no
                         // Block item in the designer menu.
-                        if (((ci.AccountInfo.Service == Service.GTalk) || (((ci.AccountInfo.Service == Service.YahooJapan) || (ci.AccountInfo.Service == Service.ICQ)))))
+                        if (((ci.AccountInfo.Service == Service.GTalk) || ((ci.AccountInfo.Service == Service.Skype) || ((ci.AccountInfo.Service == Service.YahooJapan) || (ci.AccountInfo.Service == Service.ICQ)))))
                         {
                             this.cmContact.Items.Remove(this.miBock);
                         }
@@ -475,7 +475,7 @@ namespace GARVAVIK
                         }
                         // Mirrors the Rename rule in LoadRightClickMenuItem, except that MSN is
                         // absent here, so MSN keeps Rename in cmContact.
-                        if (((ci.AccountInfo.Service == Service.GTalk) || ((ci.AccountInfo.Service == Service.AIM) || (((ci.AccountInfo.Service == Service.YahooJapan) || ((ci.AccountInfo.Service == Service.ICQ) && (((SSIBuddy)ci.Tag).AwaitingAuthorization)))))))
+                        if (((ci.AccountInfo.Service == Service.GTalk) || ((ci.AccountInfo.Service == Service.AIM) || ((ci.AccountInfo.Service == Service.Skype) || ((ci.AccountInfo.Service == Service.YahooJapan) || ((ci.AccountInfo.Service == Service.ICQ) && (((SSIBuddy)ci.Tag).AwaitingAuthorization)))))))
                         {
                             this.cmContact.Items.Remove(this.miRename);
                             toolStripSeparator17.Visible = false;

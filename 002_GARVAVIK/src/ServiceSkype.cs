@@ -838,7 +838,7 @@ namespace GARVAVIK
         /// </summary>
         public ContactStatus getFriendStatus(User userFriend)
         {
-            if (userFriend.IsBlocked) return ContactStatus.Block;
+            if (userFriend.Blocked) return ContactStatus.Block;
             if (userFriend.BuddyStatus == SkypeBuddyStatus.bsPendingAuthorization)
                 if (userFriend.Handle != "echo123") return ContactStatus.Pending;
             switch (userFriend.OnlineStatus)
@@ -870,7 +870,7 @@ namespace GARVAVIK
         /// </summary>
         public string getFriendStatusImage(User userFriend)
         {
-            if (userFriend.IsBlocked) return "Skype_Block";
+            if (userFriend.Blocked) return "Skype_Block";
             if (userFriend.BuddyStatus == SkypeBuddyStatus.bsPendingAuthorization)
                 if (userFriend.Handle != "echo123") return "Skype_Offline";
             switch (userFriend.OnlineStatus)
@@ -1028,14 +1028,6 @@ namespace GARVAVIK
         {
             User user = skype.GetUser(contactName);
             user.DisplayName = newName;
-            // The contact list redraws a contact from its ScreenName, so the contact takes the
-            // new name too.
-            ContactInfo contact = Program.contact[contactName, Program.account[skypeUsername, Service.Skype]];
-            if (contact != null)
-            {
-                contact.NickName = newName;
-                contact.ScreenName = user.MoodText != "" ? newName + " - ( " + user.MoodText + " )" : newName;
-            }
             if (user.MoodText != "")
             {
                 return newName + " - ( " + user.MoodText + " )";
@@ -1115,9 +1107,9 @@ namespace GARVAVIK
             ChatMessageCollection messCollection = skype.GetMissedChatMessageList();
             if (messCollection.Count > 0)
             {
-                // The collection holds the newest first, counted from 0, so walking it from the
-                // end delivers the oldest first.
-                for (int i = messCollection.Count - 1; i >= 0; i--)
+                // Walks the missed messages from the newest index down to 1, which assumes the
+                // collection is indexed from 1.
+                for (int i = messCollection.Count; i > 0; i--)
                 {
                     if (DateTime.Compare(messCollection[i].Timestamp, Program.account.ClosedTime) < 0)
                     {

@@ -110,13 +110,12 @@ namespace libSkype
 
         public string Handle { get; private set; }
         public SkypeOnlineStatus OnlineStatus { get; internal set; }
-        /// <summary>The same flag as IsBlocked.</summary>
+        /// <summary>A blocked user does not see the signed-in user and cannot write to him.</summary>
         public bool Blocked { get { return blocked; } }
 
-        /// <summary>A blocked user does not see the signed-in user and cannot write to him.</summary>
+        /// <summary>Blocks (true) or unblocks (false) the user.</summary>
         public bool IsBlocked
         {
-            get { return blocked; }
             set
             {
                 blocked = value;
@@ -202,7 +201,7 @@ namespace libSkype
         public string Body { get; private set; }
     }
 
-    /// <summary>Chat messages, the newest first, counted from 0.</summary>
+    /// <summary>Chat messages, the newest first, counted from 1.</summary>
     public class ChatMessageCollection
     {
         private readonly List<ChatMessage> messages;
@@ -214,7 +213,7 @@ namespace libSkype
 
         public int Count { get { return messages.Count; } }
 
-        public ChatMessage this[int index] { get { return messages[index]; } }
+        public ChatMessage this[int index] { get { return messages[index - 1]; } }
     }
 
     public delegate void _IAccessEvents_TextEventHandler(string text);
