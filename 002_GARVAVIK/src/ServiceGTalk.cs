@@ -187,6 +187,12 @@ namespace GARVAVIK
 
         private void gtalkConnection_OnRosterItem(object sender, RosterItem item)
         {
+            if (formMain.InvokeRequired)
+            {
+                // Program.contact is shared by every account's connection thread.
+                formMain.BeginInvoke(new XmppClientConnection.RosterHandler(gtalkConnection_OnRosterItem), new object[] { sender, item });
+                return;
+            }
             // Only contacts with a two-way subscription enter the shared list. Pending or
             // one-sided entries are skipped until they become mutual.
             if (item.Subscription != SubscriptionType.both)
@@ -228,6 +234,12 @@ namespace GARVAVIK
 
         private void gtalkConnection_OnRosterEnd(object sender)
         {
+            if (formMain.InvokeRequired)
+            {
+                // Follows the roster items posted before it, so they still see firstTime.
+                formMain.BeginInvoke(new ObjectHandler(gtalkConnection_OnRosterEnd), new object[] { sender });
+                return;
+            }
             formMain.BeginInvoke(new CreateNodeDelegate(CreateNode), 0);
             this.SetStatus(ShowType.NONE, "");
             // This must follow the BeginInvoke above. Otherwise roster items still arriving on the
@@ -434,10 +446,9 @@ namespace GARVAVIK
                 formMain.BeginInvoke(new XmppClientConnection.MessageHandler(gtalkConnection_OnMessage), new object[] { sender, msg });
                 return;
             }
-            // Messages carrying a data form element are ignored entirely, and chat states without
-            // a body open no tab (an open tab's grabber shows them).
+            // Messages carrying a data form element are ignored entirely.
             Element data = msg.SelectSingleElement(typeof(Data));
-            if (data == null && msg.Body != null)
+            if (data == null)
             {
                 // Normal-type messages without an active chat state are treated as offline
                 // messages. They go to the contact's tab, which is created if missing, and are

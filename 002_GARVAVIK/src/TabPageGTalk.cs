@@ -62,7 +62,7 @@ namespace GARVAVIK
         }
         private System.ComponentModel.IContainer components = null;
 
-        private bool firstOfflineChat = true, firstOfflineMessage = true, composing = false;
+        private bool firstOfflineChat = true, firstOfflineMessage = true;
 
         /// <summary>
         /// contructor class
@@ -87,7 +87,6 @@ namespace GARVAVIK
                 tabPageGTalk.btSend.Click += new EventHandler(btSend_Click);
                 tabPageGTalk.btSend.Enabled = false;
                 tabPageGTalk.rtbInput.KeyDown += new KeyEventHandler(rtbInput_KeyDown);
-                tabPageGTalk.rtbInput.TextChanged += new EventHandler(rtbInput_TextChanged);
 
                 this.Title = conversation.From.User + " (GTalk)";
 
@@ -138,29 +137,6 @@ namespace GARVAVIK
             catch (Exception ex)
             {
                 Program.SaveExceptionError("rtbInput_KeyDown(object sender, KeyEventArgs e)", "TabPageGTalk", ex.ToString());
-            }
-        }
-
-        /// <summary>
-        /// Tells the contact "composing" when text is typed into the empty box, and "active" when
-        /// the box is emptied again without sending.
-        /// </summary>
-        void rtbInput_TextChanged(object sender, EventArgs e)
-        {
-            try
-            {
-                if (composing == (tabPageGTalk.rtbInput.Text.Length > 0))
-                    return;
-                composing = !composing;
-                Message state = new Message();
-                state.Type = MessageType.chat;
-                state.To = conversation.From;
-                state.Chatstate = composing ? Chatstate.composing : Chatstate.active;
-                gtalkConnection.Send(state);
-            }
-            catch (Exception ex)
-            {
-                Program.SaveExceptionError("rtbInput_TextChanged(object sender, EventArgs e)", "TabPageGTalk", ex.ToString());
             }
         }
 
@@ -262,8 +238,6 @@ namespace GARVAVIK
                 msg.Type = MessageType.chat;
                 msg.To = conversation.From;
                 msg.Body = body;
-                msg.Chatstate = Chatstate.active;
-                composing = false;
 
                 // The body is sent as plain text. The local view shows the formatted HTML of the
                 // input instead.
@@ -311,10 +285,8 @@ namespace GARVAVIK
 
         public  void incomingMessage(Message msg)
         {
-            // Errors, "gone" chat states and messages without a body are not shown as messages; a
-            // body-less "composing" shows the typing notice, any other chat state clears it.
-            if (msg.Body == null && msg.Type != MessageType.error)
-                tabPageGTalk.SetStatusOnline(msg.Chatstate == Chatstate.composing);
+            // Errors, "gone" chat states and messages without a body, such as typing states, are
+            // not shown.
             if (msg.Type == MessageType.error || msg.Chatstate == Chatstate.gone || msg.Body == null)
                 return;
 

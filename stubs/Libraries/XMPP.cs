@@ -147,12 +147,7 @@ namespace XMPP
         {
             if (client == null) return;
             if (e is XMPP.protocol.client.Message m)
-            {
-                if (m.Body != null)
-                    client.Message(m.To.Bare, m.Body);
-                else
-                    client.Typing(m.To.Bare, m.Chatstate == Chatstate.composing);
-            }
+                client.Message(m.To.Bare, m.Body);
             else if (e is Presence p)
             {
                 if (p.Type == PresenceType.subscribe)
@@ -252,16 +247,10 @@ namespace XMPP
                         RaisePresence(id);
                     break;
                 case "MSG":
-                case "TYPING":
                     XMPP.protocol.client.Message m = new XMPP.protocol.client.Message();
                     m.From = new Jid(id);
-                    if (cmd == "MSG")
-                    {
-                        m.Body = f[1];
-                        m.Chatstate = Chatstate.active;
-                    }
-                    else
-                        m.Chatstate = f[1] == "1" ? Chatstate.composing : Chatstate.paused;
+                    m.Body = f[1];
+                    m.Chatstate = Chatstate.active;
                     RaiseMessage(m);
                     break;
                 case "ADDREQ":
@@ -512,5 +501,5 @@ namespace XMPP.protocol.x.data
 
 namespace XMPP.protocol.extensions.chatstates
 {
-    public enum Chatstate { None, active, composing, paused, gone }
+    public enum Chatstate { None, active, gone }
 }

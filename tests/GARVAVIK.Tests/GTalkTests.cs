@@ -139,7 +139,7 @@ namespace GARVAVIK.Tests
         }
 
         [Fact]
-        public void ChatBothWaysFromTheContactListWithChatStates()
+        public void ChatBothWaysFromTheContactList()
         {
             SignIn(alice);
             SignIn(bob);
@@ -150,14 +150,10 @@ namespace GARVAVIK.Tests
             Ui(() => { mine.tabPageGTalk.rtbInput.Text = "Hello Bob"; Call(mine, "sendMessage"); });
             Func<TabPageGTalk> theirs = () => (TabPageGTalk)conv.tabConversation.Items["bob@gmail.comalice@gmail.com"];
             Func<TabPageGTalk, string> history = t => ((RichTextBox)Get(t.tabPageGTalk, "rtbHistory")).Text;
-            Func<TabPageGTalk, string> typing = t => ((Label)Get(t.tabPageGTalk, "lblStatus")).Text;
             Assert.True(Wait(() => conv.tabConversation.Items.ContainsKey("bob@gmail.comalice@gmail.com") && history(theirs()).Contains("Hello Bob")));
 
-            // Typing shows "composing" on the other side; the message clears it.
-            Ui(() => theirs().tabPageGTalk.rtbInput.Text = "Hi");
-            Assert.True(Wait(() => typing(mine).Contains("is typing")), "alice sees bob typing");
-            Ui(() => Call(theirs(), "sendMessage"));
-            Assert.True(Wait(() => history(mine).Contains("Hi") && typing(mine) == ""));
+            Ui(() => { theirs().tabPageGTalk.rtbInput.Text = "Hi"; Call(theirs(), "sendMessage"); });
+            Assert.True(Wait(() => history(mine).Contains("Hi")));
             Assert.Contains("Hello Bob", Ui(() => history(mine)));
             // Both sides log the chat where View log reads it.
             foreach (string log in new[] { Path.Combine("Messages", "GTalk", "alice", "bob"), Path.Combine("Messages", "GTalk", "bob", "alice") })
