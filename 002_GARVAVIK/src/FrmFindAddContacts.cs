@@ -353,10 +353,10 @@ namespace GARVAVIK
                                         lvResult.Columns[3].Width = 85;
                                         lvResult.Columns[3].Text = Program.Language["City"];
                                     }
-                                    else
-                                    {
-                                        lvResult.Items.Add(Program.Language["ThereAreNoResult"]);
-                                    }
+                                }
+                                else
+                                {
+                                    lvResult.Items.Add(Program.Language["ThereAreNoResult"]);
                                 }
                             }
                             catch (Exception ex)

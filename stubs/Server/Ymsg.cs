@@ -1,4 +1,4 @@
-// Stand-in for the Yahoo and Yahoo Japan pager servers: YMSG as LibYahoo's YahooClient writes and parses it (shared/notes/yahoo.md part 2).
+// Stand-in for the Yahoo and Yahoo Japan pager servers: YMSG as LibYahoo's YahooClient writes and parses it, in the packets and services below.
 /*
  * Packet: "YMSG", 00 0C 00 00, body length (2 bytes), service (2 bytes), status (4), session (4), then key C0 80 value C0 80 ...
  * Each packet goes out whole in one write (the client splits its reads on "YMSG"). Values pass as raw bytes (Latin-1 here),
