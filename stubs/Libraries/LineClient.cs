@@ -7,11 +7,11 @@
  *   LOGIN net user password      -> LOGIN OK nick, then GROUP name.., CONTACT id group nick status text blocked(1/0).., BLOCKED id..,
  *                                   LISTEND, MAIL count, then what waited (MSG, ADDREQ, ACCEPTED, DENIED);  or LOGIN REFUSED reason
  *   STATUS status text           status is the library's word (online, away, busy, ...); "invisible" or "offline" hides the user
- *   NICK nick                    SETPROFILE label value        PROFILE id -> PROFILE id nick label value label value ..
+ *   SETPROFILE label value       PROFILE id -> PROFILE id nick label value label value ..
  *   MSG to text                  TYPING to 1|0
  *   ADD id group message         -> CONTACT line for id (the other user gets ADDREQ);  REMOVE id;  BLOCK id;  UNBLOCK id
  *   ACCEPT id [group]            DENY id message  (the requester gets ACCEPTED id, or DENIED id message and loses the contact)
- *   RENAME id nick               MOVE id group;  ADDGROUP name;  RENAMEGROUP old new;  REMOVEGROUP name (with its contacts)
+ *   RENAME id nick               ADDGROUP name
  *   SEARCH text                  -> FOUND id nick status.., SEARCHEND text  (id, nick or a profile value containing the text)
  *   AVATAR id                    -> AVATAR id base64-png;  SETAVATAR base64-png (contacts get AVATAR me base64-png)
  *   MAIL                         -> MAIL count;  LOGOUT (the server closes)
@@ -65,14 +65,12 @@ namespace StandIn
         }
 
         public void SetStatus(string status, string text) => Send("STATUS", status, text);
-        public void SetNick(string nick) => Send("NICK", nick);
         public void Message(string to, string text) => Send("MSG", to, text);
         public void Typing(string to, bool typing) => Send("TYPING", to, typing ? "1" : "0");
         public void Add(string id, string group, string message) => Send("ADD", id, group, message);
         public void Remove(string id) => Send("REMOVE", id);
         public void Block(string id, bool block) => Send(block ? "BLOCK" : "UNBLOCK", id);
         public void Rename(string id, string nick) => Send("RENAME", id, nick);
-        public void Move(string id, string group) => Send("MOVE", id, group);
         /// <summary>Accepts (adding the user to group, if one is given) or denies an add request.</summary>
         public void Answer(string id, bool accept, string groupOrMessage) => Send(accept ? "ACCEPT" : "DENY", id, groupOrMessage);
         public void Search(string text) => Send("SEARCH", text);
@@ -80,7 +78,6 @@ namespace StandIn
         public void SetProfile(string label, string value) => Send("SETPROFILE", label, value);
         public void RequestAvatar(string id) => Send("AVATAR", id);
         public void SetAvatar(byte[] png) => Send("SETAVATAR", Convert.ToBase64String(png));
-        public void RequestMailCount() => Send("MAIL");
 
         public void SignOut()
         {
@@ -94,12 +91,12 @@ namespace StandIn
                 tcp.Close();
         }
 
-        /// <summary>Any command of the protocol (ADDGROUP, RENAMEGROUP, REMOVEGROUP, ...); ignored when not connected.</summary>
+        /// <summary>Any command of the protocol (ADDGROUP, MAIL, ...); ignored when not connected.</summary>
         public void Send(string command, params string[] fields)
         {
             StringBuilder line = new StringBuilder(command);
             foreach (string f in fields)
-                line.Append('\t').Append((f ?? "").Replace("\\", "\\\\").Replace("\t", "\\t").Replace("\n", "\\n").Replace("\r", "\\r"));
+                line.Append('\t').Append(LineCodec.Escape(f));
             byte[] b = Utf8.GetBytes(line.Append('\n').ToString());
             if (stream == null)
                 return;
@@ -122,7 +119,7 @@ namespace StandIn
                     string[] all = line.Split('\t');
                     string[] fields = new string[all.Length - 1];
                     for (int i = 1; i < all.Length; i++)
-                        fields[i - 1] = Unescape(all[i]);
+                        fields[i - 1] = LineCodec.Unescape(all[i]);
                     if (all[0] == "LOGIN")
                     {
                         loginAnswer = fields;
@@ -136,22 +133,6 @@ namespace StandIn
             catch (ObjectDisposedException) { }
             answered.Set();
             Closed?.Invoke();
-        }
-
-        static string Unescape(string s)
-        {
-            StringBuilder b = new StringBuilder();
-            for (int i = 0; i < s.Length; i++)
-            {
-                char c = s[i];
-                if (c == '\\' && i + 1 < s.Length)
-                {
-                    c = s[++i];
-                    c = c == 't' ? '\t' : c == 'n' ? '\n' : c == 'r' ? '\r' : c;
-                }
-                b.Append(c);
-            }
-            return b.ToString();
         }
     }
 }

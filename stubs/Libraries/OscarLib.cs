@@ -541,9 +541,8 @@ namespace optlynxntc.OscarLib.ChatHelper
 
 namespace optlynxntc.OscarLib.Files
 {
-    public delegate void FileTransferProgressHandler(Session sess, string cookie, uint bytesTransfered, uint bytesTotal);
+    // ServiceICQ imports this namespace and uses none of its types; a namespace needs one to exist.
     public delegate void FileTransferCompletedHandler(Session sess, string cookie);
-    public delegate void FileTransferCancelledHandler(Session sess, string cookie, string reason);
 }
 
 namespace optlynxntc.OscarLib.Network.ProxySocket

@@ -21,7 +21,7 @@ namespace StandIn
             string line;
             while ((line = reader.ReadLine()) != null)
             {
-                string[] f = line.TrimEnd('\r').Split('\t').Select(Unescape).ToArray();
+                string[] f = line.TrimEnd('\r').Split('\t').Select(LineCodec.Unescape).ToArray();
                 lock (Srv)
                     if (!Handle(f[0].ToUpperInvariant(), f))
                         return;
@@ -68,10 +68,6 @@ namespace StandIn
                 switch (cmd)
                 {
                     case "STATUS": Srv.SetStatus(Me, id, A(f, 2), false, id == "invisible" || id == "offline"); break;
-                    case "NICK":
-                        Me.Nick = id;
-                        Srv.SetStatus(Me, Me.Status, Me.Text, Me.Busy, Me.Invisible);
-                        break;
                     case "MSG":
                     case "TYPING": Srv.Send(Me, id, cmd, A(f, 2)); break;
                     case "ADD":
@@ -86,18 +82,7 @@ namespace StandIn
                     case "ACCEPT":
                     case "DENY": Srv.Answer(Me, id, cmd == "ACCEPT", A(f, 2)); break;
                     case "RENAME": if (c != null) c.Nick = A(f, 2); break;
-                    case "MOVE": if (c != null) c.Group = Srv.Group(Me, A(f, 2)); break;
                     case "ADDGROUP": Srv.Group(Me, id); break;
-                    case "RENAMEGROUP":
-                        int i = Me.Groups.IndexOf(id);
-                        if (i >= 0)
-                            Me.Groups[i] = A(f, 2);
-                        Me.Contacts.Where(x => x.Group == id).ToList().ForEach(x => x.Group = A(f, 2));
-                        break;
-                    case "REMOVEGROUP":
-                        Me.Groups.Remove(id);
-                        Me.Contacts.RemoveAll(x => x.Group == id);
-                        break;
                     case "SEARCH":
                         foreach (User u in Srv.OfNet(Me.Net))
                             if (new[] { u.Id, u.Nick }.Concat(u.Profile.Select(p => p[1])).Any(t => t.IndexOf(id, StringComparison.OrdinalIgnoreCase) >= 0))
@@ -161,24 +146,7 @@ namespace StandIn
             Tcp.Close();
         }
 
-        void Send(params string[] f) => Write(Utf8.GetBytes(string.Join("\t", f.Select(Escape)) + "\n"));
+        void Send(params string[] f) => Write(Utf8.GetBytes(string.Join("\t", f.Select(LineCodec.Escape)) + "\n"));
 
-        static string Escape(string s) => (s ?? "").Replace("\\", "\\\\").Replace("\t", "\\t").Replace("\n", "\\n").Replace("\r", "\\r");
-
-        static string Unescape(string s)
-        {
-            StringBuilder b = new StringBuilder();
-            for (int i = 0; i < s.Length; i++)
-            {
-                char c = s[i];
-                if (c == '\\' && i + 1 < s.Length)
-                {
-                    c = s[++i];
-                    c = c == 't' ? '\t' : c == 'n' ? '\n' : c == 'r' ? '\r' : c;
-                }
-                b.Append(c);
-            }
-            return b.ToString();
-        }
     }
 }
