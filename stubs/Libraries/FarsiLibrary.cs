@@ -176,6 +176,9 @@ namespace FarsiLibrary.Win
         {
             item.Visible = false;
             item.Selected = false;
+            // An item whose window already exists moves into this strip's window only when that one exists too.
+            if (item.IsHandleCreated && !IsHandleCreated)
+                CreateHandle();
             Controls.Add(item);
             if (selectedItem == null) SelectedItem = item;
             Invalidate();

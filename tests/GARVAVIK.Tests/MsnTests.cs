@@ -150,17 +150,29 @@ namespace GARVAVIK.Tests
         [Fact]
         public void ChatBothWaysWithTypingIsLoggedAndListed()
         {
-            SignIn(alice);
             SignIn(bob);
-            Assert.True(Wait(() => Node(alice, "bob@hotmail.com") != null && Contact(alice, "bob@hotmail.com").Status == ContactStatus.Online));
             FrmConversation conv = main.formConversation;
+            Func<TabPageMSN> theirs = () => (TabPageMSN)conv.tabConversation.Items["bob@hotmail.comalice@hotmail.com"];
+            Func<TabPageMSN, string> history = t => ((RichTextBox)Get(t.tabPageMSN, "rtbHistory")).Text;
+            // Alice, on another machine, writes first: bob's conversation window opens with her text and its input box.
+            List<string> got = new List<string>();
+            StandIn.LineClient other = new StandIn.LineClient();
+            other.Received += (cmd, f) => { lock (got) got.Add(cmd + " " + string.Join(" ", f)); };
+            other.Connect("127.0.0.1", server.Ports[2]);
+            Assert.True(other.SignIn("msn", "alice@hotmail.com", "apple"));
+            other.Message("bob@hotmail.com", "Good morning");
+            Assert.True(Wait(() => theirs() != null && history(theirs()).Contains("Good morning")), "bob's tab shows the text");
+            Assert.True(Wait(() => conv.Visible && conv.RectangleToScreen(conv.ClientRectangle).Contains(theirs().tabPageMSN.rtbInput.RectangleToScreen(theirs().tabPageMSN.rtbInput.ClientRectangle))), "input box inside the window");
+            Ui(() => { theirs().tabPageMSN.rtbInput.Text = "Hi there"; Call(theirs(), "sendMessage"); });
+            Assert.True(Wait(() => { lock (got) return got.Contains("MSG bob@hotmail.com Hi there"); }), "alice gets the answer");
+            other.SignOut();
+            SignIn(alice);
+            Assert.True(Wait(() => Node(alice, "bob@hotmail.com") != null && Contact(alice, "bob@hotmail.com").Status == ContactStatus.Online));
             // A tab opened from the contact list sends before it has received anything.
             Ui(() => Call(main, "Chat", Contact(alice, "bob@hotmail.com")));
             TabPageMSN mine = Ui(() => (TabPageMSN)conv.tabConversation.Items["alice@hotmail.combob@hotmail.com"]);
             Ui(() => { mine.tabPageMSN.rtbInput.Text = "Hello Bob"; Call(mine, "sendMessage"); });
-            Func<TabPageMSN> theirs = () => (TabPageMSN)conv.tabConversation.Items["bob@hotmail.comalice@hotmail.com"];
-            Func<TabPageMSN, string> history = t => ((RichTextBox)Get(t.tabPageMSN, "rtbHistory")).Text;
-            Assert.True(Wait(() => theirs() != null && history(theirs()).Contains("Hello Bob")), "bob's tab shows the text");
+            Assert.True(Wait(() => history(theirs()).Contains("Hello Bob")), "bob's tab shows alice's text");
 
             Ui(() => Call(theirs(), "rtbInput_KeyDown", theirs().tabPageMSN.rtbInput, new KeyEventArgs(Keys.A)));
             Assert.True(Wait(() => ((Label)Get(mine.tabPageMSN, "lblStatus")).Text.Contains("typing")), "typing notice");
