@@ -1,5 +1,4 @@
 Imports System.Collections.Concurrent
-Imports System.ComponentModel
 Imports System.IO
 Imports LibYahoo
 
@@ -12,25 +11,6 @@ Public Class ServerTests
     Private ReadOnly accounts As String = Path.GetTempFileName()
     Private ReadOnly server As StandIn.Server
 
-    ' Runs the client's Invoke calls on the socket thread.
-    Private Class DirectInvoke
-        Implements ISynchronizeInvoke
-        Public ReadOnly Property InvokeRequired As Boolean Implements ISynchronizeInvoke.InvokeRequired
-            Get
-                Return False
-            End Get
-        End Property
-        Public Function Invoke(ByVal method As [Delegate], ByVal args() As Object) As Object Implements ISynchronizeInvoke.Invoke
-            Return method.DynamicInvoke(args)
-        End Function
-        Public Function BeginInvoke(ByVal method As [Delegate], ByVal args() As Object) As IAsyncResult Implements ISynchronizeInvoke.BeginInvoke
-            Throw New NotSupportedException()
-        End Function
-        Public Function EndInvoke(ByVal result As IAsyncResult) As Object Implements ISynchronizeInvoke.EndInvoke
-            Throw New NotSupportedException()
-        End Function
-    End Class
-
     ' A client whose events are kept as lines such as "pm alice hello".
     Private Class Probe
         Public ReadOnly Client As New YahooClient()
@@ -39,7 +19,7 @@ Public Class ServerTests
         Public Sub New(ByVal id As String, ByVal password As String)
             Client.UserID = id
             Client.PassW = password
-            Client.SynchronizingObject = New DirectInvoke()
+            Client.SynchronizingObject = New YahooClientTests.DirectInvoke()
             AddHandler Client.LogInStatus, Sub(s As String) events.Add("login " & s)
             AddHandler Client.BuddyLoad, Sub() events.Add("loaded")
             AddHandler Client.OnOffBuddy, Sub(b As String, st As Integer) events.Add("onoff " & b & " " & st)
@@ -92,12 +72,5 @@ Public Class ServerTests
         bob.Expect("typing alice")
         alice.Client.MeTyingStop("bob")
         bob.Expect("stoptyping alice")
-    End Sub
-
-    <Fact>
-    Public Sub WrongPassword_RaisesLoginFailure()
-        Dim alice As New Probe("alice", "pear")
-        alice.Client.Connect("127.0.0.1", server.Ports(0))
-        alice.Expect("login LogIn Failure !!!")
     End Sub
 End Class

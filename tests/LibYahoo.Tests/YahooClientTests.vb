@@ -17,8 +17,8 @@ Public Class YahooClientTests
     Private ReadOnly client As New YahooClient()
     Private server As NetworkStream
 
-    ' Runs the client's Invoke calls on the socket thread.
-    Private Class DirectInvoke
+    ' Runs the client's Invoke calls on the socket thread (ServerTests' clients too).
+    Friend Class DirectInvoke
         Implements ISynchronizeInvoke
         Public ReadOnly Property InvokeRequired As Boolean Implements ISynchronizeInvoke.InvokeRequired
             Get
