@@ -4,7 +4,6 @@ using System.Drawing;
 using System.Drawing.Imaging;
 using System.IO;
 using System.Linq;
-using System.Reflection;
 using System.Threading;
 using System.Windows.Forms;
 using AccCoreLib;
@@ -12,26 +11,22 @@ using GARVAVIK.Controls;
 using GARVAVIK.Services;
 using StandIn;
 using Xunit;
+using static GARVAVIK.Tests.UiThread;
 
 namespace GARVAVIK.Tests
 {
     // The AIM jobs of account alice in FrmMain (ConnectService, ServiceAIM, TabPageAIM, the menus), against the stand-in
-    // server; the other side (bob, carol) is a plain line-protocol client. Dialogs FrmMain opens are answered by a timer.
+    // server; the other side (bob, carol) is a plain line-protocol client. Dialogs FrmMain opens are closed or answered on UiThread.
     public class AimTests : IDisposable
     {
-        const BindingFlags Any = BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance | BindingFlags.Static;
         static readonly Type Prog = typeof(FrmMain).Assembly.GetType("GARVAVIK.Program");
         static FrmMain main;
-        static readonly List<string> shown = new List<string>();
-        static Func<Form, bool> answer;
 
         readonly string dir = Path.Combine(Path.GetTempPath(), "aimtests" + Guid.NewGuid().ToString("N"));
         readonly Server server;
         readonly List<Peer> peers = new List<Peer>();
         AccountInfo alice;
 
-        static object Field(object o, string name) => o.GetType().GetField(name, Any).GetValue(o);
-        static object Call(object o, string name, params object[] args) => o.GetType().GetMethod(name, Any).Invoke(o, args);
         static Account Accounts => (Account)Prog.GetField("account").GetValue(null);
         static ContactStore Contacts => (ContactStore)Prog.GetField("contact").GetValue(null);
         static ConfigInfo Config => (ConfigInfo)Prog.GetField("configInfo").GetValue(null);
@@ -52,101 +47,46 @@ namespace GARVAVIK.Tests
 
         public AimTests()
         {
+            StartUi();
+            lock (Boxes) Boxes.Clear();
             Directory.CreateDirectory(Path.Combine(dir, "language"));
             File.WriteAllText(Path.Combine(dir, "accounts.txt"), "user aim alice apass Alice\nuser aim bob bpass Bob\nuser aim carol cpass Carol\n" +
                 "contact aim alice Buddies bob\ncontact aim bob Buddies alice\ncontact aim carol Friends alice\n");
             server = Server.Start(Path.Combine(dir, "accounts.txt"), 0, 0, 0, 0, 0);
-            if (main == null)
-                StartUi(dir);
-            OnUi(() =>
+            main = Ui(() =>
             {
+                Prog.GetField("PathApp").SetValue(null, dir);
+                Prog.GetField("configInfo").SetValue(null, new ConfigInfo());
+                Prog.GetField("account").SetValue(null, new Account());
+                Prog.GetField("contact").SetValue(null, new ContactStore());
+                System.Collections.Specialized.StringCollection groups = (System.Collections.Specialized.StringCollection)Prog.GetField("GroupList").GetValue(null);
+                if (!groups.Contains("Others"))
+                    groups.Add("Others");
+                FrmMain m = new FrmMain();
+                IntPtr handle = m.Handle;
+                m.formSettingPreference.InitializeConfig();
                 Config.PageAIM.AuHost = "127.0.0.1";
                 Config.PageAIM.AuPort = server.Ports[2].ToString();
-                ((ToolStripMenuItem)Field(main, "miByService")).PerformClick();
+                ((ToolStripMenuItem)Get(m, "miByService")).PerformClick();
+                return m;
             });
-            lock (shown)
-                shown.Clear();
         }
 
         public void Dispose()
         {
-            answer = null;
-            OnUi(() =>
+            Answer = f => false;
+            Ui(() =>
             {
                 if (alice != null && main.chattingAIMAccount.ContainsKey(alice.UserID))
                     main.DisconnectService(alice);
-                if (alice != null)
-                {
-                    Accounts.Remove(alice);
-                    foreach (ContactInfo ci in Contacts.Cast<ContactInfo>().Where(c => c.AccountInfo == alice).ToList())
-                        Contacts.Remove(ci);
-                }
-                foreach (FarsiLibrary.Win.FATabStripItem item in main.formConversation.tabConversation.Items)
-                    main.formConversation.tabConversation.Items.Remove(item);
-                foreach (FarsiLibrary.Win.FATabStripItem item in main.formConversation.tabItemCollection.Items)
-                    main.formConversation.tabItemCollection.Items.Remove(item);
+                foreach (Form f in Application.OpenForms.Cast<Form>().Where(f => f != Pump).ToArray())
+                    f.Dispose();
             });
             foreach (Peer p in peers)
                 p.Client.Close();
             server.Stop();
             try { Directory.Delete(dir, true); } catch (IOException) { }
         }
-
-        static void StartUi(string dir)
-        {
-            ManualResetEvent ready = new ManualResetEvent(false);
-            Thread ui = new Thread(() =>
-            {
-                Prog.GetField("PathApp").SetValue(null, dir);
-                Prog.GetField("configInfo").SetValue(null, new ConfigInfo());
-                System.Collections.Specialized.StringCollection groups = (System.Collections.Specialized.StringCollection)Prog.GetField("GroupList").GetValue(null);
-                if (!groups.Contains("Others"))
-                    groups.Add("Others");
-                System.Windows.Forms.Timer timer = new System.Windows.Forms.Timer { Interval = 10 };
-                timer.Tick += delegate { Answer(); };
-                timer.Start();
-                main = new FrmMain();
-                IntPtr handle = main.Handle;
-                main.formSettingPreference.InitializeConfig();
-                ready.Set();
-                Application.Run();
-            });
-            ui.SetApartmentState(ApartmentState.STA);
-            ui.IsBackground = true;
-            ui.Start();
-            Assert.True(ready.WaitOne(60000));
-        }
-
-        // Message boxes are noted and closed; other dialogs go to the test's answer (only this class's UI thread's forms).
-        static void Answer()
-        {
-            foreach (Form f in Application.OpenForms.Cast<Form>().Where(x => x.Visible && !x.InvokeRequired).ToList())
-            {
-                if (answer != null && answer(f))
-                    continue;
-                if (f.GetType().Name == "MessageBoxForm")
-                {
-                    lock (shown)
-                        shown.Add((string)f.GetType().GetField("msgbox_text", Any).GetValue(f));
-                    f.Close();
-                }
-            }
-        }
-
-        static void OnUi(Action a) => main.Invoke(a);
-
-        static T OnUi<T>(Func<T> f) => (T)main.Invoke(f);
-
-        static void WaitFor(Func<bool> done, string what)
-        {
-            for (int i = 0; i < 200; i++, Thread.Sleep(50))
-                if (OnUi(done))
-                    return;
-            Assert.True(false, "timed out waiting for " + what);
-        }
-
-        static void WaitFor(Peer p, string start, string part = "") =>
-            Assert.True(SpinWait.SpinUntil(() => p.Got(start, part), 5000), "timed out waiting for " + start + " " + part);
 
         Peer SignInPeer(string id, string password)
         {
@@ -157,7 +97,7 @@ namespace GARVAVIK.Tests
 
         static TreeNode Node(string name) => main.tvContacts.Nodes.Find(name, true).FirstOrDefault();
 
-        static bool Shown(string text) { lock (shown) return shown.Contains(text); }
+        static bool Shown(string text) { lock (Boxes) return Boxes.Any(b => b.Contains(text)); }
 
         static TabPageAIM Tab(string key) => main.formConversation.tabConversation.Items[key] as TabPageAIM;
 
@@ -169,11 +109,11 @@ namespace GARVAVIK.Tests
             return items.First(i => i.Text == "alice");
         }
 
-        static void AimStatus(int index) => OnUi(() => ((ToolStripMenuItem)AimMenu().DropDownItems[2]).DropDownItems[index].PerformClick());
+        static void AimStatus(int index) => Ui(() => ((ToolStripMenuItem)AimMenu().DropDownItems[2]).DropDownItems[index].PerformClick());
 
         void SignIn(string password = "apass")
         {
-            OnUi(() =>
+            Ui(() =>
             {
                 alice = new AccountInfo(Service.AIM, "alice", password, true, false, false);
                 Accounts.Add(alice);
@@ -185,7 +125,7 @@ namespace GARVAVIK.Tests
         {
             Peer bob = SignInPeer("bob", "bpass");
             SignIn();
-            WaitFor(() => alice.ConnectionState == ConnectionState.Connected && Node("bob@alice.AIM")?.ImageKey == "AIM_online", "Bob online");
+            Assert.True(Wait(() => alice.ConnectionState == ConnectionState.Connected && Node("bob@alice.AIM")?.ImageKey == "AIM_online"), "Bob online");
             return bob;
         }
 
@@ -193,7 +133,7 @@ namespace GARVAVIK.Tests
         public void SignIn_ShowsBuddyListWithPresence()
         {
             Peer bob = SignInWithBobOnline();
-            OnUi(() =>
+            Ui(() =>
             {
                 Assert.IsType<ServiceAIM>(main.chattingAIMAccount["alice"]);
                 Assert.Equal(AIMAccountStatus.Available, ((ServiceAIM)main.chattingAIMAccount["alice"]).Status);
@@ -201,26 +141,26 @@ namespace GARVAVIK.Tests
                 Assert.Equal("bob", ((IAccUser)Contacts["bob", alice].Tag).Name);
             });
             bob.Client.SetStatus("away", "at lunch");
-            WaitFor(() => Node("bob@alice.AIM").ImageKey == "AIM_busy" && Node("bob@alice.AIM").Text == "bob ( at lunch )", "Bob away with his message");
+            Assert.True(Wait(() => Node("bob@alice.AIM").ImageKey == "AIM_busy" && Node("bob@alice.AIM").Text == "bob ( at lunch )"), "Bob away with his message");
             bob.Client.SignOut();
-            WaitFor(() => (Node("bob@alice.AIM")?.ImageKey ?? "AIM_offline") == "AIM_offline" && Contacts["bob", alice].Status == ContactStatus.Offline, "Bob offline");
+            Assert.True(Wait(() => (Node("bob@alice.AIM")?.ImageKey ?? "AIM_offline") == "AIM_offline" && Contacts["bob", alice].Status == ContactStatus.Offline), "Bob offline");
         }
 
         [Fact]
         public void WrongPassword_ShowsErrorAndClosesService()
         {
             SignIn("wrong");
-            WaitFor(() => Shown("Password invalid"), "the password message");
-            WaitFor(() => alice.ConnectionState == ConnectionState.Disconnected && !main.chattingAIMAccount.ContainsKey("alice"), "closed service");
+            Assert.True(Wait(() => Shown("Password invalid")), "the password message");
+            Assert.True(Wait(() => alice.ConnectionState == ConnectionState.Disconnected && !main.chattingAIMAccount.ContainsKey("alice")), "closed service");
         }
 
         [Fact]
         public void SignOff_OtherSideSeesOffline()
         {
             Peer bob = SignInWithBobOnline();
-            OnUi(() => AimMenu().DropDownItems[1].PerformClick());
-            WaitFor(bob, "PRESENCE alice offline");
-            WaitFor(() => alice.ConnectionState == ConnectionState.Disconnected && !main.chattingAIMAccount.ContainsKey("alice") && Node("bob@alice.AIM") == null, "signed off");
+            Ui(() => AimMenu().DropDownItems[1].PerformClick());
+            Assert.True(Wait(() => bob.Got("PRESENCE alice offline")));
+            Assert.True(Wait(() => alice.ConnectionState == ConnectionState.Disconnected && !main.chattingAIMAccount.ContainsKey("alice") && Node("bob@alice.AIM") == null), "signed off");
         }
 
         [Fact]
@@ -228,13 +168,13 @@ namespace GARVAVIK.Tests
         {
             Peer bob = SignInWithBobOnline();
             bob.Client.Message("alice", "hello alice");
-            WaitFor(() => Tab("alicebob") != null && main.formConversation.Visible && ((Control)Field(Tab("alicebob").tabPageAIM, "rtbHistory")).Text.Contains("hello alice"), "message in the tab");
-            OnUi(() =>
+            Assert.True(Wait(() => Tab("alicebob") != null && main.formConversation.Visible && ((Control)Get(Tab("alicebob").tabPageAIM, "rtbHistory")).Text.Contains("hello alice")), "message in the tab");
+            Ui(() =>
             {
                 Tab("alicebob").tabPageAIM.rtbInput.Text = "hi bob";
                 Tab("alicebob").tabPageAIM.btSend.PerformClick();
             });
-            WaitFor(bob, "MSG alice", "hi bob");
+            Assert.True(Wait(() => bob.Got("MSG alice", "hi bob")));
         }
 
         [Fact]
@@ -242,13 +182,13 @@ namespace GARVAVIK.Tests
         {
             Peer bob = SignInWithBobOnline();
             bob.Client.Message("alice", "hello");
-            WaitFor(() => Tab("alicebob") != null, "the tab");
+            Assert.True(Wait(() => Tab("alicebob") != null), "the tab");
             bob.Client.Typing("alice", true);
-            WaitFor(() => ((Label)Field(Tab("alicebob").tabPageAIM, "lblStatus")).Text.Contains("typing"), "typing notice");
+            Assert.True(Wait(() => ((Label)Get(Tab("alicebob").tabPageAIM, "lblStatus")).Text.Contains("typing")), "typing notice");
             bob.Client.Typing("alice", false);
-            WaitFor(() => ((Label)Field(Tab("alicebob").tabPageAIM, "lblStatus")).Text == "", "typing notice gone");
-            OnUi(() => Call(Tab("alicebob").tabPageAIM.rtbInput, "OnKeyDown", new KeyEventArgs(Keys.A)));
-            WaitFor(bob, "TYPING alice 1");
+            Assert.True(Wait(() => ((Label)Get(Tab("alicebob").tabPageAIM, "lblStatus")).Text == ""), "typing notice gone");
+            Ui(() => Call(Tab("alicebob").tabPageAIM.rtbInput, "OnKeyDown", new KeyEventArgs(Keys.A)));
+            Assert.True(Wait(() => bob.Got("TYPING alice 1")));
         }
 
         [Fact]
@@ -256,22 +196,19 @@ namespace GARVAVIK.Tests
         {
             Peer bob = SignInWithBobOnline();
             AimStatus(1);
-            WaitFor(bob, "PRESENCE alice away I'm away.");
-            answer = f =>
+            Assert.True(Wait(() => bob.Got("PRESENCE alice away I'm away.")));
+            AnswerWith<FrmAvailableMessage>(f =>
             {
-                if (!(f is FrmAvailableMessage))
-                    return false;
-                ((FrmAvailableMessage)f).txtAvaMess.Text = "at lunch";
-                ((Button)Field(f, "btOKAvaMess")).PerformClick();
-                return true;
-            };
-            OnUi(() => ((ToolStripMenuItem)Field(main, "miStatusAwayWithMessage")).PerformClick());
-            WaitFor(bob, "PRESENCE alice away at lunch");
+                f.txtAvaMess.Text = "at lunch";
+                ((Button)Get(f, "btOKAvaMess")).PerformClick();
+            });
+            Ui(() => ((ToolStripMenuItem)Get(main, "miStatusAwayWithMessage")).PerformClick());
+            Assert.True(Wait(() => bob.Got("PRESENCE alice away at lunch")));
             AimStatus(3);
-            WaitFor(bob, "PRESENCE alice offline");
-            OnUi(() => Assert.Equal(AIMAccountStatus.Invisible, ((ServiceAIM)main.chattingAIMAccount["alice"]).Status));
-            OnUi(() => ((ToolStripMenuItem)Field(main, "miStatusAvailable")).PerformClick());
-            WaitFor(bob, "PRESENCE alice online");
+            Assert.True(Wait(() => bob.Got("PRESENCE alice offline")));
+            Ui(() => Assert.Equal(AIMAccountStatus.Invisible, ((ServiceAIM)main.chattingAIMAccount["alice"]).Status));
+            Ui(() => ((ToolStripMenuItem)Get(main, "miStatusAvailable")).PerformClick());
+            Assert.True(Wait(() => bob.Got("PRESENCE alice online")));
         }
 
         static byte[] Png(int width, int height)
@@ -290,14 +227,14 @@ namespace GARVAVIK.Tests
             Peer bob = SignInWithBobOnline();
             string file = Path.Combine(dir, "me.png");
             File.WriteAllBytes(file, Png(40, 30));
-            OnUi(() =>
+            Ui(() =>
             {
                 Config.PathAvatar = file;
                 main.SetAvartaForConversation(Image.FromFile(file));
             });
-            WaitFor(bob, "AVATAR alice " + Convert.ToBase64String(File.ReadAllBytes(file)));
+            Assert.True(Wait(() => bob.Got("AVATAR alice " + Convert.ToBase64String(File.ReadAllBytes(file)))));
             bob.Client.SetAvatar(Png(20, 10));
-            WaitFor(() => Contacts["bob", alice].Avatar?.Size == new Size(20, 10), "Bob's icon");
+            Assert.True(Wait(() => Contacts["bob", alice].Avatar?.Size == new Size(20, 10)), "Bob's icon");
         }
 
         [Fact]
@@ -305,61 +242,52 @@ namespace GARVAVIK.Tests
         {
             SignInWithBobOnline();
             Peer carol = SignInPeer("carol", "cpass");
-            OnUi(() =>
+            Ui(() =>
             {
                 FrmFindAddContacts find = new FrmFindAddContacts(main);
                 find.Show(main);
-                ComboBox services = (ComboBox)Field(find, "icbServices");
+                ComboBox services = (ComboBox)Get(find, "icbServices");
                 services.SelectedIndex = services.FindStringExact("AIM");
-                ((ComboBox)Field(find, "cbAccount")).SelectedIndex = 0;
-                ((TextBox)Field(find, "tbScreenName")).Text = "carol";
+                ((ComboBox)Get(find, "cbAccount")).SelectedIndex = 0;
+                ((TextBox)Get(find, "tbScreenName")).Text = "carol";
                 Call(find, "btAdd_Click", null, EventArgs.Empty);
                 find.Close();
             });
-            WaitFor(() => Node("carol@alice.AIM")?.ImageKey == "AIM_online" && Contacts["carol", alice].Tag is IAccUser, "Carol in the list, online");
-            OnUi(() => Assert.Equal(ContactStatus.Online, Contacts["bob", alice].Status));
-            answer = f =>
-            {
-                if (!(f is OMMessageBox))
-                    return false;
-                ((Button)Field(f, "btYes")).PerformClick();
-                return true;
-            };
-            OnUi(() =>
+            Assert.True(Wait(() => Node("carol@alice.AIM")?.ImageKey == "AIM_online" && Contacts["carol", alice].Tag is IAccUser), "Carol in the list, online");
+            Ui(() => Assert.Equal(ContactStatus.Online, Contacts["bob", alice].Status));
+            AnswerWith<OMMessageBox>(f => ((Button)Get(f, "btYes")).PerformClick());
+            Ui(() =>
             {
                 main.tvContacts.SelectedNode = Node("carol@alice.AIM");
-                ((ToolStripMenuItem)Field(main, "miRemove")).PerformClick();
+                ((ToolStripMenuItem)Get(main, "miRemove")).PerformClick();
             });
-            WaitFor(() => Node("carol@alice.AIM") == null && !Contacts.Contains("carol", alice), "Carol removed");
-            OnUi(() => AimMenu().DropDownItems[1].PerformClick());
-            WaitFor(() => alice.ConnectionState == ConnectionState.Disconnected, "signed off");
-            OnUi(() => AimMenu().DropDownItems[0].PerformClick());
-            WaitFor(() => Node("bob@alice.AIM")?.ImageKey == "AIM_online", "signed in again");
-            OnUi(() => Assert.Null(Node("carol@alice.AIM")));
+            Assert.True(Wait(() => Node("carol@alice.AIM") == null && !Contacts.Contains("carol", alice)), "Carol removed");
+            Ui(() => AimMenu().DropDownItems[1].PerformClick());
+            Assert.True(Wait(() => alice.ConnectionState == ConnectionState.Disconnected), "signed off");
+            Ui(() => AimMenu().DropDownItems[0].PerformClick());
+            Assert.True(Wait(() => Node("bob@alice.AIM")?.ImageKey == "AIM_online"), "signed in again");
+            Ui(() => Assert.Null(Node("carol@alice.AIM")));
         }
 
         [Fact]
         public void BlockAndPrivacyUnblock_SeenByOtherSide()
         {
             Peer bob = SignInWithBobOnline();
-            WaitFor(bob, "PRESENCE alice online");
-            OnUi(() =>
+            Assert.True(Wait(() => bob.Got("PRESENCE alice online")));
+            Ui(() =>
             {
                 main.tvContacts.SelectedNode = Node("bob@alice.AIM");
-                ((ToolStripMenuItem)Field(main, "miBock")).PerformClick();
+                ((ToolStripMenuItem)Get(main, "miBock")).PerformClick();
             });
-            WaitFor(bob, "PRESENCE alice offline");
-            WaitFor(() => Node("bob@alice.AIM").ImageKey == "AIM_block" && (bool)((IAccUser)Contacts["bob", alice].Tag).get_Property(AccUserProp.ACCUSER_PROP_BLOCKED), "Bob blocked");
-            answer = f =>
+            Assert.True(Wait(() => bob.Got("PRESENCE alice offline")));
+            Assert.True(Wait(() => Node("bob@alice.AIM").ImageKey == "AIM_block" && (bool)((IAccUser)Contacts["bob", alice].Tag).get_Property(AccUserProp.ACCUSER_PROP_BLOCKED)), "Bob blocked");
+            AnswerWith<FrmPrivacy>(f =>
             {
-                if (!(f is FrmPrivacy))
-                    return false;
-                ((Button)Field(f, "btOK")).PerformClick();
+                ((Button)Get(f, "btOK")).PerformClick();
                 f.Close();
-                return true;
-            };
-            OnUi(() => Call(main, "miPrivacy_Click", null, EventArgs.Empty));
-            WaitFor(() => Node("bob@alice.AIM").ImageKey == "AIM_online", "Bob unblocked");
+            });
+            Ui(() => Call(main, "miPrivacy_Click", null, EventArgs.Empty));
+            Assert.True(Wait(() => Node("bob@alice.AIM").ImageKey == "AIM_online"), "Bob unblocked");
             Assert.True(SpinWait.SpinUntil(() => bob.Last("PRESENCE alice").StartsWith("PRESENCE alice online"), 5000));
         }
     }

@@ -4,6 +4,7 @@ using System.Linq;
 using System.Threading;
 using System.Windows.Forms;
 using Xunit;
+using static GARVAVIK.Tests.UiThread;
 
 namespace GARVAVIK.Tests
 {
@@ -25,11 +26,11 @@ namespace GARVAVIK.Tests
             ManualResetEvent ready = new ManualResetEvent(false);
             Thread ui = new Thread(() =>
             {
-                App.Call(App.Program, "loadConfig");
+                Call(App.Program, "loadConfig");
                 new FrmSettingPreference().InitializeConfig();
                 App.Config.Count = 1;
                 App.Config.PageAccount.NickName = "Neo";
-                App.Call(App.Program, "saveConfig");
+                Call(App.Program, "saveConfig");
                 Main = new FrmMain();
                 Main.Show();
                 ready.Set();
@@ -67,7 +68,7 @@ namespace GARVAVIK.Tests
             ManualResetEvent loaded = new ManualResetEvent(false);
             EventHandler done = (sender, e) => loaded.Set();
             Ui(() => pref.Load += done);
-            f.Main.BeginInvoke((MethodInvoker)(() => App.F<ToolStripMenuItem>(f.Main, "miPreference").PerformClick()));
+            f.Main.BeginInvoke((MethodInvoker)(() => Get<ToolStripMenuItem>(f.Main, "miPreference").PerformClick()));
             Assert.True(loaded.WaitOne(20000), "Preferences opened");
             Ui(() => pref.Load -= done);
             return pref;
@@ -75,8 +76,8 @@ namespace GARVAVIK.Tests
 
         private void ClosePreferences(FrmSettingPreference pref)
         {
-            Ui(() => App.F<Button>(pref, "btNetClose").PerformClick());
-            App.Until(() => pref.IsHandleCreated ? null : pref, "Preferences to close");
+            Ui(() => Get<Button>(pref, "btNetClose").PerformClick());
+            Until(() => pref.IsHandleCreated ? null : pref, "Preferences to close");
         }
 
         [Fact]
@@ -85,16 +86,16 @@ namespace GARVAVIK.Tests
             FrmSettingPreference pref = OpenPreferences();
             Ui(() =>
             {
-                App.F<TextBox>(pref, "txtPagerHost").Text = "127.0.0.1";
-                App.F<MaskedTextBox>(pref, "maskPortMSN").Text = "21863";
-                App.F<CheckBox>(pref, "chkVoidChat").Checked = false;
-                App.F<CheckBox>(pref, "chkVoidChatMSN").Checked = true;
-                App.F<TextBox>(pref, "txtNickName").Text = "Trinity";
-                App.F<Button>(pref, "btNetSave").PerformClick();
+                Get<TextBox>(pref, "txtPagerHost").Text = "127.0.0.1";
+                Get<MaskedTextBox>(pref, "maskPortMSN").Text = "21863";
+                Get<CheckBox>(pref, "chkVoidChat").Checked = false;
+                Get<CheckBox>(pref, "chkVoidChatMSN").Checked = true;
+                Get<TextBox>(pref, "txtNickName").Text = "Trinity";
+                Get<Button>(pref, "btNetSave").PerformClick();
             });
             ClosePreferences(pref);
 
-            App.Call(App.Program, "loadConfig");
+            Call(App.Program, "loadConfig");
             Assert.Equal("127.0.0.1", App.Config.PageYahoo.HostPage);
             Assert.Equal("21863", App.Config.PageMSN.Port);
             Assert.True(App.Config.PageMSN.VoidChat);
@@ -103,32 +104,32 @@ namespace GARVAVIK.Tests
             Assert.Equal("Trinity", Ui(() => f.Main.lbUser.Text));
 
             pref = OpenPreferences();
-            Assert.Equal("127.0.0.1", Ui(() => App.F<TextBox>(pref, "txtPagerHost").Text));
-            Assert.True(Ui(() => App.F<CheckBox>(pref, "chkVoidChatMSN").Checked));
-            Assert.False(Ui(() => App.F<CheckBox>(pref, "chkVoidChat").Checked));
+            Assert.Equal("127.0.0.1", Ui(() => Get<TextBox>(pref, "txtPagerHost").Text));
+            Assert.True(Ui(() => Get<CheckBox>(pref, "chkVoidChatMSN").Checked));
+            Assert.False(Ui(() => Get<CheckBox>(pref, "chkVoidChat").Checked));
             ClosePreferences(pref);
         }
 
         [Fact]
         public void Check_RefusesAnEmptyPort_AndNothingIsSaved()
         {
-            App.Call(App.Program, "loadConfig");
+            Call(App.Program, "loadConfig");
             string port = App.Config.PageMSN.Port;
             FrmSettingPreference pref = OpenPreferences();
             Ui(() =>
             {
-                TreeView tree = App.F<TreeView>(pref, "tvSettings");
+                TreeView tree = Get<TreeView>(pref, "tvSettings");
                 tree.SelectedNode = tree.Nodes[0].Nodes[0].Nodes[1];
-                App.F<TextBox>(pref, "txtLogServerMSN").Text = "msn.example.com";
-                App.F<MaskedTextBox>(pref, "maskPortMSN").Text = "";
-                App.F<Button>(pref, "btNetSave").PerformClick();
-                Assert.True(App.F<Button>(pref, "btNetSave").Enabled);
-                Assert.Same(App.F<MaskedTextBox>(pref, "maskPortMSN"), pref.ActiveControl);
+                Get<TextBox>(pref, "txtLogServerMSN").Text = "msn.example.com";
+                Get<MaskedTextBox>(pref, "maskPortMSN").Text = "";
+                Get<Button>(pref, "btNetSave").PerformClick();
+                Assert.True(Get<Button>(pref, "btNetSave").Enabled);
+                Assert.Same(Get<MaskedTextBox>(pref, "maskPortMSN"), pref.ActiveControl);
                 // Leave without saving.
-                App.F<Button>(pref, "btNetSave").Enabled = false;
+                Get<Button>(pref, "btNetSave").Enabled = false;
             });
             ClosePreferences(pref);
-            App.Call(App.Program, "loadConfig");
+            Call(App.Program, "loadConfig");
             Assert.Equal(port, App.Config.PageMSN.Port);
             Assert.NotEqual("msn.example.com", App.Config.PageMSN.LoginServer);
         }
@@ -136,26 +137,26 @@ namespace GARVAVIK.Tests
         /// <summary>Adds an account through the account manager's Add button; an OMMessageBox that opens is answered OK and its text returned.</summary>
         private string AddAccount(FrmAccountManager manager, string service, string id, string password, bool autoLogin)
         {
-            f.Main.BeginInvoke((MethodInvoker)(() => App.F<Button>(manager, "btAdd").PerformClick()));
-            FrmAddAccount add = App.Until(() => App.Shown<FrmAddAccount>(), "the add account window");
+            f.Main.BeginInvoke((MethodInvoker)(() => Get<Button>(manager, "btAdd").PerformClick()));
+            FrmAddAccount add = Until(() => App.Shown<FrmAddAccount>(), "the add account window");
             // Filled again until the values stay: Mono can run this while Load still sets the form up.
-            App.Until(() => Ui(() =>
+            Until(() => Ui(() =>
             {
-                ComboBox services = App.F<ComboBox>(add, "icbServices");
-                bool kept = services.Text == service && App.F<TextBox>(add, "tbUserID").Text == id;
+                ComboBox services = Get<ComboBox>(add, "icbServices");
+                bool kept = services.Text == service && Get<TextBox>(add, "tbUserID").Text == id;
                 services.SelectedIndex = services.Items.Cast<object>().Select(i => i.ToString()).ToList().IndexOf(service);
-                App.F<TextBox>(add, "tbUserID").Text = id;
-                App.F<TextBox>(add, "tbPassword").Text = password;
-                App.F<CheckBox>(add, "chbAutoLogin").Checked = autoLogin;
+                Get<TextBox>(add, "tbUserID").Text = id;
+                Get<TextBox>(add, "tbPassword").Text = password;
+                Get<CheckBox>(add, "chbAutoLogin").Checked = autoLogin;
                 return kept ? add : null;
             }), "the account typed in");
-            f.Main.BeginInvoke((MethodInvoker)(() => App.F<Button>(add, "btSave").PerformClick()));
+            f.Main.BeginInvoke((MethodInvoker)(() => Get<Button>(add, "btSave").PerformClick()));
             string message = null;
             for (DateTime end = DateTime.Now.AddSeconds(10); add.IsHandleCreated && message == null && DateTime.Now < end; Thread.Sleep(100))
             {
                 OMMessageBox box = App.Shown<OMMessageBox>();
                 if (box != null)
-                    Ui(() => { message = App.F<Label>(box, "lblMessage").Text; box.DialogResult = DialogResult.OK; });
+                    Ui(() => { message = Get<Label>(box, "lblMessage").Text; box.DialogResult = DialogResult.OK; });
             }
             if (add.IsHandleCreated)
                 Ui(() => add.Close());
@@ -167,12 +168,12 @@ namespace GARVAVIK.Tests
         {
             FrmAccountManager manager = f.Main.formAccountManager;
             Ui(() => manager.Show());
-            f.Main.BeginInvoke((MethodInvoker)(() => App.F<Button>(manager, "btAdd").PerformClick()));
-            FrmAddAccount add = App.Until(() => App.Shown<FrmAddAccount>(), "the add account window");
+            f.Main.BeginInvoke((MethodInvoker)(() => Get<Button>(manager, "btAdd").PerformClick()));
+            FrmAddAccount add = Until(() => App.Shown<FrmAddAccount>(), "the add account window");
             Ui(() =>
             {
-                Assert.False(App.F<Button>(add, "btSave").Enabled);
-                App.F<Button>(add, "btSave").PerformClick();
+                Assert.False(Get<Button>(add, "btSave").Enabled);
+                Get<Button>(add, "btSave").PerformClick();
                 Assert.True(add.Visible);
                 add.Close();
             });
@@ -201,7 +202,7 @@ namespace GARVAVIK.Tests
             Assert.DoesNotContain("gina", File.ReadAllText(Path.Combine(f.Dir, "accounts.acm")));
 
             App.Set("account", new Account());
-            App.Call(App.Program, "loadAccounts");
+            Call(App.Program, "loadAccounts");
             Account accounts = (Account)App.Get("account");
             AccountInfo yahoo = accounts["alice_y", Service.Yahoo];
             Assert.Equal("ypw", yahoo.Password);
@@ -212,20 +213,20 @@ namespace GARVAVIK.Tests
         [Fact]
         public void Language_ChosenFromTheMenu_ChangesMainWindowAndPreferences()
         {
-            ToolStripMenuItem testish = Ui(() => App.F<ToolStripMenuItem>(f.Main, "miLanguage").DropDownItems.Cast<ToolStripMenuItem>().First(i => i.Text == "Testish"));
+            ToolStripMenuItem testish = Ui(() => Get<ToolStripMenuItem>(f.Main, "miLanguage").DropDownItems.Cast<ToolStripMenuItem>().First(i => i.Text == "Testish"));
             try
             {
                 Ui(() => testish.PerformClick());
-                Assert.Equal("Fichier", Ui(() => App.F<ToolStripMenuItem>(f.Main, "miFile").Text));
+                Assert.Equal("Fichier", Ui(() => Get<ToolStripMenuItem>(f.Main, "miFile").Text));
                 Assert.Equal("Préférences", Ui(() => f.Main.formSettingPreference.Text));
-                Assert.Equal("Enregistrer", Ui(() => App.F<Button>(f.Main.formSettingPreference, "btNetSave").Text));
+                Assert.Equal("Enregistrer", Ui(() => Get<Button>(f.Main.formSettingPreference, "btNetSave").Text));
                 Assert.Equal((short)testish.MergeIndex, App.Settings["UsingLanguage"]);
             }
             finally
             {
-                Ui(() => App.F<ToolStripMenuItem>(f.Main, "miDefaultLanguage").PerformClick());
+                Ui(() => Get<ToolStripMenuItem>(f.Main, "miDefaultLanguage").PerformClick());
             }
-            Assert.Equal("File", Ui(() => App.F<ToolStripMenuItem>(f.Main, "miFile").Text));
+            Assert.Equal("File", Ui(() => Get<ToolStripMenuItem>(f.Main, "miFile").Text));
             Assert.Equal((short)0, App.Settings["UsingLanguage"]);
         }
     }

@@ -5,25 +5,23 @@ using System.Drawing;
 using System.Drawing.Imaging;
 using System.IO;
 using System.Linq;
-using System.Reflection;
-using System.Threading;
 using System.Windows.Forms;
 using FarsiLibrary.Win;
 using GARVAVIK.BaseModule;
 using Microsoft.Win32;
 using StandIn;
 using Xunit;
+using static GARVAVIK.Tests.UiThread;
 
 namespace GARVAVIK.Tests
 {
     /// <summary>
     /// FrmMain made as the program makes it (Skype installed: HKCU\Software\Skype\Phone\SkypePath
-    /// names the stand-in client's settings file), on its own UI thread, with the Skype account
+    /// names the stand-in client's settings file), on UiThread, with the Skype account
     /// alice.s; the stand-in server runs for the whole class.
     /// </summary>
     public class SkypeFixture : IDisposable
     {
-        public const BindingFlags All = BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance | BindingFlags.Static;
         public static readonly Type Program = typeof(FrmMain).Assembly.GetType("GARVAVIK.Program");
         public readonly Server Server;
         public readonly AccountInfo Alice = new AccountInfo(Service.Skype, "alice.s", "apple", true, false, false);
@@ -50,28 +48,24 @@ namespace GARVAVIK.Tests
             Program.GetField("PathApp").SetValue(null, dir);
             ((Account)Program.GetField("account").GetValue(null)).Add(Alice);
             ((System.Collections.Specialized.StringCollection)Program.GetField("GroupList").GetValue(null)).Add("Others");
-            ManualResetEvent ready = new ManualResetEvent(false);
-            Thread ui = new Thread(() =>
+            StartUi();
+            Main = Ui(() =>
             {
-                Program.GetMethod("loadConfig").Invoke(null, null);
+                Call(Program, "loadConfig");
                 new FrmSettingPreference().InitializeConfig();
-                Main = new FrmMain();
-                IntPtr handle = Main.Handle;
-                ready.Set();
-                Application.Run();
+                FrmMain m = new FrmMain();
+                IntPtr handle = m.Handle;
+                return m;
             });
-            ui.SetApartmentState(ApartmentState.STA);
-            ui.IsBackground = true;
-            ui.Start();
-            ready.WaitOne(30000);
         }
 
         public void Dispose()
         {
-            Main.Invoke((MethodInvoker)delegate
+            Ui(() =>
             {
                 Win32API.SendMessage(Win32API.FindWindowNullWindowCaption("tSkMainForm.UnicodeClass", 0), (uint)Win32API.Message.WM_CLOSE, 0, 0);
-                Application.ExitThread();
+                foreach (Form f in Application.OpenForms.Cast<Form>().Where(f => f != Pump).ToArray())
+                    f.Dispose();
             });
             Server.Stop();
             if (!keyExisted)
@@ -112,7 +106,7 @@ namespace GARVAVIK.Tests
 
         public string[] Wait(params string[] start)
         {
-            SkypeTests.Until(() => Find(start) != null, string.Join(" ", start));
+            Assert.True(UiThread.Wait(() => Find(start) != null), string.Join(" ", start));
             return Find(start);
         }
 
@@ -131,25 +125,7 @@ namespace GARVAVIK.Tests
             f = fixture;
         }
 
-        private T Ui<T>(Func<T> func) { return (T)f.Main.Invoke(func); }
-        private void Ui(Action action) { f.Main.Invoke(action); }
         private ServiceSkype Skype { get { return f.Main.chattingSkypeAccount; } }
-
-        internal static void Until(Func<bool> ok, string what)
-        {
-            for (DateTime end = DateTime.Now.AddSeconds(15); !ok(); Thread.Sleep(100))
-                Assert.True(DateTime.Now < end, "timed out waiting for " + what);
-        }
-
-        private static object Call(object target, string method, params object[] args)
-        {
-            return target.GetType().GetMethod(method, SkypeFixture.All).Invoke(target, args);
-        }
-
-        private static object Field(object target, string field)
-        {
-            return target.GetType().GetField(field, SkypeFixture.All).GetValue(target);
-        }
 
         private ContactInfo Contact(string id)
         {
@@ -162,7 +138,7 @@ namespace GARVAVIK.Tests
             return Ui(() =>
             {
                 FATabStripItem tab = f.Main.formConversation.tabConversation.Items.Cast<FATabStripItem>().FirstOrDefault(t => t.Name == "alice.s" + id);
-                return tab == null ? "" : ((RichTextBox)Field(tab.Controls[0], "rtbHistory")).Text;
+                return tab == null ? "" : Get<RichTextBox>(tab.Controls[0], "rtbHistory").Text;
             });
         }
 
@@ -174,28 +150,16 @@ namespace GARVAVIK.Tests
             Assert.True(Ui(() => Skype.isLogin));
         }
 
-        private void SelectAndCall(string id, string handler)
+        /// <summary>Sets dave's block with an option of FrmPrivacy.</summary>
+        private void Privacy(string option)
         {
             Ui(() =>
             {
-                f.Main.tvContacts.SelectedNode = f.Main.tvContacts.Nodes.Find(id + "@alice.s.Skype", true).First();
-                Call(f.Main, handler, null, EventArgs.Empty);
+                FrmPrivacy form = new FrmPrivacy("Skype", f.Main, Contact("dave.s"));
+                Call(form, option, null, EventArgs.Empty);
+                Call(form, "btOK_Click", null, EventArgs.Empty);
+                form.Dispose();
             });
-        }
-
-        /// <summary>Toggles dave's block from the contact menu, or sets it with an option of FrmPrivacy.</summary>
-        private void Block(bool privacy, string option)
-        {
-            if (!privacy)
-                SelectAndCall("dave.s", "miBock_Click");
-            else
-                Ui(() =>
-                {
-                    FrmPrivacy form = new FrmPrivacy("Skype", f.Main, Contact("dave.s"));
-                    Call(form, option, null, EventArgs.Empty);
-                    Call(form, "btOK_Click", null, EventArgs.Empty);
-                    form.Dispose();
-                });
         }
 
         [Fact]
@@ -207,7 +171,7 @@ namespace GARVAVIK.Tests
                 SignIn();
                 Assert.True(Ui(() => Skype.isAPIConnect && Skype.ProtocolVersion == 7 && Skype.skypeUsername == "alice.s"));
                 Assert.Equal(ConnectionState.Connected, f.Alice.ConnectionState);
-                Until(() => Contact("bob.s").Status == ContactStatus.Away, "bob away");
+                Assert.True(Wait(() => Contact("bob.s").Status == ContactStatus.Away), "bob away");
                 Assert.EndsWith(" - ( at lunch )", Contact("bob.s").ScreenName);
                 bob.Clear();
                 Ui(() => f.Main.DisconnectService(f.Alice));
@@ -223,7 +187,7 @@ namespace GARVAVIK.Tests
             // The user closes the Skype client: the program logs out, and the client, started
             // again, shows its login window.
             Ui(() => Win32API.SendMessage(Win32API.FindWindowNullWindowCaption("tSkMainForm.UnicodeClass", 0), (uint)Win32API.Message.WM_CLOSE, 0, 0));
-            Until(() => f.Alice.ConnectionState == ConnectionState.Disconnected, "logged out");
+            Assert.True(Wait(() => f.Alice.ConnectionState == ConnectionState.Disconnected), "logged out");
             f.Alice.Password = "wrong";
             try
             {
@@ -245,7 +209,7 @@ namespace GARVAVIK.Tests
             {
                 SignIn();
                 bob.Line.Message("alice.s", "hi alice");
-                Until(() => History("bob.s").Contains("hi alice"), "the message in a new tab");
+                Assert.True(Wait(() => History("bob.s").Contains("hi alice")), "the message in a new tab");
                 Ui(() =>
                 {
                     UsCtrTabpage panel = (UsCtrTabpage)f.Main.formConversation.tabConversation.Items["alice.sbob.s"].Controls[0];
@@ -256,10 +220,10 @@ namespace GARVAVIK.Tests
 
                 Ui(() => f.Main.DisconnectService(f.Alice));
                 bob.Line.Message("alice.s", "while you were away");
-                Until(() => Ui(() => Skype.skypeConnection.GetMissedChatMessageList().Count) > 0, "the missed message");
+                Assert.True(Wait(() => Skype.skypeConnection.GetMissedChatMessageList().Count > 0), "the missed message");
                 Assert.DoesNotContain("while you were away", History("bob.s"));
                 SignIn();
-                Until(() => History("bob.s").Contains("while you were away"), "the missed message in the tab");
+                Assert.True(Wait(() => History("bob.s").Contains("while you were away")), "the missed message in the tab");
             }
         }
 
@@ -293,8 +257,8 @@ namespace GARVAVIK.Tests
                     Assert.Equal(Color.Red.ToArgb(), got.GetPixel(10, 10).ToArgb());
 
                 bob.Line.SetStatus("dnd", "call me later");
-                Until(() => Contact("bob.s").Status == ContactStatus.DoNotDisturb, "bob's status");
-                Until(() => Contact("bob.s").ScreenName.EndsWith(" - ( call me later )"), "bob's mood");
+                Assert.True(Wait(() => Contact("bob.s").Status == ContactStatus.DoNotDisturb), "bob's status");
+                Assert.True(Wait(() => Contact("bob.s").ScreenName.EndsWith(" - ( call me later )")), "bob's mood");
             }
         }
 
@@ -308,11 +272,11 @@ namespace GARVAVIK.Tests
                 {
                     FrmFindAddContacts find = new FrmFindAddContacts();
                     find.Show(f.Main);
-                    ComboBox services = (ComboBox)Field(find, "icbServices");
+                    ComboBox services = (ComboBox)Get(find, "icbServices");
                     services.SelectedIndex = services.Items.Cast<object>().ToList().FindIndex(s => s.ToString() == "Skype");
-                    ((TextBox)Field(find, "tbUserID")).Text = "carol";
+                    ((TextBox)Get(find, "tbUserID")).Text = "carol";
                     Call(find, "btSearch_Click", null, EventArgs.Empty);
-                    ListView found = (ListView)Field(find, "lvResult");
+                    ListView found = (ListView)Get(find, "lvResult");
                     Assert.Equal(new[] { "carol.s", "Carol", "Norway", "Oslo" }, found.Items[0].SubItems.Cast<ListViewItem.ListViewSubItem>().Select(s => s.Text));
                     found.Items[0].Selected = true;
                     Call(find, "btAddFromList_Click", null, EventArgs.Empty);
@@ -321,12 +285,12 @@ namespace GARVAVIK.Tests
                 carol.Wait("ADDREQ", "alice.s");
                 Assert.Equal(ContactStatus.Pending, Contact("carol.s").Status);
                 carol.Line.Answer("alice.s", true, "");
-                Until(() => Contact("carol.s").Status == ContactStatus.Online, "carol accepted");
+                Assert.True(Wait(() => Contact("carol.s").Status == ContactStatus.Online), "carol accepted");
 
                 // carol asks alice: the request form opens, and Yes accepts her
                 carol.Line.Add("alice.s", "Contacts", "hello");
                 FrmAddRequest request = null;
-                Until(() => (request = Ui(() => Application.OpenForms.OfType<FrmAddRequest>().FirstOrDefault())) != null, "the request form");
+                Assert.True(Wait(() => (request = Application.OpenForms.OfType<FrmAddRequest>().FirstOrDefault()) != null), "the request form");
                 Ui(() => Call(request, "btYes_Click", null, EventArgs.Empty));
                 carol.Wait("ACCEPTED", "alice.s");
                 Ui(() => f.Main.RemoveBlockContact(Contact("carol.s"), true));
@@ -334,30 +298,28 @@ namespace GARVAVIK.Tests
         }
 
         [Fact]
-        public void BlockUnblock_Privacy_Rename_Remove()
+        public void PrivacyBlockUnblock_Remove()
         {
             using (OtherSide dave = new OtherSide(f.Server, "dave.s", "date"))
             {
                 SignIn();
-                Until(() => Contact("dave.s").Status == ContactStatus.Online, "dave online");
-                // Block and unblock from the contact menu, then with the privacy options.
-                foreach (bool privacy in new[] { false, true })
+                Assert.True(Wait(() => Contact("dave.s").Status == ContactStatus.Online), "dave online");
+                // A right click on dave takes Rename and Block out of the contact menu (cmContact has both at first).
+                Assert.False(Ui(() =>
                 {
-                    dave.Clear();
-                    Block(privacy, "miblockBelow_Click");
-                    dave.Wait("PRESENCE", "alice.s", "offline");
-                    Assert.Equal(ContactStatus.Block, Contact("dave.s").Status);
-                    dave.Clear();
-                    Block(privacy, "miAllowAll_Click");
-                    dave.Wait("PRESENCE", "alice.s", "online");
-                    Assert.Equal(ContactStatus.Online, Contact("dave.s").Status);
-                }
-
-                // Rename as miRename_Click does for Skype: the name stays when dave's status changes.
-                Ui(() => Skype.Rename("dave.s", "David"));
-                dave.Line.SetStatus("away", "");
-                Until(() => Contact("dave.s").Status == ContactStatus.Away, "dave away");
-                Assert.Equal("David", Contact("dave.s").ScreenName);
+                    Rectangle at = f.Main.tvContacts.Nodes.Find("dave.s@alice.s.Skype", true).First().Bounds;
+                    Call(f.Main, "tvContacts_MouseUp", null, new MouseEventArgs(MouseButtons.Right, 1, at.X + 1, at.Y + 1, 0));
+                    return f.Main.cmContact.Items.Contains(Get<ToolStripItem>(f.Main, "miRename")) || f.Main.cmContact.Items.Contains(Get<ToolStripItem>(f.Main, "miBock"));
+                }));
+                // Block and unblock with the privacy options.
+                dave.Clear();
+                Privacy("miblockBelow_Click");
+                dave.Wait("PRESENCE", "alice.s", "offline");
+                Assert.Equal(ContactStatus.Block, Contact("dave.s").Status);
+                dave.Clear();
+                Privacy("miAllowAll_Click");
+                dave.Wait("PRESENCE", "alice.s", "online");
+                Assert.Equal(ContactStatus.Online, Contact("dave.s").Status);
 
                 Ui(() => f.Main.RemoveBlockContact(Contact("dave.s"), true));
                 Assert.Null(Contact("dave.s"));

@@ -3,27 +3,23 @@ using System.Configuration;
 using System.Drawing;
 using System.IO;
 using System.Linq;
-using System.Reflection;
 using System.Threading;
 using System.Windows.Forms;
 using Microsoft.Win32;
 using Xunit;
+using static GARVAVIK.Tests.UiThread;
 
 namespace GARVAVIK.Tests
 {
-    /// <summary>Reflection and waiting helpers for the start, preferences and account tests.</summary>
+    /// <summary>Program's data and forms for the start, preferences and account tests.</summary>
     static class App
     {
-        public const BindingFlags All = BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance | BindingFlags.Static;
         public static readonly Type Program = typeof(FrmMain).Assembly.GetType("GARVAVIK.Program");
         public static ApplicationSettingsBase Settings =>
             (ApplicationSettingsBase)typeof(FrmMain).Assembly.GetType("GARVAVIK.Properties.Settings").GetProperty("Default").GetValue(null);
 
         public static object Get(string member) => Program.GetField(member).GetValue(null);
         public static void Set(string member, object value) => Program.GetField(member).SetValue(null, value);
-        public static object Call(object target, string method, params object[] args) =>
-            (target as Type ?? target.GetType()).GetMethod(method, All).Invoke(target is Type ? null : target, args);
-        public static T F<T>(object o, string field) => (T)o.GetType().GetField(field, All).GetValue(o);
         public static ConfigInfo Config => (ConfigInfo)Get("configInfo");
 
         /// <summary>A new folder for the program's files; the Skype check finds the Skype key, so no notice waits at start.</summary>
@@ -34,17 +30,6 @@ namespace GARVAVIK.Tests
             Set("PathApp", dir);
             Registry.CurrentUser.CreateSubKey(@"Software\Skype\Phone").Close();
             return dir;
-        }
-
-        public static T Until<T>(Func<T> get, string what) where T : class
-        {
-            for (DateTime end = DateTime.Now.AddSeconds(20); ; Thread.Sleep(100))
-            {
-                T value = get();
-                if (value != null)
-                    return value;
-                Assert.True(DateTime.Now < end, "timed out waiting for " + what + "; open: " + Open());
-            }
         }
 
         /// <summary>Forms opened before the last StartProgram (by other tests), which Shown leaves out.</summary>
@@ -75,7 +60,7 @@ namespace GARVAVIK.Tests
             Set("GroupList", new System.Collections.Specialized.StringCollection());
             Set("configInfo", null);
             Settings.Reload();
-            Thread main = new Thread(() => Program.GetMethod("Main", All).Invoke(null, null));
+            Thread main = new Thread(() => Call(Program, "Main"));
             main.SetApartmentState(ApartmentState.STA);
             main.IsBackground = true;
             main.Start();
@@ -91,13 +76,13 @@ namespace GARVAVIK.Tests
         private static FrmSettingPreference Wizard()
         {
             FrmSettingPreference pref = App.Shown<FrmSettingPreference>();
-            return pref != null && (bool)pref.Invoke((Func<bool>)(() => App.F<Control>(pref, "grNorlefen").Visible
-                && !App.F<TreeView>(pref, "tvSettings").Visible && App.F<Button>(pref, "btNextFirstTime").Visible)) ? pref : null;
+            return pref != null && (bool)pref.Invoke((Func<bool>)(() => Get<Control>(pref, "grNorlefen").Visible
+                && !Get<TreeView>(pref, "tvSettings").Visible && Get<Button>(pref, "btNextFirstTime").Visible)) ? pref : null;
         }
 
         private void Exit(FrmMain main)
         {
-            main.BeginInvoke((MethodInvoker)(() => App.F<ToolStripMenuItem>(main, "miExit").PerformClick()));
+            main.BeginInvoke((MethodInvoker)(() => Get<ToolStripMenuItem>(main, "miExit").PerformClick()));
             Assert.True(run.Join(20000), "File > Exit ends the program; open: " + App.Open());
         }
 
@@ -108,18 +93,18 @@ namespace GARVAVIK.Tests
             {
                 string dir = App.NewFolder("StartTests");
                 run = App.StartProgram();
-                FrmSettingPreference pref = App.Until(Wizard, "the first-run page of Preferences");
+                FrmSettingPreference pref = Until(Wizard, "the first-run page of Preferences");
                 // Typed again until it stays: Mono can run this while Load still fills the page.
-                App.Until(() => (bool)pref.Invoke((Func<bool>)(() =>
+                Until(() => (bool)pref.Invoke((Func<bool>)(() =>
                 {
-                    bool kept = App.F<TextBox>(pref, "txtNickName").Text == "Neo" && App.F<Button>(pref, "btNextFirstTime").Enabled;
-                    App.F<TextBox>(pref, "txtNickName").Text = "Neo";
+                    bool kept = Get<TextBox>(pref, "txtNickName").Text == "Neo" && Get<Button>(pref, "btNextFirstTime").Enabled;
+                    Get<TextBox>(pref, "txtNickName").Text = "Neo";
                     return kept;
                 })) ? pref : null, "the nickname to stay typed");
-                pref.BeginInvoke((MethodInvoker)(() => App.F<Button>(pref, "btNextFirstTime").PerformClick()));
-                FrmAccountManager manager = App.Until(() => App.Shown<FrmAccountManager>(), "the account manager after Next");
-                FrmMain main = App.Until(() => App.Shown<FrmMain>(true), "the main window");
-                App.Until(() => pref.IsHandleCreated ? null : pref, "Preferences to close");
+                pref.BeginInvoke((MethodInvoker)(() => Get<Button>(pref, "btNextFirstTime").PerformClick()));
+                FrmAccountManager manager = Until(() => App.Shown<FrmAccountManager>(), "the account manager after Next");
+                FrmMain main = Until(() => App.Shown<FrmMain>(true), "the main window");
+                Until(() => pref.IsHandleCreated ? null : pref, "Preferences to close");
                 Thread.Sleep(500);
                 main.Invoke((MethodInvoker)delegate
                 {
@@ -136,8 +121,8 @@ namespace GARVAVIK.Tests
                 Assert.DoesNotContain(App.Settings.Properties.Cast<SettingsProperty>(), p => "".Equals(App.Settings[p.Name]));
 
                 run = App.StartProgram();
-                main = App.Until(() => App.Shown<FrmMain>(), "the main window at the second start");
-                App.Until(() => (string)main.Invoke((Func<string>)(() => main.lbUser.Text)) == "Neo" ? main : null, "the saved nickname on the main window");
+                main = Until(() => App.Shown<FrmMain>(), "the main window at the second start");
+                Until(() => (string)main.Invoke((Func<string>)(() => main.lbUser.Text)) == "Neo" ? main : null, "the saved nickname on the main window");
                 main.Invoke((MethodInvoker)delegate
                 {
                     Assert.Null(App.Shown<FrmSettingPreference>());

@@ -6,6 +6,7 @@ using System.Linq;
 using System.Reflection;
 using System.Threading;
 using System.Windows.Forms;
+using Xunit;
 
 namespace GARVAVIK.Tests
 {
@@ -18,6 +19,12 @@ namespace GARVAVIK.Tests
         public static readonly List<string> Boxes = new List<string>();
         /// <summary>Answers a modal box itself (true) before it would be closed.</summary>
         public static Func<Form, bool> Answer = f => false;
+
+        /// <summary>From now on the modal boxes of type T are answered by answer, not closed.</summary>
+        public static void AnswerWith<T>(Action<T> answer) where T : Form
+        {
+            Answer = f => { if (f is T) answer((T)f); return f is T; };
+        }
 
         /// <summary>Starts the thread once; with closeBoxes, modal boxes are closed (their texts kept) as a user would.</summary>
         public static void StartUi(bool closeBoxes = true)
@@ -62,17 +69,29 @@ namespace GARVAVIK.Tests
 
         public static T Ui<T>(Func<T> f) { return (T)Pump.Invoke(f); }
         public static void Ui(Action a) { Pump.Invoke(a); }
+        /// <summary>Calls a method of o, or a static one of o when o is a Type.</summary>
         public static object Call(object o, string method, params object[] args)
         {
-            return o.GetType().GetMethods(Any).First(m => m.Name == method && m.GetParameters().Length == args.Length).Invoke(o, args);
+            return (o as Type ?? o.GetType()).GetMethods(Any).First(m => m.Name == method && m.GetParameters().Length == args.Length).Invoke(o is Type ? null : o, args);
         }
         public static object Get(object o, string field) { return o.GetType().GetField(field, Any).GetValue(o); }
         public static T Get<T>(object o, string field) { return (T)Get(o, field); }
 
-        public static bool Wait(Func<bool> done, int seconds = 10)
+        /// <summary>Waits until done, run on the UI thread, is true.</summary>
+        public static bool Wait(Func<bool> done, int seconds = 10) { return Poll(() => Ui(done), seconds); }
+
+        /// <summary>Waits for a value from get, run on the calling thread (as for the forms of another UI thread); fails the test, naming what, without one.</summary>
+        public static T Until<T>(Func<T> get, string what) where T : class
+        {
+            T value = null;
+            Assert.True(Poll(() => (value = get()) != null, 20), "timed out waiting for " + what);
+            return value;
+        }
+
+        static bool Poll(Func<bool> done, int seconds)
         {
             for (DateTime end = DateTime.Now.AddSeconds(seconds); DateTime.Now < end; Thread.Sleep(50))
-                if (Ui(done))
+                if (done())
                     return true;
             return false;
         }
