@@ -274,9 +274,12 @@ namespace GARVAVIK.Tests
                     find.Show(f.Main);
                     ComboBox services = (ComboBox)Get(find, "icbServices");
                     services.SelectedIndex = services.Items.Cast<object>().ToList().FindIndex(s => s.ToString() == "Skype");
+                    ListView found = (ListView)Get(find, "lvResult");
+                    ((TextBox)Get(find, "tbUserID")).Text = "nobody-xyz";
+                    Call(find, "btSearch_Click", null, EventArgs.Empty);
+                    Assert.Equal(((System.Collections.Specialized.StringDictionary)SkypeFixture.Program.GetField("Language").GetValue(null))["ThereAreNoResult"], found.Items.Cast<ListViewItem>().Single().Text);
                     ((TextBox)Get(find, "tbUserID")).Text = "carol";
                     Call(find, "btSearch_Click", null, EventArgs.Empty);
-                    ListView found = (ListView)Get(find, "lvResult");
                     Assert.Equal(new[] { "carol.s", "Carol", "Norway", "Oslo" }, found.Items[0].SubItems.Cast<ListViewItem.ListViewSubItem>().Select(s => s.Text));
                     found.Items[0].Selected = true;
                     Call(find, "btAddFromList_Click", null, EventArgs.Empty);
