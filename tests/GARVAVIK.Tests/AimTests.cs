@@ -31,20 +31,6 @@ namespace GARVAVIK.Tests
         static ContactStore Contacts => (ContactStore)Prog.GetField("contact").GetValue(null);
         static ConfigInfo Config => (ConfigInfo)Prog.GetField("configInfo").GetValue(null);
 
-        class Peer
-        {
-            public readonly LineClient Client = new LineClient();
-            readonly List<string> lines = new List<string>();
-            public Peer(int port, string id, string password)
-            {
-                Client.Received += (cmd, f) => { lock (lines) lines.Add(cmd + " " + string.Join(" ", f)); };
-                Client.Connect("127.0.0.1", port);
-                Assert.True(Client.SignIn("aim", id, password));
-            }
-            public bool Got(string start, string part = "") { lock (lines) return lines.Any(l => l.StartsWith(start) && l.Contains(part)); }
-            public string Last(string start) { lock (lines) return lines.LastOrDefault(l => l.StartsWith(start)); }
-        }
-
         public AimTests()
         {
             StartUi();
@@ -55,16 +41,7 @@ namespace GARVAVIK.Tests
             server = Server.Start(Path.Combine(dir, "accounts.txt"), 0, 0, 0, 0, 0);
             main = Ui(() =>
             {
-                Prog.GetField("PathApp").SetValue(null, dir);
-                Prog.GetField("configInfo").SetValue(null, new ConfigInfo());
-                Prog.GetField("account").SetValue(null, new Account());
-                Prog.GetField("contact").SetValue(null, new ContactStore());
-                System.Collections.Specialized.StringCollection groups = (System.Collections.Specialized.StringCollection)Prog.GetField("GroupList").GetValue(null);
-                if (!groups.Contains("Others"))
-                    groups.Add("Others");
-                FrmMain m = new FrmMain();
-                IntPtr handle = m.Handle;
-                m.formSettingPreference.InitializeConfig();
+                FrmMain m = NewMain(dir);
                 Config.PageAIM.AuHost = "127.0.0.1";
                 Config.PageAIM.AuPort = server.Ports[2].ToString();
                 ((ToolStripMenuItem)Get(m, "miByService")).PerformClick();
@@ -90,7 +67,7 @@ namespace GARVAVIK.Tests
 
         Peer SignInPeer(string id, string password)
         {
-            Peer p = new Peer(server.Ports[2], id, password);
+            Peer p = new Peer(server.Ports[2], "aim", id, password);
             peers.Add(p);
             return p;
         }

@@ -28,19 +28,6 @@ namespace GARVAVIK.Tests
         static Account Accounts => (Account)Prog.GetField("account").GetValue(null);
         static ContactStore Contacts => (ContactStore)Prog.GetField("contact").GetValue(null);
 
-        class Peer
-        {
-            public readonly LineClient Client = new LineClient();
-            readonly List<string> lines = new List<string>();
-            public Peer(int port, string id, string password)
-            {
-                Client.Received += (cmd, f) => { lock (lines) lines.Add(cmd + " " + string.Join(" ", f)); };
-                Client.Connect("127.0.0.1", port);
-                Assert.True(Client.SignIn("icq", id, password));
-            }
-            public bool Got(string line) { lock (lines) return lines.Any(l => l.StartsWith(line)); }
-        }
-
         public IcqTests()
         {
             StartUi();
@@ -51,16 +38,7 @@ namespace GARVAVIK.Tests
             server = Server.Start(Path.Combine(dir, "accounts.txt"), 0, 0, 0, 0, 0);
             main = Ui(() =>
             {
-                Prog.GetField("PathApp").SetValue(null, dir);
-                Prog.GetField("configInfo").SetValue(null, new ConfigInfo());
-                Prog.GetField("account").SetValue(null, new Account());
-                Prog.GetField("contact").SetValue(null, new ContactStore());
-                System.Collections.Specialized.StringCollection groups = (System.Collections.Specialized.StringCollection)Prog.GetField("GroupList").GetValue(null);
-                if (!groups.Contains("Others"))
-                    groups.Add("Others");
-                FrmMain m = new FrmMain();
-                IntPtr handle = m.Handle;
-                m.formSettingPreference.InitializeConfig();
+                FrmMain m = NewMain(dir);
                 PageICQ page = ((ConfigInfo)Prog.GetField("configInfo").GetValue(null)).PageICQ;
                 page.AuHost = "127.0.0.1";
                 page.AuPort = server.Ports[2].ToString();
@@ -88,7 +66,7 @@ namespace GARVAVIK.Tests
 
         Peer SignInPeer(string id, string password)
         {
-            Peer p = new Peer(server.Ports[2], id, password);
+            Peer p = new Peer(server.Ports[2], "icq", id, password);
             peers.Add(p);
             return p;
         }

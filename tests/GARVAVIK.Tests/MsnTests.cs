@@ -155,17 +155,13 @@ namespace GARVAVIK.Tests
             Func<TabPageMSN> theirs = () => (TabPageMSN)conv.tabConversation.Items["bob@hotmail.comalice@hotmail.com"];
             Func<TabPageMSN, string> history = t => ((RichTextBox)Get(t.tabPageMSN, "rtbHistory")).Text;
             // Alice, on another machine, writes first: bob's conversation window opens with her text and its input box.
-            List<string> got = new List<string>();
-            StandIn.LineClient other = new StandIn.LineClient();
-            other.Received += (cmd, f) => { lock (got) got.Add(cmd + " " + string.Join(" ", f)); };
-            other.Connect("127.0.0.1", server.Ports[2]);
-            Assert.True(other.SignIn("msn", "alice@hotmail.com", "apple"));
-            other.Message("bob@hotmail.com", "Good morning");
+            Peer other = new Peer(server.Ports[2], "msn", "alice@hotmail.com", "apple");
+            other.Client.Message("bob@hotmail.com", "Good morning");
             Assert.True(Wait(() => theirs() != null && history(theirs()).Contains("Good morning")), "bob's tab shows the text");
             Assert.True(Wait(() => conv.Visible && conv.RectangleToScreen(conv.ClientRectangle).Contains(theirs().tabPageMSN.rtbInput.RectangleToScreen(theirs().tabPageMSN.rtbInput.ClientRectangle))), "input box inside the window");
             Ui(() => { theirs().tabPageMSN.rtbInput.Text = "Hi there"; Call(theirs(), "sendMessage"); });
-            Assert.True(Wait(() => { lock (got) return got.Contains("MSG bob@hotmail.com Hi there"); }), "alice gets the answer");
-            other.SignOut();
+            Assert.True(Wait(() => other.Got("MSG bob@hotmail.com Hi there")), "alice gets the answer");
+            other.Client.SignOut();
             SignIn(alice);
             Assert.True(Wait(() => Node(alice, "bob@hotmail.com") != null && Contact(alice, "bob@hotmail.com").Status == ContactStatus.Online));
             // A tab opened from the contact list sends before it has received anything.

@@ -67,6 +67,23 @@ namespace GARVAVIK.Tests
             return f.Text + ": " + string.Join(" ", f.GetType().GetFields(Any).Where(x => x.FieldType == typeof(string)).Select(x => (string)x.GetValue(f)));
         }
 
+        /// <summary>A main window on empty configuration, accounts and contacts kept in dir, with the group "Others"; run on the pump.</summary>
+        public static FrmMain NewMain(string dir)
+        {
+            Type program = typeof(FrmMain).Assembly.GetType("GARVAVIK.Program");
+            program.GetField("PathApp").SetValue(null, dir);
+            program.GetField("configInfo").SetValue(null, new ConfigInfo());
+            program.GetField("account").SetValue(null, new Account());
+            program.GetField("contact").SetValue(null, new ContactStore());
+            System.Collections.Specialized.StringCollection groups = (System.Collections.Specialized.StringCollection)program.GetField("GroupList").GetValue(null);
+            if (!groups.Contains("Others"))
+                groups.Add("Others");
+            FrmMain m = new FrmMain();
+            IntPtr handle = m.Handle;
+            m.formSettingPreference.InitializeConfig();
+            return m;
+        }
+
         public static T Ui<T>(Func<T> f) { return (T)Pump.Invoke(f); }
         public static void Ui(Action a) { Pump.Invoke(a); }
         /// <summary>Calls a method of o, or a static one of o when o is a Type.</summary>
