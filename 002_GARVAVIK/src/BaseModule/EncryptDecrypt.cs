@@ -126,12 +126,21 @@ namespace GARVAVIK.BaseModule
             }
             catch (Exception e)
             {
-                cryptostream.Close();
-                cryptostream.Dispose();
-                fsInput.Close();
-                fsInput.Dispose();
-                fsEncrypted.Close();
-                fsEncrypted.Dispose();
+                if (cryptostream != null)
+                {
+                    cryptostream.Close();
+                    cryptostream.Dispose();
+                }
+                if (fsInput != null)
+                {
+                    fsInput.Close();
+                    fsInput.Dispose();
+                }
+                if (fsEncrypted != null)
+                {
+                    fsEncrypted.Close();
+                    fsEncrypted.Dispose();
+                }
             }
         }
 
@@ -203,13 +212,22 @@ namespace GARVAVIK.BaseModule
             }
             catch (Exception e)
             {
-                fsDecrypted.Close();
-                fsDecrypted.Dispose();
-                fsread.Close();
-                fsread.Dispose();
-                cryptostreamDecr.Clear();
-                cryptostreamDecr.Close();
-                cryptostreamDecr.Dispose();
+                if (fsDecrypted != null)
+                {
+                    fsDecrypted.Close();
+                    fsDecrypted.Dispose();
+                }
+                if (fsread != null)
+                {
+                    fsread.Close();
+                    fsread.Dispose();
+                }
+                if (cryptostreamDecr != null)
+                {
+                    cryptostreamDecr.Clear();
+                    cryptostreamDecr.Close();
+                    cryptostreamDecr.Dispose();
+                }
             }
         }
 
