@@ -241,10 +241,13 @@ namespace GARVAVIK
 		
 		void FrmAccountManager_FormClosing(object sender, FormClosingEventArgs e)
 		{
-			// Closing only hides the form and cancels the close, so the same instance and its list
-			// survive; accounts are saved on every close.
-			Visible = false;
-			e.Cancel = true;
+			// A close by the user only hides the form and cancels the close, so the same instance
+			// and its list survive; accounts are saved on every close.
+			if (e.CloseReason == CloseReason.UserClosing)
+			{
+				Visible = false;
+				e.Cancel = true;
+			}
 			Program.saveAccounts();
 		}
 
