@@ -709,6 +709,7 @@ namespace GARVAVIK
         private void clearControl()
         {
             cbAccount.Items.Clear();
+            lvResult.Items.Clear();
             gbUserID.Visible = false;
             tbUserID.Clear();
             gbEmailAddress.Visible = false;
