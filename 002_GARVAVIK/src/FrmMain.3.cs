@@ -563,6 +563,9 @@ namespace GARVAVIK
                 // input comes back unchanged.
                 Encoding sjis = Encoding.GetEncoding(51932);
                 byte[] byteSjis = sjis.GetBytes(strReturn);
+                // Text the code page can't hold (Korean, accented letters) comes back unchanged.
+                if (sjis.GetString(byteSjis) != strReturn)
+                    return strReturn;
                 byte[] byteUtf8 = Encoding.Convert(sjis, utf8, byteSjis);
                 // The buffer is sized from the decoded character count of the converted bytes, not
                 // from the input length, because one character may take several bytes.
