@@ -157,9 +157,9 @@ namespace GARVAVIK
                         }
 
                         // This indexes the group root by ci.Group directly, so it relies on a root
-                        // named exactly like the group. If none exists, the indexer yields null,
-                        // and the exception is logged by the catch.
-                        if (!tvContacts.Nodes[nodeName].Nodes.ContainsKey(filterUserName))
+                        // named exactly like the group. If none exists, the contact is added
+                        // through AddContactsShowGroup.
+                        if (!tvContacts.Nodes.ContainsKey(nodeName) || !tvContacts.Nodes[nodeName].Nodes.ContainsKey(filterUserName))
                         {
                             if (miShowOfflineContacts.Checked)
                                 AddContactsShowGroup(ci, 2, true);
@@ -900,7 +900,7 @@ namespace GARVAVIK
                             {
                                 // Unlike the show-offline branch, which skips contacts already
                                 // present, this branch removes the existing child and rebuilds it.
-                                if (tvContacts.Nodes[contact.Group].Nodes.ContainsKey(filterUserName))
+                                if (tvContacts.Nodes.ContainsKey(contact.Group) && tvContacts.Nodes[contact.Group].Nodes.ContainsKey(filterUserName))
                                     tvContacts.Nodes[contact.Group].Nodes[filterUserName].Remove();
                                 String name = getUnicode(contact.Group);
                                 if (!tvContacts.Nodes.ContainsKey(name))
