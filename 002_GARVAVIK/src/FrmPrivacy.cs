@@ -145,6 +145,12 @@ namespace GARVAVIK
                     return;
                 }
             }
+            // A "below" option chosen for another account does not carry over to this one.
+            if ((int)btPrivacyOption.Tag == 3 || (int)btPrivacyOption.Tag == 5)
+            {
+                btPrivacyOption.Text = miAllowAll.Text;
+                btPrivacyOption.Tag = 1;
+            }
         }
 
         private void btSelectUser_Click(object sender, EventArgs e)
