@@ -466,9 +466,10 @@ namespace GARVAVIK
                         try
                         {
                             int j = this.lsAccountListPOP3.SelectedIndex;
+                            PagePOP3 ppc = null;
                             if (j >= 0)
                             {
-                                PagePOP3 ppc = Program.configInfo.AccountPOP3[j] as PagePOP3;
+                                ppc = Program.configInfo.AccountPOP3[j] as PagePOP3;
                                 Program.configInfo.AccountPOP3.Remove(ppc);
                                 this.lsAccountListPOP3.Items.Remove(this.lsAccountListPOP3.SelectedItem);
                             }
@@ -485,6 +486,11 @@ namespace GARVAVIK
                                     // server and user is not reported as a duplicate.
                                     if (Program.configInfo.AccountPOP3.Contains(this.txtPOP3Server.Text, this.txtUserNamePOP3.Text))
                                     {
+                                        if (ppc != null)
+                                        {
+                                            Program.configInfo.AccountPOP3.Add(ppc);
+                                            this.lsAccountListPOP3.Items.Insert(j, ppc.FullName);
+                                        }
                                         OMMessageBox first = new OMMessageBox();
                                         first.Show(this.accountExisted, this.addAccount, MessageBoxButtons.OK);
                                     }
