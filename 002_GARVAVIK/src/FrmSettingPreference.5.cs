@@ -234,11 +234,14 @@ namespace GARVAVIK
 				dlResult = mBox.Show(Program.Language["DoYouWantSaveTheChanges"], "ALVELIO Messenger", MessageBoxButtons.YesNoCancel);
 				if(dlResult == DialogResult.Yes)
 				{
-					// The form closes right after the save call even when the save did nothing,
-					// for example when a port tooltip is still set or Check() failed. In that case
-					// the changes are lost without a message.
+					// The form closes only when the save went through, which disables btNetSave.
+					// If the save did nothing, for example when a port tooltip is still set or
+					// Check() failed, the form stays open with the edits kept.
 					btNetSave_Click(sender, e);
-					Close();
+					if(!this.btNetSave.Enabled)
+					{
+						Close();
+					}
 				}
 				else if(dlResult == DialogResult.No)
 				{
