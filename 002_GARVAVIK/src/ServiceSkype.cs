@@ -150,7 +150,7 @@ namespace GARVAVIK
             #region USERSTATUS == CONNECTING
             // networkIsDisconnect tracks how the connection drops, and only after contacts have
             // loaded: ONLINE sets it to 1, then OFFLINE moves 1 to 2.
-            if (splitString[1] == "ONLINE")
+            if (splitString.Length > 1 && splitString[1] == "ONLINE")
             {
                 if (loadContactIsFinish)
                 {
@@ -160,7 +160,7 @@ namespace GARVAVIK
 
             }
             #endregion
-            if (splitString[1] == "OFFLINE")
+            if (splitString.Length > 1 && splitString[1] == "OFFLINE")
             {
                 if (loadContactIsFinish)
                 {
@@ -176,7 +176,7 @@ namespace GARVAVIK
             // A CONNECTING notice while networkIsDisconnect is 2 means the sequence ONLINE,
             // OFFLINE, CONNECTING has happened. The user is told the service was disconnected, and
             // the session is logged out without closing Skype.
-            if (splitString[1] == "CONNECTING")
+            if (splitString.Length > 1 && splitString[1] == "CONNECTING")
             {
                 if (loadContactIsFinish)
                 {
@@ -735,12 +735,17 @@ namespace GARVAVIK
         private void RemoveTab(string userName)  // remove Skype Tab
         {
 
+            List<FarsiLibrary.Win.FATabStripItem> itemsToRemove = new List<FarsiLibrary.Win.FATabStripItem>();
             foreach (FarsiLibrary.Win.FATabStripItem item in ((frmMain.formConversation).tabConversation.Items))
             {
                 if (item.Name.Contains(userName))
                 {
-                    (frmMain.formConversation).tabConversation.Items.Remove(item);
+                    itemsToRemove.Add(item);
                 }
+            }
+            foreach (FarsiLibrary.Win.FATabStripItem item in itemsToRemove)
+            {
+                (frmMain.formConversation).tabConversation.Items.Remove(item);
             }
 
         }
