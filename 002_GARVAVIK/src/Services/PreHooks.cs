@@ -12,11 +12,12 @@ namespace GARVAVIK.Services
         object IAccPreferencesHook.GetChildSpecifiers(string specifier)
         {
             List<string> childs = new List<string>();
+            string prefix = specifier.Length == 0 ? "" : specifier + ".";
             foreach (string child in has.Keys)
             {
-                // Any longer key with this prefix counts, so "ab" lists "abc" and nested
-                // descendants as well as direct children. Reset keys stay listed.
-                if (child.StartsWith(specifier) && !child.Equals(specifier))
+                // Keys below the specifier count, nested ones too, but not a key that only
+                // begins with the same text ("ab" does not list "abc"). Reset keys stay listed.
+                if (child.Length > prefix.Length && child.StartsWith(prefix))
                 {
                     childs.Add(child);
                 }
