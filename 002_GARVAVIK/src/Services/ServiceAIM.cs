@@ -216,9 +216,9 @@ namespace GARVAVIK.Services
                             if (mainForm.tvContacts.Nodes.ContainsKey(gtemp))
                             {
                                 // In status sort the existence check uses the recorded status
-                                // name, but the node is looked up under "Offline".
+                                // name; a contact that was online sits under "Online".
                                 if (mainForm.SortType == 2)
-                                    gtemp = "Offline";
+                                    gtemp = "Online";
                                 mainForm.tvContacts.Nodes[gtemp].Nodes[newUser.Name + "@" + accountAIM + ".AIM"].ImageKey = "AIM_block";
                                 mainForm.tvContacts.Nodes[gtemp].Nodes[newUser.Name + "@" + accountAIM + ".AIM"].SelectedImageKey = "AIM_block";
                             }
@@ -242,10 +242,12 @@ namespace GARVAVIK.Services
                                 mainForm.Activate();
                     }
                     if (Program.contact.Contains(oldUser.Name, Program.account[accountAIM, Service.AIM]))
+                    {
                         Program.contact[oldUser.Name, Program.account[accountAIM, Service.AIM]].Status = ContactStatus.Offline;
 
-                    Program.contact[oldUser.Name, Program.account[accountAIM, Service.AIM]].OnServer = true;   
-                    mainForm.OfflineContacts(Program.contact[oldUser.Name, Program.account[accountAIM, Service.AIM]]);
+                        Program.contact[oldUser.Name, Program.account[accountAIM, Service.AIM]].OnServer = true;   
+                        mainForm.OfflineContacts(Program.contact[oldUser.Name, Program.account[accountAIM, Service.AIM]]);
+                    }
                 }
             }
             else if (newState >= AccUserState.ACCUSERSTATE_ONLINE)
@@ -869,7 +871,7 @@ namespace GARVAVIK.Services
                             string entitycontents = htmlTag.Substring(positionInString + 1,
                                 semicolon - positionInString - 1);
 
-                            InsertEntity(entitycontents, htmlTag);
+                            InsertEntity(entitycontents, ref textseen);
 
                             //skip text plus semicolon altogether
                             positionInString = semicolon;
@@ -887,7 +889,7 @@ namespace GARVAVIK.Services
 
         }
       
-        protected void InsertEntity(string entitycontents, string htmlTag)
+        protected void InsertEntity(string entitycontents, ref string htmlTag)
         {
             entitycontents = entitycontents.ToLower();
 
