@@ -392,8 +392,9 @@ namespace GARVAVIK
                 }
                 catch (Exception ex)
                 {
-                    
+                    this.tabPageMSN.AddSendMessage("", "The message above could not be sent.");
                     Program.SaveExceptionError("sendMessage()", "TabPageMSN", ex.ToString());
+                    return;
                 }
 
                 tabPageMSN.Clear();
