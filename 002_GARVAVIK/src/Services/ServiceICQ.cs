@@ -1216,7 +1216,7 @@ namespace GARVAVIK.Services
 							break;
 						}
 						string entitycontents = htmlTag.Substring(i + 1, endidx - i - 1);
-						InsertEntity(entitycontents, htmlTag);
+						InsertEntity(entitycontents, ref retStr);
 						i = endidx;
 						break;
 					default:
@@ -1238,6 +1238,9 @@ namespace GARVAVIK.Services
 				Encoding utf8 = Encoding.UTF8;
 				Encoding unicode = Encoding.GetEncoding(51932);
 				byte[] unicodeBytes = unicode.GetBytes(result);
+				// Text the code page can't hold (Korean, accented letters) comes back unchanged.
+				if (unicode.GetString(unicodeBytes) != result)
+					return result;
 				byte[] utf8Bytes = Encoding.Convert(unicode, utf8, unicodeBytes);
 				char[] utf8Chars = new char[utf8.GetCharCount(utf8Bytes, 0, utf8Bytes.Length)];
 				utf8.GetChars(utf8Bytes, 0, utf8Bytes.Length, utf8Chars, 0);
@@ -1257,7 +1260,7 @@ namespace GARVAVIK.Services
 		0xA9 is copyright (&copy;)
 		0xAE is registered trademark (&reg;).
 		 * */
-		protected void InsertEntity(string entitycontents, string htmlTag)
+		protected void InsertEntity(string entitycontents, ref string htmlTag)
 		{
 			entitycontents = entitycontents.ToLower();
 			if (entitycontents == "quot")
