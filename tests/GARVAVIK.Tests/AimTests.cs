@@ -119,6 +119,8 @@ namespace GARVAVIK.Tests
             });
             bob.Client.SetStatus("away", "at lunch");
             Assert.True(Wait(() => Node("bob@alice.AIM").ImageKey == "AIM_busy" && Node("bob@alice.AIM").Text == "bob ( at lunch )"), "Bob away with his message");
+            bob.Client.SetStatus("away", "fish &amp; chips");
+            Assert.True(Wait(() => Node("bob@alice.AIM").Text == "bob ( fish & chips )"), "an entity in his message");
             bob.Client.SignOut();
             Assert.True(Wait(() => (Node("bob@alice.AIM")?.ImageKey ?? "AIM_offline") == "AIM_offline" && Contacts["bob", alice].Status == ContactStatus.Offline), "Bob offline");
         }

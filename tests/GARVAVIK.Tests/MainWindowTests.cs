@@ -176,6 +176,16 @@ namespace GARVAVIK.Tests
             Ui(() => main.miShowOfflineContacts.Checked = true);
             Assert.NotNull(Ui(() => Node(alice, "carol")));
 
+            // signed in again with offline contacts hidden, a group that is not in the group list gets its header
+            Ui(() => main.DisconnectService(alice));
+            Assert.True(Wait(() => alice.ConnectionState == ConnectionState.Disconnected));
+            Contacts["bob", alice].Group = "Work";
+            Ui(() => main.miShowOfflineContacts.Checked = false);
+            Ui(() => main.ConnectService(alice));
+            Ui(() => clients.Add(((Services.ServiceYahoo)main.chattingYahooAccount[alice.UserID]).YahooConnection));
+            Assert.True(Wait(() => Roots().Contains("Work")), Roots());
+            Ui(() => main.miShowOfflineContacts.Checked = true);
+
             Click("miAllSignOff_Click");
             Unhook();
             Click("miExit_Click");
@@ -212,6 +222,10 @@ namespace GARVAVIK.Tests
             });
             Assert.Equal("Home", Ui(() => Node(alice, "bob").Parent.Name));
             Assert.Equal("Home", Contacts["bob", alice].Group);
+
+            Select(Ui(() => main.tvContacts.Nodes["Home"]));
+            Modal(() => Click("miRename_Click"), Type("Café"));
+            Assert.Equal("Café,Others", Roots());   // not "Caf?": the code page 51932 round trip keeps what it can't hold
         }
 
         [Fact]
@@ -284,6 +298,24 @@ namespace GARVAVIK.Tests
             Assert.Equal("Yahoo_offline,Yahoo_offline", privacy("miAllowAll_Click"));
             Assert.Equal("Yahoo_offline,Yahoo_block", privacy("miAllowBelow_Click"));   // only bob
             Assert.Equal("Yahoo_block,Yahoo_offline", privacy("miblockBelow_Click"));   // all but bob
+        }
+
+        [Fact]
+        public void PrivacyBlockBelow_IsNotCarriedToAnAccountWithoutTheContact()
+        {
+            Start();
+            SignIn(alice, bob);
+            Select(Ui(() => Node(alice, "carol")));
+            Modal(() => Click("miPrivacy_Click"), f =>
+            {
+                ToolStripItem[] accounts = Get<ContextMenuStrip>(f, "ctmUser").Items.Cast<ToolStripItem>().ToArray();
+                Call(f, "mi_click", accounts.First(i => i.Text.StartsWith("alice(")), EventArgs.Empty);
+                Call(f, "miblockBelow_Click", f, EventArgs.Empty);
+                Call(f, "mi_click", accounts.First(i => i.Text.StartsWith("bob(")), EventArgs.Empty);
+                Call(f, "btOK_Click", f, EventArgs.Empty);
+                f.Close();
+            });
+            Assert.NotEqual(ContactStatus.Block, Contacts["carol", alice].Status);
         }
 
         [Fact]

@@ -134,6 +134,30 @@ namespace GARVAVIK.Tests
             Assert.NotEqual("msn.example.com", App.Config.PageMSN.LoginServer);
         }
 
+        [Fact]
+        public void Pop3Replace_WithAnotherAccountsServerAndUser_KeepsTheSelectedAccount()
+        {
+            App.Config.AccountPOP3.Clear();
+            App.Config.AccountPOP3.Add(new PagePOP3("alice@example.com", "pop.example.com", "110", "alice", "apple", "mail"));
+            App.Config.AccountPOP3.Add(new PagePOP3("bob@example.com", "pop.example.com", "110", "bob", "banana", "mail"));
+            Call(App.Program, "saveConfig");   // Preferences reads the saved configuration
+            FrmSettingPreference pref = OpenPreferences();
+            Ui(() =>
+            {
+                TreeView tree = Get<TreeView>(pref, "tvSettings");
+                tree.SelectedNode = tree.Nodes[0].Nodes[3];   // the POP3 page
+                Get<ListBox>(pref, "lsAccountListPOP3").SelectedIndex = 0;
+                Get<TextBox>(pref, "txtUserNamePOP3").Text = "bob";
+            });
+            f.Main.BeginInvoke((MethodInvoker)(() => Get<Button>(pref, "btReplace").PerformClick()));
+            OMMessageBox box = Until(() => App.Shown<OMMessageBox>(), "the account-exists message");
+            Ui(() => box.DialogResult = DialogResult.OK);
+            Assert.Equal(new[] { "alice", "bob" }, App.Config.AccountPOP3.Cast<PagePOP3>().Select(a => a.UserName).OrderBy(u => u));
+            Assert.Equal(2, Ui(() => Get<ListBox>(pref, "lsAccountListPOP3").Items.Count));
+            Ui(() => Get<Button>(pref, "btNetSave").Enabled = false);   // leave without saving
+            ClosePreferences(pref);
+        }
+
         /// <summary>Adds an account through the account manager's Add button; an OMMessageBox that opens is answered OK and its text returned.</summary>
         private string AddAccount(FrmAccountManager manager, string service, string id, string password, bool autoLogin)
         {

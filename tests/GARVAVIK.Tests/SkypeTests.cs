@@ -278,6 +278,9 @@ namespace GARVAVIK.Tests
                     ((TextBox)Get(find, "tbUserID")).Text = "nobody-xyz";
                     Call(find, "btSearch_Click", null, EventArgs.Empty);
                     Assert.Equal(((System.Collections.Specialized.StringDictionary)SkypeFixture.Program.GetField("Language").GetValue(null))["ThereAreNoResult"], found.Items.Cast<ListViewItem>().Single().Text);
+                    services.SelectedIndex = services.Items.Cast<object>().ToList().FindIndex(s => s.ToString() == "All Services");
+                    Assert.Empty(found.Items);   // another network's page starts without the last results
+                    services.SelectedIndex = services.Items.Cast<object>().ToList().FindIndex(s => s.ToString() == "Skype");
                     ((TextBox)Get(find, "tbUserID")).Text = "carol";
                     Call(find, "btSearch_Click", null, EventArgs.Empty);
                     Assert.Equal(new[] { "carol.s", "Carol", "Norway", "Oslo" }, found.Items[0].SubItems.Cast<ListViewItem.ListViewSubItem>().Select(s => s.Text));
