@@ -366,8 +366,8 @@ namespace GARVAVIK
                     // The log line holds only the local part of the contact's mail. Mail must
                     // already be set by a received message, otherwise this throws and the outer
                     // catch shows the error.
-                    this.SaveLogView("<b><font color=Gray>" + IDUser + "(" + DateTime.Now.ToString() + ") :</font>  </b>"
-                        + this.tabPageMSN.GetTextBody("MSN", " " + message.Text, true) + "<br>", this.IDUser , this.Mail.Substring(0, this.Mail.IndexOf('@')));
+                    this.SaveLogView(UsCtrTabpage.LogLine(IDUser, this.tabPageMSN.GetTextBody("MSN", " " + message.Text, true), true),
+                        this.IDUser , this.Mail.Substring(0, this.Mail.IndexOf('@')));
                 }
 
                 message.Color = tabPageMSN.color;
@@ -533,8 +533,8 @@ namespace GARVAVIK
                 tabPageMSN.AddReceivedMessage(sender.Name, font_Style + System.Net.WebUtility.HtmlEncode(message.Text));
 
                 if (IDUser != null)                
-                    this.SaveLogView("<font color=blue><b>" + System.Net.WebUtility.HtmlEncode(this.contact) + "(" + DateTime.Now.ToString() + ") : </font> </b>"
-                       + this.tabPageMSN.GetTextBody("MSN", " " + message.Text, true) + "<br>", this.IDUser, this.Mail.Substring(0, this.Mail.IndexOf('@')));
+                    this.SaveLogView(UsCtrTabpage.LogLine(System.Net.WebUtility.HtmlEncode(this.contact), this.tabPageMSN.GetTextBody("MSN", " " + message.Text, true), false),
+                       this.IDUser, this.Mail.Substring(0, this.Mail.IndexOf('@')));
                 
                 tabPageMSN.Friend = sender.Name;
 

@@ -211,12 +211,18 @@ namespace GARVAVIK
             }
         }
 
-        /// <summary>Logs one chat line: the sender and the time, grey when sent and blue when received, then the message.</summary>
-        public void SaveLogLine(string from, string html, bool sent, string account, string contact)
+        /// <summary>One chat log line: the sender and the time, grey when sent and blue when received, then the message.</summary>
+        public static string LogLine(string from, string html, bool sent)
         {
             string head = sent ? "<b><font color=Gray>" + from + "(" + DateTime.Now.ToString() + ") :</font>  </b>"
                 : "<font color=blue><b>" + from + "(" + DateTime.Now.ToString() + ") : </font> </b>";
-            SaveLogFile(head + html + "<br>", account, contact);
+            return head + html + "<br>";
+        }
+
+        /// <summary>Logs one chat line (see LogLine).</summary>
+        public void SaveLogLine(string from, string html, bool sent, string account, string contact)
+        {
+            SaveLogFile(LogLine(from, html, sent), account, contact);
         }
 
         /// <summary>Adds a line "from (time):" and the message as text; an empty from adds a notice only.</summary>
