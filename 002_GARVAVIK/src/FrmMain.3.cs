@@ -552,7 +552,7 @@ namespace GARVAVIK
                 Program.SaveExceptionError("miMyProfile_Click", "FrmMain", ex.ToString());
             }
         }
-        private string getUnicode(string str)
+        internal static string getUnicode(string str)
         {
             string strReturn = str;
             try

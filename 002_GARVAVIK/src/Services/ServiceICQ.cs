@@ -1224,33 +1224,7 @@ namespace GARVAVIK.Services
 						break;
 				}
 			}
-			return getUnicode(retStr);
-		}
-		/// <summary>
-		/// Round-trips the text through code page 51932 into UTF-8. If the encoding cannot be
-		/// obtained or conversion throws, the error is logged and the input is returned unchanged.
-		/// </summary>
-		private string getUnicode(string str)
-		{
-			string result = str;
-			try
-			{
-				Encoding utf8 = Encoding.UTF8;
-				Encoding unicode = Encoding.GetEncoding(51932);
-				byte[] unicodeBytes = unicode.GetBytes(result);
-				// Text the code page can't hold (Korean, accented letters) comes back unchanged.
-				if (unicode.GetString(unicodeBytes) != result)
-					return result;
-				byte[] utf8Bytes = Encoding.Convert(unicode, utf8, unicodeBytes);
-				char[] utf8Chars = new char[utf8.GetCharCount(utf8Bytes, 0, utf8Bytes.Length)];
-				utf8.GetChars(utf8Bytes, 0, utf8Bytes.Length, utf8Chars, 0);
-				return new string(utf8Chars);
-			}
-			catch (Exception ex)
-			{
-				Program.SaveExceptionError("getUnicode", "FrmMain", ex.ToString());
-			}
-			return result;
+			return FrmMain.getUnicode(retStr);
 		}
 		/****************************************
 		0x3C is less than (<),
