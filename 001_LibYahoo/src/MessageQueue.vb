@@ -252,10 +252,11 @@ Public Class MessageQueue
                     Dim namaIdW As String = Split(arrMessW(idxAddress), strPacketDeli & "10")(0)
                     namaIdW = Replace(namaIdW, "+", Chr(32))
                     Dim fullNamaIdW As String
-                    If InStr(1, arrMessW(idxAddress), "19" & strPacketDeli) > 0 Then
-                        fullNamaIdW = Split(arrMessW(idxAddress), "19" & strPacketDeli)(1)
+                    If InStr(1, arrMessW(idxAddress), strPacketDeli & "19" & strPacketDeli) > 0 Then
+                        fullNamaIdW = Split(arrMessW(idxAddress), strPacketDeli & "19" & strPacketDeli)(1)
                         fullNamaIdW = Split(fullNamaIdW, strPacketDeli)(0)
                     End If
+                    idxGroup = -1
                     For idx = 0 To _buddyCol.Count - 1
                         _profile = getAddress(idx)
                         If _profile.UserID = namaId Then
@@ -264,6 +265,7 @@ Public Class MessageQueue
                             idxGroup = idx
                         End If
                     Next
+                    If idxGroup < 0 Then Continue For ' not in the buddy list
                     DeleteData(_found)
                     _notify.Online = True
                     _notify.StatusIDInfo = Status.OnLine
@@ -273,8 +275,8 @@ Public Class MessageQueue
                         _notify.StatusInfo = fullNamaIdW
 
                         Dim subStatus As String
-                        If InStr(1, arrMess(idxAddress), "47" & PacketDeli) > 0 Then
-                            subStatus = Split(arrMess(idxAddress), "47" & PacketDeli)(1)
+                        If InStr(1, arrMess(idxAddress), PacketDeli & "47" & PacketDeli) > 0 Then
+                            subStatus = Split(arrMess(idxAddress), PacketDeli & "47" & PacketDeli)(1)
                             subStatus = Split(subStatus, PacketDeli)(0)
                         End If
 

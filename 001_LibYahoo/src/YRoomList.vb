@@ -11,6 +11,7 @@ Public Class YRoomList
     Private strProfileHost As String = "insider.msg.yahoo.com"
     Private intProfilePort As Integer = 80
     Private strCatID As String
+    Private received As New IO.MemoryStream()
     Public Sub New(ByVal hostName As String, ByVal portName As Integer)
         ' The chained constructor creates the socket client before the host and port are
         ' overridden.
@@ -47,10 +48,19 @@ Public Class YRoomList
         RaiseEvent OnError(Description)
     End Sub
 
+    ''' <summary>
+    ''' The server closes the connection at the end of the response (HTTP/1.0).
+    ''' </summary>
+    Private Sub wsClient_onDisconnect() Handles wsClient.onDisconnect
+        wsClient_onDataArrival(New Byte() {}, 0)
+    End Sub
+
     Private Sub wsClient_onDataArrival(ByVal Data() As Byte, ByVal totBytes As Integer) Handles wsClient.onDataArrival
-        ' Each arrival is parsed as a whole response. Rooms are appended to _roomList and
-        ' Completed is raised once per arrival.
-        Dim data2 As String = wsClient.BytestoString(Data)
+        ' The arrivals are kept until the server has closed the connection; then the whole
+        ' response is parsed once, rooms are appended to _roomList and Completed is raised.
+        received.Write(Data, 0, totBytes)
+        If totBytes > 0 Then Return
+        Dim data2 As String = wsClient.BytestoString(received.ToArray())
 
         ' &apos; is decoded before &amp;, so "&amp;apos;" ends up as the literal text
         ' "&apos;".

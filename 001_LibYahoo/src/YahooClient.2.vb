@@ -67,19 +67,32 @@ Partial Public Class YahooClient
             'Truncate the buffer
             ReDim Preserve buf(bytesReceived - 1)
 
-            Dim strTmp As String = Convert.ToString(System.Text.Encoding.GetEncoding(GetACP()).GetString(buf))
-            Dim strTmp2 As String = Convert.ToString(System.Text.Encoding.GetEncoding(1252).GetString(buf))
-            Dim delReceivedAtDelegate As RaiseReceiveEvent = New RaiseReceiveEvent(AddressOf OnReceive)
-            'Raise the data received event
-            Dim arrReceive As Object() = {strTmp}
-            Dim arrTmp As Object() = {strTmp2}
-            Array.Clear(buf, 0, buf.Length)
-            Try
-                _syncObject.Invoke(delReceivedAtDelegate, arrReceive)
-                SyncLock GetType(YahooClient) : ProcessCommands(CType(arrReceive(0), String), CType(arrTmp(0), String)) : End SyncLock ' one client at a time: all write the same log files
-            Catch e As Exception
-                arrDebug.Add("ReceiveCallBack Error " & e.ToString)
-            End Try
+            ' Packets are framed by the body length in header bytes 8-9; the part of a packet that
+            ' a read cut off waits in _pending for the next read.
+            Dim held As Integer = _pending.Length
+            ReDim Preserve _pending(held + bytesReceived - 1)
+            Array.Copy(buf, 0, _pending, held, bytesReceived)
+            Do While _pending.Length >= 20 AndAlso _pending.Length >= 20 + _pending(8) * 256 + _pending(9)
+                buf = New Byte(19 + _pending(8) * 256 + _pending(9)) {}
+                Array.Copy(_pending, buf, buf.Length)
+                Dim rest(_pending.Length - buf.Length - 1) As Byte
+                Array.Copy(_pending, buf.Length, rest, 0, rest.Length)
+                _pending = rest
+
+                Dim strTmp As String = Convert.ToString(System.Text.Encoding.GetEncoding(GetACP()).GetString(buf))
+                Dim strTmp2 As String = Convert.ToString(System.Text.Encoding.GetEncoding(1252).GetString(buf))
+                Dim delReceivedAtDelegate As RaiseReceiveEvent = New RaiseReceiveEvent(AddressOf OnReceive)
+                'Raise the data received event
+                Dim arrReceive As Object() = {strTmp}
+                Dim arrTmp As Object() = {strTmp2}
+                Array.Clear(buf, 0, buf.Length)
+                Try
+                    _syncObject.Invoke(delReceivedAtDelegate, arrReceive)
+                    SyncLock GetType(YahooClient) : ProcessCommands(CType(arrReceive(0), String), CType(arrTmp(0), String)) : End SyncLock ' one client at a time: all write the same log files
+                Catch e As Exception
+                    arrDebug.Add("ReceiveCallBack Error " & e.ToString)
+                End Try
+            Loop
 
         End If
 
@@ -117,10 +130,10 @@ Partial Public Class YahooClient
 #Region "Handle Packet"
 
     Private Sub ProcessCommands(ByVal Data As String, ByVal DataTmp As String)
-        Dim strArr() As String = Split(Data, "YMSG")
-        Dim strArr2() As String = Split(DataTmp, "YMSG")
+        Dim strArr() As String = Split(Data, "YMSG", 2)
+        Dim strArr2() As String = Split(DataTmp, "YMSG", 2)
 
-        'For packet which has many YMSG Command Packet, witch need to be seperated and Process one by one.
+        'Each call gets one whole packet (ReceiveCallBack frames them by length), so a "YMSG" in its body stays in it.
 
         If IsArray(strArr) And IsArray(strArr2) Then
             For i As Integer = 1 To strArr.GetUpperBound(0)
@@ -317,7 +330,7 @@ Partial Public Class YahooClient
         Dim Hi As Integer
         strTmp = "1" & PacketDeli & From & PacketDeli & "7" & PacketDeli & FriendToDelete & PacketDeli & "65" & PacketDeli & Group & PacketDeli
         Hi = 0
-        strLen = Len(strTmp)
+        strLen = System.Text.Encoding.GetEncoding(GetACP()).GetByteCount(strTmp)
         Do While (strLen > 255)
             strLen = strLen - 256
             Hi = Hi + 1

@@ -50,12 +50,11 @@ Partial Public Class YahooClient
         Para = {"1", PacketDeli, ID, PacketDeli, "14", PacketDeli, PacketDeli, "65", PacketDeli, strGroup, PacketDeli, "97", PacketDeli, "1", PacketDeli, "7", PacketDeli, buddyName, PacketDeli}
         total = String.Concat(Para)
 
-        pktLen = Len(total)
+        pktLen = System.Text.Encoding.GetEncoding(GetACP()).GetByteCount(total)
         service = 131
 
         ' Int of the division floors, so this is the high byte and intLoc the low byte; e.g. 300
-        ' chars gives 1 and 44. The length counts characters, so it equals the sent byte count
-        ' only when each character encodes to one byte.
+        ' bytes gives 1 and 44. The length counts the bytes of the ANSI code page, as sent below.
         PacketsLen = Int(pktLen / 256)
         intLoc = Int(pktLen Mod 256)
 
@@ -109,7 +108,7 @@ Partial Public Class YahooClient
         Para = {"1", PacketDeli, ID, PacketDeli, "7", PacketDeli, buddyName, PacketDeli, "65", PacketDeli, strGroup, PacketDeli}
         total = String.Concat(Para)
 
-        pktLen = Len(total)
+        pktLen = System.Text.Encoding.GetEncoding(GetACP()).GetByteCount(total)
         service = 132
 
         PacketsLen = Int(pktLen / 256)
@@ -228,7 +227,7 @@ Partial Public Class YahooClient
         Para = {"1", PacketDeli, ID, PacketDeli, "7", PacketDeli, buddyName, PacketDeli, "13", PacketDeli, sw.ToString(), PacketDeli}
         total = String.Concat(Para)
 
-        pktLen = Len(total)
+        pktLen = System.Text.Encoding.GetEncoding(GetACP()).GetByteCount(total)
         service = 132
 
         PacketsLen = Int(pktLen / 256)
@@ -271,7 +270,7 @@ Partial Public Class YahooClient
         total = "1" + PacketDeli + ID + PacketDeli + "7" + PacketDeli + buddyName + PacketDeli + "65" + PacketDeli + strGroup + PacketDeli + "66" + PacketDeli + "0" + PacketDeli + "223" + PacketDeli + "1" + PacketDeli
 
         LenM = 0
-        Length = Len(total)
+        Length = System.Text.Encoding.GetEncoding(GetACP()).GetByteCount(total)
         ' Same split as division by 256; e.g. 600 gives LenM 2 and Length 88.
         While Length > 255
             Length = (Length - 256)
@@ -295,7 +294,7 @@ Partial Public Class YahooClient
         total = "5" + PacketDeli + buddyFrom + PacketDeli + "4" + PacketDeli + ID + PacketDeli + "14" + PacketDeli + " " + PacketDeli + "13" + PacketDeli + "1" + PacketDeli + "49" + PacketDeli + "TYPING" + PacketDeli
 
         LenM = 0
-        Length = Len(total)
+        Length = System.Text.Encoding.GetEncoding(GetACP()).GetByteCount(total)
         While Length > 255
             Length = (Length - 256)
             LenM = LenM + 1
@@ -315,7 +314,7 @@ Partial Public Class YahooClient
         total = "5" + PacketDeli + buddyFrom + PacketDeli + "4" + PacketDeli + ID + PacketDeli + "14" + PacketDeli + " " + PacketDeli + "13" + PacketDeli + "0" + PacketDeli + "49" + PacketDeli + "TYPING" + PacketDeli
 
         LenM = 0
-        Length = Len(total)
+        Length = System.Text.Encoding.GetEncoding(GetACP()).GetByteCount(total)
         While Length > 255
             Length = (Length - 256)
             LenM = LenM + 1

@@ -62,7 +62,7 @@ Partial Public Class YahooClient
             WriteToErrorLog("From :" & strFrom, "Parse Add Buddy 0", "To :" & ID)
             RaiseEvent AccessDeniedBuddy(strFrom, ID, strReason)
 
-        ElseIf InStr(1, strRecvData, "1" & PacketDeli) And InStr(1, strRecvData, (PacketDeli & "3" & Chr(192))) And InStr(1, strRecvData, "1" & PacketDeli & "3" & PacketDeli) = 0 Then
+        ElseIf InStr(1, strRecvData, "1" & PacketDeli) > 0 AndAlso InStr(1, strRecvData, (PacketDeli & "3" & Chr(192))) > 0 AndAlso InStr(1, strRecvData, "1" & PacketDeli & "3" & PacketDeli) = 0 Then
             strFrom2 = Strings.Split(strRecvData, PacketDeli & "3" & PacketDeli)(1)
             strFrom2 = Strings.Split(strFrom2, PacketDeli)(0)
             strFrom1 = Strings.Split(strRecvData, "1" & PacketDeli)(1)
@@ -198,9 +198,9 @@ Partial Public Class YahooClient
         strData = "1" & PacketDeli & ID & PacketDeli & "7" & PacketDeli & toUser & PacketDeli & "14" & PacketDeli & strMessage & PacketDeli
 
 
-        strLength = Len(strData)
+        strLength = System.Text.Encoding.GetEncoding(GetACP()).GetByteCount(strData)
         bytBaho = 132
-        ' The body length is sent as two big-endian bytes, so 300 characters gives 1 and 44.
+        ' The body length is sent as two big-endian bytes, so 300 bytes gives 1 and 44.
         lngBuff1 = Int(strLength / 256)
         lngBuff2 = Int(strLength Mod 256)
         ' This builds the 20-byte header: "YMSG", bytes 0 and 12, two zeros, the length pair, a
@@ -322,9 +322,9 @@ Partial Public Class YahooClient
                 myID.Status_ID = Status.SteppedOut
                 myID.StatusInfo = "Stepped Out"
             Case 99
-                strStatus = Split(sDataTmp, "19" & strIso88961)(1)
+                strStatus = Split(sDataTmp, strIso88961 & "19" & strIso88961)(1)
                 strStatus = Split(strStatus, strIso88961)(0)
-                arrStatus(1) = Split(sData, "47" & PacketDeli)(1)
+                arrStatus(1) = Split(sData, PacketDeli & "47" & PacketDeli)(1)
                 arrStatus(1) = Split(arrStatus(1), PacketDeli)(0)
                 myID.YaID = uID
                 myID.StatusInfo = strStatus

@@ -36,19 +36,21 @@ Partial Public Class YahooClient
                     aStatus = Split(ListofBuddy(bData), PacketDeli & "10")(0)
                     aStatus = Replace(aStatus, "+", Space(1))
 
-                    If InStr(1, ListofBuddy(bData), "19" & PacketDeli) > 0 Then
-                        aTempStatusInfo = Split(ListofBuddy(bData), "19" & PacketDeli)(1)
+                    If InStr(1, ListofBuddy(bData), PacketDeli & "19" & PacketDeli) > 0 Then
+                        aTempStatusInfo = Split(ListofBuddy(bData), PacketDeli & "19" & PacketDeli)(1)
                         aTempStatusInfo = Split(aTempStatusInfo, PacketDeli)(0)
                         ' Assumes a "47" field is present whenever a "19" field is, because index
                         ' (1) throws if the split finds no "47".
-                        aTempBuddyInfo = Split(ListofBuddy(bData), "47" & PacketDeli)(1)
+                        aTempBuddyInfo = Split(ListofBuddy(bData), PacketDeli & "47" & PacketDeli)(1)
                         aTempBuddyInfo = Split(aTempBuddyInfo, PacketDeli)(0)
                     End If
 
                     _BuddiesOnline.Add(aStatus)
 
                     ' Scans the whole list, so if two profiles share this ID the last one wins.
-                    ' matchIdx is the index before the profile is deleted and re-added.
+                    ' matchIdx is the index before the profile is deleted and re-added; an ID that
+                    ' is not in the list is passed over.
+                    matchIdx = -1
                     For idx = 0 To _buddyCol.Count - 1
                         tBuddy = getAddress(idx)
                         If tBuddy.UserID = aStatus Then
@@ -57,6 +59,7 @@ Partial Public Class YahooClient
                             matchIdx = idx
                         End If
                     Next
+                    If matchIdx < 0 Then Continue For
 
                     ' The matched profile is removed here and added back after its fields change.
                     DeleteData(matched)
@@ -290,9 +293,8 @@ Partial Public Class YahooClient
             Added1 = 0
             Added2 = 0
         Else
-            ' For a single line, the group name goes into _groupCol, but the buddies are filed
-            ' under "Others". Without a ":", InStr returns 0, so the whole text is also split as
-            ' buddy IDs.
+            ' For a single line, the group name goes into _groupCol and the buddies are filed under
+            ' it. Without a ":", InStr returns 0, so the whole text is also split as buddy IDs.
             sGroupName = Split(aTemp, ":")(0)
             aTemp = Mid(aTemp, InStr(1, aTemp, ":") + 1, Len(aTemp))
             BuddyCollection = Split(aTemp, ",")
@@ -300,7 +302,7 @@ Partial Public Class YahooClient
             For idx = 0 To UBound(BuddyCollection)
                 aBuddy = New YProfile
                 aBuddy.UserID = BuddyCollection(idx)
-                aBuddy.Group = "Others"
+                aBuddy.Group = sGroupName
                 aBuddy.Online = False
                 AddAddress(aBuddy)
             Next

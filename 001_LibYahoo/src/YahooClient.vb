@@ -39,6 +39,7 @@ Partial Public Class YahooClient : Inherits Component
     Private indexAvatar As Integer
     Public _BuddiesOnline As New ArrayList
     Private WithEvents messQueue As MessageQueue
+    Private _pending As Byte() = New Byte() {}
     Private bProcessing As Boolean = False
     Private arrDebug As ArrayList
     Dim WithEvents _timerPing As New System.Windows.Forms.Timer
@@ -186,6 +187,8 @@ Partial Public Class YahooClient : Inherits Component
 
     Public Overloads Sub Connect(ByVal endPoint As System.Net.IPEndPoint)
         _mySocket = New ProxySocket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
+        _pending = New Byte() {}
+        If messQueue Is Nothing Then arrDebug = New ArrayList : messQueue = New MessageQueue : messQueue.FormDebug = arrDebug
         Dim ip As System.Net.IPAddress
         Dim Address As System.Net.IPEndPoint
         ' Any proxy type other than None and Socks4 is treated as SOCKS5. The proxy host is
@@ -203,8 +206,7 @@ Partial Public Class YahooClient : Inherits Component
             _mySocket.ProxyType = ProxyTypes.None
         End If
         Try
-            ' Connects to the host and port stored by Connect(String, Integer).
-            _mySocket.BeginConnect(sServerName, iServerPort, AddressOf Me.ConnectCallback, _mySocket)
+            _mySocket.BeginConnect(endPoint.Address.ToString(), endPoint.Port, AddressOf Me.ConnectCallback, _mySocket)
             If Me.IsConnected() Then
                 RaiseEvent Connected(True)
             End If

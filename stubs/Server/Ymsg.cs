@@ -1,7 +1,7 @@
 // Stand-in for the Yahoo and Yahoo Japan pager servers: YMSG as LibYahoo's YahooClient writes and parses it, in the packets and services below.
 /*
  * Packet: "YMSG", 00 0C 00 00, body length (2 bytes), service (2 bytes), status (4), session (4), then key C0 80 value C0 80 ...
- * Each packet goes out whole in one write (the client splits its reads on "YMSG"). Values pass as raw bytes (Latin-1 here),
+ * Each packet goes out whole in one write. Values pass as raw bytes (Latin-1 here),
  * so UTF-8, cp932 and cp1252 texts reach the other client as they were sent.
  * Login: 0x4C -> 0x4C; 0x57 (1 = id) -> 0x57 (94 = seed, session bytes); 0x54 (6, 96 = Yahoo.Crypt answers) -> refused: 0x54;
  *        accepted: 0x55 list "Group:id,id\n", 0x01 online contacts, 0x12 list done, 0x0B mail count, then what waited (0x06, 0x0F).

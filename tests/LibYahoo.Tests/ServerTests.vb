@@ -1,5 +1,6 @@
 Imports System.Collections.Concurrent
 Imports System.IO
+Imports System.Threading
 Imports LibYahoo
 
 ''' <summary>
@@ -40,7 +41,8 @@ Public Class ServerTests
 
     Public Sub New()
         File.WriteAllLines(accounts, {"user yahoo alice apple", "user yahoo bob banana",
-                                      "contact yahoo alice Friends bob", "contact yahoo bob Friends alice"})
+                                      "contact yahoo alice Friends bob", "contact yahoo bob Friends alice"}.Concat(
+                           Enumerable.Range(1, 60).Select(Function(i) "room 1600004725 " & (1600326500 + i) & " Room" & i)))
         server = StandIn.Server.Start(accounts, 0, 0, 0, 0, 0)
     End Sub
 
@@ -72,5 +74,18 @@ Public Class ServerTests
         bob.Expect("typing alice")
         alice.Client.MeTyingStop("bob")
         bob.Expect("stoptyping alice")
+    End Sub
+
+    <Fact>
+    Public Sub RoomList_LongerThanOneRead_IsReadWhole()
+        Dim rooms As New YRoomList("127.0.0.1", server.Ports(4)), completed As Integer
+        AddHandler rooms.Completed, Sub() Interlocked.Increment(completed)
+        rooms.CatRoom = "1600004725"
+        rooms.Connect()
+        Assert.True(SpinWait.SpinUntil(Function() completed > 0, 5000), "Completed not raised")
+        Thread.Sleep(300)
+        Assert.Equal(1, completed)
+        Assert.Equal(60, rooms.RoomListCount)
+        Assert.Equal("Room60", rooms(59).Name)
     End Sub
 End Class

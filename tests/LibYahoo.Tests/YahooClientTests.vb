@@ -48,9 +48,13 @@ Public Class YahooClientTests
         If server IsNot Nothing Then server.Close()
     End Sub
 
-    ' Connects the client and accepts it; returns the client's first packet.
-    Private Function ConnectClient() As Byte()
-        client.Connect("127.0.0.1", CType(listener.LocalEndpoint, IPEndPoint).Port)
+    ' Connects the client (by host name, or by address) and accepts it; returns the client's first packet.
+    Private Function ConnectClient(Optional ByVal byAddress As Boolean = False) As Byte()
+        If byAddress Then
+            client.Connect(IPAddress.Loopback, CType(listener.LocalEndpoint, IPEndPoint).Port)
+        Else
+            client.Connect("127.0.0.1", CType(listener.LocalEndpoint, IPEndPoint).Port)
+        End If
         Dim accepted As Task(Of TcpClient) = listener.AcceptTcpClientAsync()
         Assert.True(accepted.Wait(5000), "client did not connect")
         server = accepted.Result.GetStream()
@@ -83,11 +87,15 @@ Public Class YahooClientTests
         Return Split(Enc.GetString(packet, 20, packet.Length - 20), S)
     End Function
 
-    Private Sub SendPacket(ByVal service As Byte, ByVal body As String, Optional ByVal session As String = vbNullChar & vbNullChar & vbNullChar & vbNullChar)
-        ' One write per packet: the client parses each read as whole packets.
+    ' One write per packet, or two with a pause between when cutAt is given.
+    Private Sub SendPacket(ByVal service As Byte, ByVal body As String, Optional ByVal session As String = vbNullChar & vbNullChar & vbNullChar & vbNullChar, Optional ByVal cutAt As Integer = 0)
         Dim n As Integer = Enc.GetByteCount(body)
         Dim b As Byte() = Enc.GetBytes("YMSG" & ChrW(0) & ChrW(12) & ChrW(0) & ChrW(0) & ChrW(n \ 256) & ChrW(n Mod 256) & ChrW(0) & ChrW(service) & New String(ChrW(0), 4) & session & body)
-        server.Write(b, 0, b.Length)
+        server.Write(b, 0, If(cutAt > 0, cutAt, b.Length))
+        If cutAt > 0 Then
+            Thread.Sleep(300)
+            server.Write(b, cutAt, b.Length - cutAt)
+        End If
     End Sub
 
     ' Verify, then the 0x57 challenge; returns the client's 0x54 answer.
@@ -144,7 +152,7 @@ Public Class YahooClientTests
     <Fact>
     Public Sub MessagePacket_RaisesPersonMessage()
         Dim info As YUserInfo = Nothing
-        Dim raised As New ManualResetEvent(False)
+        Dim raised As New AutoResetEvent(False)
         AddHandler client.PersonMessage, Sub(m As YUserInfo)
                                              info = m
                                              raised.Set()
@@ -156,5 +164,76 @@ Public Class YahooClientTests
         Assert.Equal("bob", info.From)
         Assert.Equal("me", info.ToFrom)
         Assert.Equal("hello there", info.Mess)
+
+        ' A packet that comes in two reads, and a text that holds the packet marker.
+        SendPacket(&H6, "5" & S & "me" & S & "4" & S & "bob" & S & "14" & S & "cut in two" & S & "97" & S & "1" & S, cutAt:=30)
+        Assert.True(raised.WaitOne(5000), "PersonMessage not raised")
+        Assert.Equal("cut in two", info.Mess)
+        SendPacket(&H6, "5" & S & "me" & S & "4" & S & "bob" & S & "14" & S & "the YMSG header" & S & "97" & S & "1" & S)
+        Assert.True(raised.WaitOne(5000), "PersonMessage not raised")
+        Assert.Equal("the YMSG header", info.Mess)
+    End Sub
+
+    <Fact>
+    Public Sub ConnectToAnAddress_LogsInThere()
+        AssertHeader(ConnectClient(byAddress:=True), &H4C)
+        SendPacket(&H4C, "")
+        Assert.Equal({"1", "me", ""}, Fields(ReadPacket()))
+    End Sub
+
+    <Fact>
+    Public Sub AddRequestToAnotherOfOurIds_RaisesAccessDeniedBuddy()
+        Dim request As String = Nothing
+        Dim raised As New ManualResetEvent(False)
+        AddHandler client.AccessDeniedBuddy, Sub(from As String, toId As String, message As String)
+                                                 request = from & " " & toId & " " & message
+                                                 raised.Set()
+                                             End Sub
+        LogIn("seed")
+        ' Key 1 at 21 and key 3 at 34 share no bits of their positions.
+        SendPacket(&HF, "1" & S & "mealiasone" & S & "3" & S & "bob" & S & "14" & S & "hi" & S)
+        Assert.True(raised.WaitOne(5000), "AccessDeniedBuddy not raised")
+        Assert.Equal("bob mealiasone hi", request)
+    End Sub
+
+    <Fact>
+    Public Sub BuddyListOnlineAndCustomStatus_OfANameEndingInTheStatusKey()
+        Dim loaded As New ManualResetEvent(False), status As YID = Nothing, changed As New ManualResetEvent(False)
+        AddHandler client.BuddyLoad, Sub() loaded.Set()
+        AddHandler client.StatusBuddy, Sub(y As YID)
+                                           status = y
+                                           changed.Set()
+                                       End Sub
+        LogIn("seed")
+        SendPacket(&H55, "87" & S & "Friends:bob19,carol" & vbLf & S & "88" & S)
+        ' zed is not in the list
+        SendPacket(&H1, "1" & S & "me" & S & "7" & S & "zed" & S & "10" & S & "0" & S & "13" & S & "1" & S &
+                   "7" & S & "bob19" & S & "10" & S & "99" & S & "19" & S & "Out to lunch" & S & "47" & S & "0" & S & "13" & S & "1" & S)
+        SendPacket(&H12, "")
+        Assert.True(loaded.WaitOne(5000), "BuddyLoad not raised")
+        Dim list = client.BuddyList.Cast(Of YProfile)().OrderBy(Function(p) p.UserID).ToArray()
+        Assert.Equal({"bob19", "carol"}, list.Select(Function(p) p.UserID).ToArray())
+        Assert.Equal("Out to lunch", list(0).StatusInfo)
+
+        SendPacket(&HC6, "7" & S & "bob19" & S & "10" & S & "99" & S & "19" & S & "At lunch" & S & "47" & S & "1" & S & "13" & S & "1" & S)
+        Assert.True(changed.WaitOne(5000), "StatusBuddy not raised")
+        Assert.Equal("bob19 At lunch", status.YaID & " " & status.StatusInfo)
+    End Sub
+
+    <Fact>
+    Public Sub AddBuddy_InATwoByteCodePage_TheLengthCountsBytes()
+        Dim before As Globalization.CultureInfo = Thread.CurrentThread.CurrentCulture
+        Try
+            Globalization.CultureInfo.DefaultThreadCurrentCulture = New Globalization.CultureInfo("ja-JP")
+            Thread.CurrentThread.CurrentCulture = Globalization.CultureInfo.DefaultThreadCurrentCulture
+            LogIn("seed")
+            client.AddBuddy("bob", "友達", "")
+            client.MeTying("bob")
+            AssertHeader(ReadPacket(), &H83)
+            AssertHeader(ReadPacket(), &H4B)   ' starts where the add packet ends
+        Finally
+            Globalization.CultureInfo.DefaultThreadCurrentCulture = Nothing
+            Thread.CurrentThread.CurrentCulture = before
+        End Try
     End Sub
 End Class
