@@ -69,6 +69,7 @@ namespace GARVAVIK
                 service = Service.GTalk.ToString();
             SetValuectmUser();
             ApplyLanguge();
+            formMain = Application.OpenForms.OfType<FrmMain>().FirstOrDefault();
         }
 
         /// <summary>

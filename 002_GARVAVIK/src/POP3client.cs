@@ -211,6 +211,21 @@ namespace GARVAVIK
             }
             return response;
         }
+        public string UIDL()
+        {
+            string response = "";
+
+            if (state == connect_state.TRANSACTION)
+            {
+                issue_command("UIDL");
+                response = read_multi_line_response();
+            }
+            else
+            {
+                response = "Error! Connection state not = TRANSACTION";
+            }
+            return response;
+        }
         public string LIST(int msg_number)
         {
             string response = "";
@@ -368,7 +383,7 @@ namespace GARVAVIK
                 {
                     return;
                 }      
-                string[] str = this.LIST().Trim().Split("\r\n".ToCharArray());
+                string[] str = this.UIDL().Trim().Split("\r\n".ToCharArray());
                 if (str[0].Contains("Error") || error)
                 {
                     return;

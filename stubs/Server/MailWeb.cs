@@ -1,7 +1,7 @@
 // Stand-in for the POP3 mail server and the web servers: Yahoo profile pages, Yahoo chat room list, Gmail Atom feed, avatar pictures.
 /*
- * POP3 (network "pop3" of the accounts file): USER, PASS, STAT, LIST [n], RETR n, NOOP, QUIT, as 002_GARVAVIK/src/POP3client.cs speaks it.
- * HTTP/1.0, one request a connection, answered whole and closed (YahooProfile parses when the server closes):
+ * POP3 (network "pop3" of the accounts file): USER, PASS, STAT, LIST [n], UIDL, RETR n, NOOP, QUIT, as 002_GARVAVIK/src/POP3client.cs speaks it.
+ * HTTP/1.0, one request a connection, answered whole and closed (YahooProfile and YRoomList parse when the server closes):
  *   GET /<id>                         Yahoo profile page: <div id="ypfl-basics"> with "</dt> <dd>value</dd>" items (ID, then the
  *                                     profile fields) for a yahoo user, and "Yahoo! JAPAN ID" for a yahoojp user; 404 for neither.
  *   GET /ycontent/?chatroom_<cat>=0   chat room list of the category: <room id name><lobby count users voices webcams/></room>
@@ -66,6 +66,13 @@ namespace StandIn
                     w.WriteLine("+OK " + box.Length + " messages");
                     for (int i = 0; i < box.Length; i++)
                         w.WriteLine((i + 1) + " " + Utf8.GetByteCount(box[i]));
+                    w.WriteLine(".");
+                }
+                else if (cmd == "UIDL" && arg == "")
+                {
+                    w.WriteLine("+OK");
+                    for (int i = 0; i < box.Length; i++)
+                        w.WriteLine((i + 1) + " " + (i + 1) + "." + u.Id);   // as in the Message-ID
                     w.WriteLine(".");
                 }
                 else if ((cmd == "LIST" || cmd == "RETR") && (n < 1 || n > box.Length))

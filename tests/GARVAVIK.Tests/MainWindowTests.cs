@@ -37,7 +37,8 @@ namespace GARVAVIK.Tests
                 "user yahoo alice apple", "user yahoo bob banana", "user yahoo carol cherry",
                 "contact yahoo alice Friends bob", "contact yahoo alice Friends carol", "contact yahoo bob Friends alice", "contact yahoo carol Friends alice",
                 "mail yahoo alice bob@example.com Lunch",
-                "user pop3 alice apple", "mail pop3 alice bob@example.com Hi", "mail pop3 alice carol@example.com Meeting at noon" });
+                "user pop3 alice apple", "mail pop3 alice bob@example.com Hi", "mail pop3 alice carol@example.com Meeting at noon",
+                "mail pop3 alice bob@example.com Ho" });   // the same size as "Hi"
             server = StandIn.Server.Start(file, 0, 0, 0, 0, 0);
             Environment.CurrentDirectory = dir;   // where the chat logs are written and read
             Ui(() =>
@@ -298,6 +299,18 @@ namespace GARVAVIK.Tests
             Assert.Equal("Yahoo_offline,Yahoo_offline", privacy("miAllowAll_Click"));
             Assert.Equal("Yahoo_offline,Yahoo_block", privacy("miAllowBelow_Click"));   // only bob
             Assert.Equal("Yahoo_block,Yahoo_offline", privacy("miblockBelow_Click"));   // all but bob
+
+            // The dialog made with the service alone acts through the main window too.
+            Ui(() =>
+            {
+                using (FrmPrivacy f = new FrmPrivacy("Yahoo"))
+                {
+                    Call(f, "mi_click", Get<ContextMenuStrip>(f, "ctmUser").Items[0], EventArgs.Empty);
+                    Call(f, "miAllowAll_Click", f, EventArgs.Empty);
+                    Call(f, "btOK_Click", f, EventArgs.Empty);
+                }
+            });
+            Assert.Equal("Yahoo_offline,Yahoo_offline", Ui(() => Node(alice, "bob").ImageKey + "," + Node(alice, "carol").ImageKey));
         }
 
         [Fact]
@@ -368,7 +381,7 @@ namespace GARVAVIK.Tests
             Assert.Contains("bob", Modal(Start, Close)[0]);   // -ERR for bob's USER: the invalid-user box at start
 
             ToolStripMenuItem pop3 = Ui(() => ((ToolStripItem[])Call(main, "MailMenuItem")).OfType<ToolStripMenuItem>().Single(i => i.Text == "POP3"));
-            Assert.Equal("alice@0.0.1 (2),bob@0.0.1", Ui(() => string.Join(",", pop3.DropDownItems.Cast<ToolStripItem>().Select(i => i.Text))));
+            Assert.Equal("alice@0.0.1 (3),bob@0.0.1", Ui(() => string.Join(",", pop3.DropDownItems.Cast<ToolStripItem>().Select(i => i.Text))));
             Assert.Equal("alice@0.0.1", Ui(() => string.Join(",", ((ToolStripItem[])Call(main, "MailMenuItem")).OfType<ToolStripMenuItem>()
                 .Single(i => i.Text == "POP3").DropDownItems.Cast<ToolStripItem>().First().Text)));   // counted once
 

@@ -43,7 +43,9 @@ namespace GARVAVIK.BaseModule
             try
             {
                 DESCryptoServiceProvider desCrypto = (DESCryptoServiceProvider)DESCryptoServiceProvider.Create();
-                string sec = ASCIIEncoding.ASCII.GetString(desCrypto.Key);
+                // DES skips the lowest (parity) bit of each key byte. Kept below 128, the other bits
+                // pass ASCII unchanged, and the parity bit set keeps NUL out of the stored string.
+                string sec = ASCIIEncoding.ASCII.GetString(Array.ConvertAll(desCrypto.Key, b => (byte)(b & 0x7F | 1)));
                 GCHandle gch = GCHandle.Alloc(sec, GCHandleType.Pinned);
 
                 RegistryKey regmachine = Registry.LocalMachine.OpenSubKey(@"Software\Install\KeyEncrypt", true);
@@ -62,6 +64,7 @@ namespace GARVAVIK.BaseModule
             }
             catch (Exception ex)
             {
+                Program.SaveExceptionError("GenerateKey", "EncryptDecrypt", ex.ToString());
             }
         }
 
