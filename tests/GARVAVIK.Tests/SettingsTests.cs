@@ -91,6 +91,8 @@ namespace GARVAVIK.Tests
                 Get<CheckBox>(pref, "chkVoidChat").Checked = false;
                 Get<CheckBox>(pref, "chkVoidChatMSN").Checked = true;
                 Get<TextBox>(pref, "txtNickName").Text = "Trinity";
+                Get<TextBox>(pref, "txtPOP3Server").Text = "pop.example.com";
+                Get<TextBox>(pref, "txtUserNamePOP3").Text = "alice";
                 Get<Button>(pref, "btNetSave").PerformClick();
             });
             ClosePreferences(pref);
@@ -101,6 +103,7 @@ namespace GARVAVIK.Tests
             Assert.True(App.Config.PageMSN.VoidChat);
             Assert.False(App.Config.PageYahoo.VoidChat);
             Assert.Equal("Trinity", App.Config.PageAccount.NickName);
+            Assert.Equal("pop.example.com alice", App.Config.PagePOP3.Server + " " + App.Config.PagePOP3.UserName);
             Assert.Equal("Trinity", Ui(() => f.Main.lbUser.Text));
 
             pref = OpenPreferences();
@@ -125,9 +128,14 @@ namespace GARVAVIK.Tests
                 Get<Button>(pref, "btNetSave").PerformClick();
                 Assert.True(Get<Button>(pref, "btNetSave").Enabled);
                 Assert.Same(Get<MaskedTextBox>(pref, "maskPortMSN"), pref.ActiveControl);
-                // Leave without saving.
-                Get<Button>(pref, "btNetSave").Enabled = false;
             });
+            // Yes to saving on Close: the save fails again, and the form stays open with the edit.
+            f.Main.BeginInvoke((MethodInvoker)(() => Get<Button>(pref, "btNetClose").PerformClick()));
+            OMMessageBox box = Until(() => App.Shown<OMMessageBox>(), "the save-changes question");
+            Ui(() => box.DialogResult = DialogResult.Yes);
+            Thread.Sleep(500);
+            Assert.True(Ui(() => pref.IsHandleCreated && Get<Button>(pref, "btNetSave").Enabled));
+            Ui(() => Get<Button>(pref, "btNetSave").Enabled = false);   // leave without saving
             ClosePreferences(pref);
             Call(App.Program, "loadConfig");
             Assert.Equal(port, App.Config.PageMSN.Port);
@@ -232,6 +240,17 @@ namespace GARVAVIK.Tests
             Assert.Equal("ypw", yahoo.Password);
             Assert.True(yahoo.AutoLogin);
             Assert.Equal("gpw", accounts["gina@gmail.com", Service.GTalk].Password);
+
+            // A folder where a file is to be written: reading and saving stop there without an exception.
+            string xml = Path.Combine(f.Dir, "accounts.xml"), acm = Path.Combine(f.Dir, "accounts.acm");
+            File.Delete(xml);
+            Directory.CreateDirectory(xml);
+            Call(App.Program, "loadAccounts");
+            Directory.Delete(xml);
+            File.Delete(acm);
+            Directory.CreateDirectory(acm);
+            Call(App.Program, "saveAccounts");
+            Directory.Delete(acm);
         }
 
         [Fact]

@@ -227,7 +227,9 @@ namespace GARVAVIK.BaseModule
                 }
                 if (cryptostreamDecr != null)
                 {
-                    cryptostreamDecr.Clear();
+                    // Unread, the stream has no final block to transform and Clear throws; its file
+                    // is closed above.
+                    try { cryptostreamDecr.Clear(); } catch (CryptographicException) { }
                     cryptostreamDecr.Close();
                     cryptostreamDecr.Dispose();
                 }
