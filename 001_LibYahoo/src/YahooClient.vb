@@ -114,15 +114,12 @@ Partial Public Class YahooClient : Inherits Component
     Private Shared _socketSyncObj As ArrayList = New ArrayList()
 
     ''' <summary>
-    ''' Resets the per-connection state before resolving. A resolution failure is rethrown with the
-    ''' host error as inner exception.
+    ''' Stores the host and port before resolving; the endpoint overload resets the rest of the
+    ''' per-connection state. A resolution failure is rethrown with the host error as inner exception.
     ''' </summary>
     Public Overloads Sub Connect(ByVal hostNameOrAddress As String, ByVal port As Integer)
         Dim ip As System.Net.IPAddress
         Try
-            arrDebug = New ArrayList
-            messQueue = New MessageQueue
-            messQueue.FormDebug = arrDebug
             sServerName = hostNameOrAddress
             iServerPort = port
             bLogOut = False
@@ -188,7 +185,9 @@ Partial Public Class YahooClient : Inherits Component
     Public Overloads Sub Connect(ByVal endPoint As System.Net.IPEndPoint)
         _mySocket = New ProxySocket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
         _pending = New Byte() {}
-        If messQueue Is Nothing Then arrDebug = New ArrayList : messQueue = New MessageQueue : messQueue.FormDebug = arrDebug
+        arrDebug = New ArrayList
+        messQueue = New MessageQueue
+        messQueue.FormDebug = arrDebug
         Dim ip As System.Net.IPAddress
         Dim Address As System.Net.IPEndPoint
         ' Any proxy type other than None and Socks4 is treated as SOCKS5. The proxy host is
