@@ -198,17 +198,17 @@ Public Class MessageQueue
             sid = Split(sid, PacketDeli & "10" & PacketDeli)(0)
             sResult = sid
             If InStr(1, sData, sid & PacketDeli & "10" & PacketDeli & "2" & PacketDeli & "13") > 0 Then
-                iResult = 1
+                iResult = Status.Busy
             ElseIf InStr(1, sData, sid & PacketDeli & "10" & PacketDeli & "9" & PacketDeli & "13") > 0 Then
-                iResult = 2
+                iResult = Status.SteppedOut
             ElseIf InStr(1, sData, sid & PacketDeli & "10" & PacketDeli & "1" & PacketDeli & "13") > 0 Then
-                iResult = 3
+                iResult = Status.BeRightBack
             ElseIf InStr(1, sData, sid & PacketDeli & "10" & PacketDeli & "4" & PacketDeli & "13") > 0 Then
-                iResult = 4
+                iResult = Status.NotAtMyDesk
             ElseIf InStr(1, sData, sid & PacketDeli & "10" & PacketDeli & "6" & PacketDeli & "13") > 0 Then
-                iResult = 5
+                iResult = Status.OnThePhone
             Else
-                iResult = 6
+                iResult = Status.OnLine
             End If
 
             oMessType = 1
@@ -229,7 +229,7 @@ Public Class MessageQueue
         Dim _found As YProfile = New YProfile
         Dim idx As Integer
         Dim idxAddress As Integer
-        Dim idxGroup As Integer
+        Dim matchIdx As Integer
 
         Dim bytPacketDeli As Byte() = New Byte(1) {}
         bytPacketDeli(0) = &HC0
@@ -256,16 +256,16 @@ Public Class MessageQueue
                         fullNamaIdW = Split(arrMessW(idxAddress), strPacketDeli & "19" & strPacketDeli)(1)
                         fullNamaIdW = Split(fullNamaIdW, strPacketDeli)(0)
                     End If
-                    idxGroup = -1
+                    matchIdx = -1
                     For idx = 0 To _buddyCol.Count - 1
                         _profile = getAddress(idx)
                         If _profile.UserID = namaId Then
                             _notify = _profile
                             _found = _profile
-                            idxGroup = idx
+                            matchIdx = idx
                         End If
                     Next
-                    If idxGroup < 0 Then Continue For ' not in the buddy list
+                    If matchIdx < 0 Then Continue For ' not in the buddy list
                     DeleteData(_found)
                     _notify.Online = True
                     _notify.StatusIDInfo = Status.OnLine
@@ -423,8 +423,7 @@ Public Class MessageQueue
         Dim arrMessage As String() = Split(sMessTmp, PacketDeli)
 
         If UBound(arrMessage, 1) >= 2 Then
-            Dim _result As Boolean = IsNumeric(arrMessage(2))
-            If Not _result Then
+            If Not IsNumeric(arrMessage(2)) Then
                 mailResult.UnRead = CType(arrMessage(1), Integer)
 
             Else

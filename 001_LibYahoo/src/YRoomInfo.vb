@@ -7,8 +7,7 @@ Public Class YRoomInfo
 
 	Public Property Name() As String
 		Get
-			Dim s As String = roomName
-			Return s
+			Return roomName
 		End Get
 		Set(ByVal Value As String)
 			roomName = Value
@@ -17,8 +16,7 @@ Public Class YRoomInfo
 
 	Public Property ID() As Integer
 		Get
-			Dim s As Integer = roomID
-			Return s
+			Return roomID
 		End Get
 		Set(ByVal Value As Integer)
 			roomID = Value
@@ -27,8 +25,7 @@ Public Class YRoomInfo
 
 	Public Property Topic() As String
 		Get
-			Dim s As String = roomTopic
-			Return s
+			Return roomTopic
 		End Get
 		Set(ByVal Value As String)
 			roomTopic = Value
@@ -37,8 +34,7 @@ Public Class YRoomInfo
 
 	Public ReadOnly Property CountLobby() As Integer
 		Get
-			Dim s As Integer = lobbyList.Count
-			Return s
+			Return lobbyList.Count
 		End Get
 	End Property
 
@@ -49,29 +45,25 @@ Public Class YRoomInfo
 	Public Function GetLobbyNum(ByVal lobbyIndex As Integer) As Integer
 		Dim objLobbyInfo As New YLobbyInfo
 		objLobbyInfo = lobbyList.Item(lobbyIndex)
-		Dim num As Integer = objLobbyInfo._lobbyNum
-		Return num
+		Return objLobbyInfo._lobbyNum
 	End Function
 
 	Public Function GetLobbyCount(ByVal lobbyIndex As Integer) As Integer
 		Dim objLobbyInfo As New YLobbyInfo
 		objLobbyInfo = lobbyList.Item(lobbyIndex)
-		Dim num As Integer = objLobbyInfo._userCount
-		Return num
+		Return objLobbyInfo._userCount
 	End Function
 
 	Public Function GetLobbyVoice(ByVal lobbyIndex As Integer) As Integer
 		Dim objLobbyInfo As New YLobbyInfo
 		objLobbyInfo = lobbyList.Item(lobbyIndex)
-		Dim num As Integer = objLobbyInfo._voiceCount
-		Return num
+		Return objLobbyInfo._voiceCount
 	End Function
 
 	Public Function GetLobbyWeb(ByVal lobbyIndex As Integer) As Integer
 		Dim objLobbyInfo As New YLobbyInfo
 		objLobbyInfo = lobbyList.Item(lobbyIndex)
-		Dim num As Integer = objLobbyInfo._webCount
-		Return num
+		Return objLobbyInfo._webCount
 	End Function
 
 End Class

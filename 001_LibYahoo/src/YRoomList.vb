@@ -12,13 +12,13 @@ Public Class YRoomList
     Private intProfilePort As Integer = 80
     Private strCatID As String
     Private received As New IO.MemoryStream()
-    Public Sub New(ByVal hostName As String, ByVal portName As Integer)
+    Public Sub New(ByVal hostName As String, ByVal port As Integer)
         ' The chained constructor creates the socket client before the host and port are
         ' overridden.
         Me.New()
         _roomList = New ArrayList()
         strProfileHost = hostName
-        intProfilePort = portName
+        intProfilePort = port
     End Sub
 
     Public Sub New()

@@ -15,13 +15,13 @@ Partial Public Class YahooClient
         Dim bData As Integer
         Dim idx As Integer
         Dim matchIdx As Integer
-        Dim aStatus As String
+        Dim buddyID As String
         Dim aTemp, ListofBuddy() As String
         Dim ayID As New YID
         Dim matched As New YProfile
         Dim temp As New YProfile
         Dim tBuddy As New YProfile
-        Dim aTempBuddyInfo As String
+        Dim busyFlag As String
         Dim aTempStatusInfo As String
 
         If InStr(1, sData, "7" & PacketDeli) > 0 Then
@@ -33,19 +33,19 @@ Partial Public Class YahooClient
                 If InStr(1, ListofBuddy(bData), PacketDeli & "10") > 0 Then
                     ' The text before the first "10" field is the buddy ID. A "+" in it stands for
                     ' a space.
-                    aStatus = Split(ListofBuddy(bData), PacketDeli & "10")(0)
-                    aStatus = Replace(aStatus, "+", Space(1))
+                    buddyID = Split(ListofBuddy(bData), PacketDeli & "10")(0)
+                    buddyID = Replace(buddyID, "+", Space(1))
 
                     If InStr(1, ListofBuddy(bData), PacketDeli & "19" & PacketDeli) > 0 Then
                         aTempStatusInfo = Split(ListofBuddy(bData), PacketDeli & "19" & PacketDeli)(1)
                         aTempStatusInfo = Split(aTempStatusInfo, PacketDeli)(0)
                         ' Assumes a "47" field is present whenever a "19" field is, because index
                         ' (1) throws if the split finds no "47".
-                        aTempBuddyInfo = Split(ListofBuddy(bData), PacketDeli & "47" & PacketDeli)(1)
-                        aTempBuddyInfo = Split(aTempBuddyInfo, PacketDeli)(0)
+                        busyFlag = Split(ListofBuddy(bData), PacketDeli & "47" & PacketDeli)(1)
+                        busyFlag = Split(busyFlag, PacketDeli)(0)
                     End If
 
-                    _BuddiesOnline.Add(aStatus)
+                    _BuddiesOnline.Add(buddyID)
 
                     ' Scans the whole list, so if two profiles share this ID the last one wins.
                     ' matchIdx is the index before the profile is deleted and re-added; an ID that
@@ -53,7 +53,7 @@ Partial Public Class YahooClient
                     matchIdx = -1
                     For idx = 0 To _buddyCol.Count - 1
                         tBuddy = getAddress(idx)
-                        If tBuddy.UserID = aStatus Then
+                        If tBuddy.UserID = buddyID Then
                             temp = tBuddy
                             matched = tBuddy
                             matchIdx = idx
@@ -64,40 +64,40 @@ Partial Public Class YahooClient
                     ' The matched profile is removed here and added back after its fields change.
                     DeleteData(matched)
                     temp.Online = True
-                    ayID.YaID = aStatus
+                    ayID.YaID = buddyID
 
                     ' A custom "19" status text takes priority over the preset codes below. A "47"
                     ' value of "1" marks it busy, and any other value marks it available.
                     If (InStr(1, ListofBuddy(bData), PacketDeli & "19" & PacketDeli) > 0) Then
                         temp.StatusInfo = aTempStatusInfo
-                        If aTempBuddyInfo = "1" Then
+                        If busyFlag = "1" Then
                             temp.StatusIDInfo = Status.Busy
                         Else
                             temp.StatusIDInfo = Status.Available
                         End If
-                    ElseIf (InStr(1, sData, aStatus & PacketDeli & "10" & PacketDeli & "2" & PacketDeli & "13")) > 0 Then
+                    ElseIf (InStr(1, sData, buddyID & PacketDeli & "10" & PacketDeli & "2" & PacketDeli & "13")) > 0 Then
                         temp.StatusInfo = "Busy"
                         temp.StatusIDInfo = Status.Busy
 
-                    ElseIf (InStr(1, sData, aStatus & PacketDeli & "10" & PacketDeli & "9" & PacketDeli & "13") > 0) Then
+                    ElseIf (InStr(1, sData, buddyID & PacketDeli & "10" & PacketDeli & "9" & PacketDeli & "13") > 0) Then
                         temp.StatusInfo = "Stepped Out"
                         temp.StatusIDInfo = Status.SteppedOut
 
-                    ElseIf (InStr(1, sData, aStatus & PacketDeli & "10" & PacketDeli & "1" & PacketDeli & "13") > 0) Then
+                    ElseIf (InStr(1, sData, buddyID & PacketDeli & "10" & PacketDeli & "1" & PacketDeli & "13") > 0) Then
                         temp.StatusInfo = "Be Right Back"
                         temp.StatusIDInfo = Status.BeRightBack
 
-                    ElseIf (InStr(1, sData, aStatus & PacketDeli & "10" & PacketDeli & "4" & PacketDeli & "13") > 0) Then
+                    ElseIf (InStr(1, sData, buddyID & PacketDeli & "10" & PacketDeli & "4" & PacketDeli & "13") > 0) Then
                         temp.StatusInfo = "Not At My Desk"
                         temp.StatusIDInfo = Status.NotAtMyDesk
 
-                    ElseIf (InStr(1, sData, aStatus & PacketDeli & "10" & PacketDeli & "6" & PacketDeli & "13") > 0) Then
+                    ElseIf (InStr(1, sData, buddyID & PacketDeli & "10" & PacketDeli & "6" & PacketDeli & "13") > 0) Then
                         temp.StatusInfo = "On The Phone"
                         temp.StatusIDInfo = Status.OnThePhone
                     End If
                     AddAddress(temp)
                     RaiseEvent OnlineBuddy(ayID, matchIdx)
-                    aStatus = String.Empty
+                    buddyID = String.Empty
                 End If
             Next
         End If
@@ -113,7 +113,7 @@ Partial Public Class YahooClient
         If InStr(1, sData, "0" & PacketDeli & ID & PacketDeli & "1" & PacketDeli & ID & PacketDeli & "7" & PacketDeli) <> 0 Then
             aBuddy = Split(sData, PacketDeli & "7" & PacketDeli)(1)
             aBuddy = Split(aBuddy, PacketDeli & "10" & PacketDeli)(0)
-            RaiseEvent OnOffBuddy(aBuddy, 6)
+            RaiseEvent OnOffBuddy(aBuddy, Status.OnLine)
         Else
             ProcessBuddyList(sData)
         End If
@@ -127,7 +127,7 @@ Partial Public Class YahooClient
         Dim tmp2() As String
         Dim X As Integer
         Dim toFrom As String
-        Dim sTime As String
+        Dim strMess As String
         Dim toMessage As String = ""
         Dim specialChar As Byte()
         ' These two bytes are the field separator as it appears in strRecvText. SendPM writes the
@@ -135,24 +135,24 @@ Partial Public Class YahooClient
         specialChar = New Byte(1) {192, 128}
 
         'http://msdn.microsoft.com/library/default.asp?url=/library/en-us/vblr7/html/vafctgetstring.asp
-        Dim msg As String = Encoding.GetEncoding(1252).GetString(specialChar)
+        Dim strPacketDeli As String = Encoding.GetEncoding(1252).GetString(specialChar)
 
         ' Separators are swapped for "$$" so the log stays readable.
-        WriteToErrorLog(Replace(strRecvData, PacketDeli, "$$"), "Parse Person Message", Replace(strRecvText, msg, "$$"))
+        WriteToErrorLog(Replace(strRecvData, PacketDeli, "$$"), "Parse Person Message", Replace(strRecvText, strPacketDeli, "$$"))
 
 
         ' Not binds looser than "<=", so this reads as InStr(...) > 0.
         If (Not InStr(strRecvData, "1" & PacketDeli & "112" & PacketDeli & "32" & PacketDeli & "3" & PacketDeli & "5" & PacketDeli & ID & PacketDeli) <= 0) Then
             tmp = Split(strRecvData, PacketDeli & "4" & PacketDeli)
-            ' Requires at least one "4" field, or tmp(1) is out of range. sTime stays Nothing when
+            ' Requires at least one "4" field, or tmp(1) is out of range. strMess stays Nothing when
             ' there is no "14" field.
             toFrom = Split(tmp(1), PacketDeli)(0)
             If (UBound(Split(tmp(1), "14" & PacketDeli)) > 0) Then
-                sTime = Split(tmp(1), "14" & PacketDeli)(1)
-                sTime = Split(sTime, PacketDeli)(0)
+                strMess = Split(tmp(1), "14" & PacketDeli)(1)
+                strMess = Split(strMess, PacketDeli)(0)
             End If
             WriteToErrorLog("From :" & toFrom, "Parse Add Buddy 2", "To :" & ID)
-            RaiseEvent AccessDeniedBuddy(toFrom, ID, sTime)
+            RaiseEvent AccessDeniedBuddy(toFrom, ID, strMess)
         ElseIf (InStr(strRecvData, PacketDeli & ID) > 0) Then
             Dim userData As YUserInfo
             Dim toFromText() As String
@@ -164,20 +164,20 @@ Partial Public Class YahooClient
             tmp = Split(strRecvData, PacketDeli & "4" & PacketDeli)
             ' tmp and toFromText are indexed together, so both must contain the same number of "4"
             ' fields.
-            toFromText = Split(strRecvText, msg & "4" & msg)
+            toFromText = Split(strRecvText, strPacketDeli & "4" & strPacketDeli)
 
             For X = 1 To UBound(tmp)
                 toFrom = tmp(X)
                 toFrom = Split(toFrom, PacketDeli)(0)
                 toFrom = Replace(toFrom, "+", Space(1))
 
-                If (UBound(Split(tmp(X), "14" & PacketDeli)) > 0) And (UBound(Split(toFromText(X), "14" & msg)) > 0) Then
-                    sTime = Split(tmp(X), "14" & PacketDeli)(1)
-                    toMessage = Split(toFromText(X), "14" & msg)(1)
+                If (UBound(Split(tmp(X), "14" & PacketDeli)) > 0) And (UBound(Split(toFromText(X), "14" & strPacketDeli)) > 0) Then
+                    strMess = Split(tmp(X), "14" & PacketDeli)(1)
+                    toMessage = Split(toFromText(X), "14" & strPacketDeli)(1)
 
-                    sTime = Split(sTime, PacketDeli)(0)
-                    toMessage = Split(toMessage, msg)(0)
-                    sTime = parse_HTML(sTime)
+                    strMess = Split(strMess, PacketDeli)(0)
+                    toMessage = Split(toMessage, strPacketDeli)(0)
+                    strMess = parse_HTML(strMess)
                     toMessage = parse_HTML(toMessage)
                 End If
                 userData = New YUserInfo
@@ -198,26 +198,26 @@ Partial Public Class YahooClient
 
                 ' The sender is read from the "4" field before the first "14" field, falling back
                 ' to the "1" field.
-                strMessageInitial = Split(strRecvText, msg & "14" & msg)(0)
+                strMessageInitial = Split(strRecvText, strPacketDeli & "14" & strPacketDeli)(0)
                 'Get From
-                If (UBound(Split(strMessageInitial, msg & "4" & msg)) >= 1) Then
-                    toFrom = Split(strMessageInitial, msg & "4" & msg)(1)
-                    toFrom = Split(toFrom, msg)(0)
+                If (UBound(Split(strMessageInitial, strPacketDeli & "4" & strPacketDeli)) >= 1) Then
+                    toFrom = Split(strMessageInitial, strPacketDeli & "4" & strPacketDeli)(1)
+                    toFrom = Split(toFrom, strPacketDeli)(0)
                     toFrom = Replace(toFrom, "+", Space(1))
-                ElseIf (UBound(Split(strMessageInitial, msg & "1" & msg)) >= 1) Then
-                    toFrom = Split(strMessageInitial, msg & "1" & msg)(1)
-                    toFrom = Split(toFrom, msg)(0)
+                ElseIf (UBound(Split(strMessageInitial, strPacketDeli & "1" & strPacketDeli)) >= 1) Then
+                    toFrom = Split(strMessageInitial, strPacketDeli & "1" & strPacketDeli)(1)
+                    toFrom = Split(toFrom, strPacketDeli)(0)
                     toFrom = Replace(toFrom, "+", Space(1))
                 End If
 
                 If (UBound(Split(strRecvData, "14" & PacketDeli)) >= 1) Then
-                    sTime = Split(strRecvData, "14" & PacketDeli)(1)
-                    sTime = Split(sTime, PacketDeli)(0)
+                    strMess = Split(strRecvData, "14" & PacketDeli)(1)
+                    strMess = Split(strMess, PacketDeli)(0)
 
-                    toMessage = Split(strRecvText, "14" & msg)(1)
-                    toMessage = Split(toMessage, msg)(0)
+                    toMessage = Split(strRecvText, "14" & strPacketDeli)(1)
+                    toMessage = Split(toMessage, strPacketDeli)(0)
 
-                    sTime = parse_HTML(sTime)
+                    strMess = parse_HTML(strMess)
                     toMessage = parse_HTML(toMessage)
 
                     userData = New YUserInfo

@@ -20,7 +20,6 @@ Partial Public Class YahooClient
         Dim strReason1 As String
         Dim strStatus As String
         Dim bytIn(1) As Byte
-        Dim bytOut() As Byte
         Dim strIso88961 As String
         Dim myID As New YID
 
@@ -29,10 +28,9 @@ Partial Public Class YahooClient
 
         bytIn(0) = Convert.ToByte(192)
         bytIn(1) = Convert.ToByte(128)
-        bytOut = bytIn
         ' The raw copies use this two-byte separator instead of PacketDeli. The log replaces both
         ' with "$$" so they read the same.
-        strIso88961 = System.Text.Encoding.GetEncoding(1252).GetString(bytOut)
+        strIso88961 = System.Text.Encoding.GetEncoding(1252).GetString(bytIn)
 
         ' Only the body is logged; the first 20 characters are the header.
         WriteToErrorLog(Replace(Mid(strRecvData, 21), PacketDeli, "$$"), "Parse Add Buddy", Replace(Mid(strRecvTmp, 21), strIso88961, "$$"))
@@ -271,7 +269,6 @@ Partial Public Class YahooClient
 
         Dim strStatus As String
         Dim bytIn(1) As Byte
-        Dim bytOut() As Byte
         Dim strIso88961 As String
         Dim arrStatus(1) As String
         Dim uID As String
@@ -281,8 +278,7 @@ Partial Public Class YahooClient
 
         bytIn(0) = Convert.ToByte(192)
         bytIn(1) = Convert.ToByte(128)
-        bytOut = bytIn
-        strIso88961 = System.Text.Encoding.GetEncoding(1252).GetString(bytOut)
+        strIso88961 = System.Text.Encoding.GetEncoding(1252).GetString(bytIn)
 
         WriteToErrorLog(Replace(sData, PacketDeli, "$$"), "Handle User Status", Replace(sDataTmp, strIso88961, "$$"))
 

@@ -17,7 +17,7 @@ Partial Public Class YahooClient
     Public Function parse_HTML(ByVal strCheck As String) As String
         'can have multiple fonts cons: <0x1b>[3#Chat <0x1b>[3m
         Dim lastPosOne, lastPosTwo As Integer
-        Dim endFont, endFont1, strLength As String
+        Dim endFont, strFront, strWarna As String
         Dim fontStrip As String
 
         While True
@@ -30,23 +30,23 @@ Partial Public Class YahooClient
                 If lastPosTwo > 0 Then
                     If lastPosOne > 1 Then
                         If Mid(strCheck, lastPosOne - 1, 1) <> ">" Then
-                            strLength = Mid(strCheck, lastPosOne)
-                            strCheck = Mid(strCheck, 1, Len(strCheck) - Len(strLength))
-                            strCheck &= endFont & strLength
+                            strWarna = Mid(strCheck, lastPosOne)
+                            strCheck = Mid(strCheck, 1, Len(strCheck) - Len(strWarna))
+                            strCheck &= endFont & strWarna
                             lastPosOne += Len(endFont)
                             lastPosTwo += Len(endFont)
                             endFont = ""
                         End If
                     End If
                     If lastPosOne = 1 Then
-                        strLength = Mid(strCheck, lastPosOne + 2, 1)
-                        If strLength = "3" Then
+                        strWarna = Mid(strCheck, lastPosOne + 2, 1)
+                        If strWarna = "3" Then
                             fontStrip = Mid(strCheck, lastPosOne + 3, 1)
                         Else
                             fontStrip = Mid(strCheck, lastPosOne + 3, 6)
                         End If
                         strCheck = Mid(strCheck, lastPosTwo + 1)
-                        Select Case strLength
+                        Select Case strWarna
                             Case "1" 'bold
                                 endFont = "</b>"
                                 strCheck = "<b> " & strCheck
@@ -84,15 +84,15 @@ Partial Public Class YahooClient
                         End Select
 
                     Else
-                        endFont1 = Mid(strCheck, 1, lastPosOne - 1)
-                        strLength = Mid(strCheck, lastPosOne + 2, 1)
-                        If strLength = "3" Then
+                        strFront = Mid(strCheck, 1, lastPosOne - 1)
+                        strWarna = Mid(strCheck, lastPosOne + 2, 1)
+                        If strWarna = "3" Then
                             fontStrip = Mid(strCheck, lastPosOne + 3, 1)
                         Else
                             fontStrip = Mid(strCheck, lastPosOne + 3, 6)
                         End If
                         strCheck = Mid(strCheck, lastPosTwo + 1)
-                        Select Case strLength
+                        Select Case strWarna
                             Case "1" 'bold
                                 endFont = "</b>" & endFont
                                 strCheck = "<b> " & strCheck
@@ -128,7 +128,7 @@ Partial Public Class YahooClient
                                         strCheck = "<font color=" & Chr(34) & "#808080" & Chr(34) & "> " & strCheck
                                 End Select
                         End Select
-                        strCheck = endFont1 & strCheck
+                        strCheck = strFront & strCheck
                     End If
                 Else
                     Exit While
@@ -432,7 +432,6 @@ Partial Public Class YahooClient
 
         Dim pro As Integer
         Dim objProfile As New YProfile()
-        Dim objMailInfo As New YMailInfo()
 
         Select Case iTYpe
             Case 85 'buddy list
@@ -466,8 +465,7 @@ Partial Public Class YahooClient
                 arrDebug.Add(" **** End List ****")
                 RaiseEvent BuddyLoad()
             Case 11 'mail notification
-                objMailInfo = messQueue.mailResult
-                RaiseEvent MailInfo(objMailInfo)
+                RaiseEvent MailInfo(messQueue.mailResult)
         End Select
 
         messQueue.ProcessMessage()

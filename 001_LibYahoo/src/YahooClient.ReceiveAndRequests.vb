@@ -79,16 +79,15 @@ Partial Public Class YahooClient
                 Array.Copy(_pending, buf.Length, rest, 0, rest.Length)
                 _pending = rest
 
-                Dim strTmp As String = Convert.ToString(System.Text.Encoding.GetEncoding(GetACP()).GetString(buf))
-                Dim strTmp2 As String = Convert.ToString(System.Text.Encoding.GetEncoding(1252).GetString(buf))
+                Dim strTmp As String = System.Text.Encoding.GetEncoding(GetACP()).GetString(buf)
+                Dim strTmp2 As String = System.Text.Encoding.GetEncoding(1252).GetString(buf)
                 Dim delReceivedAtDelegate As RaiseReceiveEvent = New RaiseReceiveEvent(AddressOf OnReceive)
                 'Raise the data received event
                 Dim arrReceive As Object() = {strTmp}
-                Dim arrTmp As Object() = {strTmp2}
                 Array.Clear(buf, 0, buf.Length)
                 Try
                     _syncObject.Invoke(delReceivedAtDelegate, arrReceive)
-                    SyncLock GetType(YahooClient) : ProcessCommands(CType(arrReceive(0), String), CType(arrTmp(0), String)) : End SyncLock ' one client at a time: all write the same log files
+                    SyncLock GetType(YahooClient) : ProcessCommands(CType(arrReceive(0), String), strTmp2) : End SyncLock ' one client at a time: all write the same log files
                 Catch e As Exception
                     arrDebug.Add("ReceiveCallBack Error " & e.ToString)
                 End Try
@@ -215,10 +214,8 @@ Partial Public Class YahooClient
         End If
     End Sub
     Private Sub ParseRequestAvatar(ByVal sData As String)
-        Dim strTmpCompare As String
         Dim strFrom, strTmp2 As String
-        strTmpCompare = sData
-        If InStr(strTmpCompare, "5" & PacketDeli & ID & PacketDeli & "4" & PacketDeli) > 0 Then
+        If InStr(sData, "5" & PacketDeli & ID & PacketDeli & "4" & PacketDeli) > 0 Then
             strFrom = Split(sData, PacketDeli & "4" & PacketDeli)(1)
             strTmp2 = Split(strFrom, PacketDeli & "192" & PacketDeli)(0)
             RaiseAvatar(strTmp2)
@@ -226,25 +223,23 @@ Partial Public Class YahooClient
 
     End Sub
     Private Sub ParseAddOffline(ByVal strReceive As String)
-        Dim X2 As String
-        Dim X As String
+        Dim strFrom As String
+        Dim strReason As String
         Dim sArr(), sArr_Value() As String
-        Dim strTmpCompare As String
 
-        strTmpCompare = strReceive
-        If InStr(strTmpCompare, "3" & PacketDeli & ID & PacketDeli & "15" & PacketDeli) > 0 Then
+        If InStr(strReceive, "3" & PacketDeli & ID & PacketDeli & "15" & PacketDeli) > 0 Then
             sArr = Strings.Split(strReceive, PacketDeli & "3" & PacketDeli)
 
             sArr_Value = Strings.Split(sArr(0), PacketDeli)
-            X2 = sArr_Value(1)
+            strFrom = sArr_Value(1)
             sArr_Value = Strings.Split(sArr(1), "14" & PacketDeli)
             If UBound(sArr_Value) > 0 Then
-                X = Strings.Split(sArr(1), "14" & PacketDeli)(1)
-                sArr_Value = Strings.Split(X, PacketDeli)
-                X = sArr_Value(0)
+                strReason = Strings.Split(sArr(1), "14" & PacketDeli)(1)
+                sArr_Value = Strings.Split(strReason, PacketDeli)
+                strReason = sArr_Value(0)
             End If
 
-            RaiseEvent AccessDeniedBuddy(X2, ID, X)
+            RaiseEvent AccessDeniedBuddy(strFrom, ID, strReason)
 
         End If
 
@@ -418,8 +413,7 @@ Partial Public Class YahooClient
                 End If
             Next
         Next
-        Dim strTmp As String = strUserMessage(2)
-        If strTmp = "TYPING" Then
+        If strUserMessage(2) = "TYPING" Then
 
         End If
     End Sub
@@ -462,7 +456,7 @@ Partial Public Class YahooClient
     End Sub
     Public Sub GetAvatar(ByVal strReceive As String)
 
-        Dim strTmpCompare, strFrom9 As String
+        Dim strFrom9 As String
         If UBound(Strings.Split(strReceive, "20" & PacketDeli)) > 0 Then
             Dim strTmp2 As String
             Try
@@ -479,8 +473,7 @@ Partial Public Class YahooClient
             RaiseEvent AvatarInfo(strFrom9, strTmp2)
 
         Else
-            strTmpCompare = strReceive
-            If InStr(strTmpCompare, "5" & PacketDeli & ID & PacketDeli & "4" & PacketDeli) > 0 Then
+            If InStr(strReceive, "5" & PacketDeli & ID & PacketDeli & "4" & PacketDeli) > 0 Then
                 strFrom9 = Split(strReceive, PacketDeli & "4" & PacketDeli)(1)
                 strFrom9 = Split(strFrom9, PacketDeli)(0)
                 RaiseAvatar(strFrom9)

@@ -39,7 +39,7 @@ Partial Public Class YahooClient
 
         HeaderPacketJP(buffer, lenPac, CStr(99))
         HeaderPacketJP(buffer, lenPac, CStr(19))
-        HeaderPacketJP(buffer, lenPac, CStr(strStatus))
+        HeaderPacketJP(buffer, lenPac, strStatus)
         HeaderPacketJP(buffer, lenPac, CStr(47))
         HeaderPacketJP(buffer, lenPac, CStr(statusIcon))
         HeaderPacketJP(buffer, lenPac, CStr(&HBB))
@@ -258,7 +258,7 @@ Partial Public Class YahooClient
 
         HeaderPacketJP(buffer, lenPac, CStr(99))
         HeaderPacketJP(buffer, lenPac, CStr(19))
-        HeaderPacketJP(buffer, lenPac, CStr(strStatus))
+        HeaderPacketJP(buffer, lenPac, strStatus)
         HeaderPacketJP(buffer, lenPac, CStr(47))
         HeaderPacketJP(buffer, lenPac, CStr(statusIcon))
         HeaderPacketJP(buffer, lenPac, CStr(&HBB))
@@ -342,7 +342,7 @@ Partial Public Class YahooClient
 
         HeaderPacketJP(buffer, lenPac, CStr(99))
         HeaderPacketJP(buffer, lenPac, CStr(19))
-        HeaderPacketJP(buffer, lenPac, CStr(strStatus))
+        HeaderPacketJP(buffer, lenPac, strStatus)
         HeaderPacketJP(buffer, lenPac, CStr(47))
         HeaderPacketJP(buffer, lenPac, CStr(statusIcon))
         HeaderPacketJP(buffer, lenPac, CStr(&HBB))
@@ -400,11 +400,7 @@ Partial Public Class YahooClient
     ''' gives Chr(1) and Chr(44). It counts characters, not encoded bytes.
     ''' </summary>
     Private Function CalcYMSG(ByVal Packet As String) As String
-        Dim strMSG As String
-
-        strMSG = Chr(Len(Packet) \ 256) & Chr(Len(Packet) Mod 256)
-
-        Return strMSG
+        Return Chr(Len(Packet) \ 256) & Chr(Len(Packet) Mod 256)
     End Function
 #End Region
 

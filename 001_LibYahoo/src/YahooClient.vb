@@ -153,20 +153,20 @@ Partial Public Class YahooClient : Inherits Component
         sPktHeader = Chr(192) & Chr(128)
         sPacket = "1" & sPktHeader & Me.ID & sPktHeader
 
-        Dim vb4, vb5 As Integer
+        Dim hiLen, loLen As Integer
 
-        ' Splits the body length into a high byte (vb4) and low byte (vb5): a 300-character body
-        ' gives vb4 = 1 and vb5 = 44.
-        vb4 = 0
-        vb5 = sPacket.Length
-        Do While vb5 > 255
-            vb5 -= 256
-            vb4 = vb4 + 1
+        ' Splits the body length into a high byte (hiLen) and low byte (loLen): a 300-character body
+        ' gives hiLen = 1 and loLen = 44.
+        hiLen = 0
+        loLen = sPacket.Length
+        Do While loLen > 255
+            loLen -= 256
+            hiLen = hiLen + 1
         Loop
 
         ' The header is "YMSG", two version bytes (0, 12), two zero bytes, the body length as high
         ' and low byte, then the two-byte packet type finished on the next line.
-        LogOutPacket = "YMSG" & Chr(0) & Chr(12) & Chr(0) & Chr(0) & Chr(vb4) & Chr(vb5) & Chr(0)
+        LogOutPacket = "YMSG" & Chr(0) & Chr(12) & Chr(0) & Chr(0) & Chr(hiLen) & Chr(loLen) & Chr(0)
 
         ' Packet type 2, then four zero status bytes and four zero session bytes, then the body.
         LogOutPacket = LogOutPacket & Chr(2) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & Chr(0) & sPacket
@@ -256,15 +256,12 @@ Partial Public Class YahooClient : Inherits Component
     End Sub
 
     Private Function Init() As String
-        Dim CB As String
-
         ' Four Chr(0) characters.
         SessionID = New String(Nothing, 4)
         ' Prepare for sending converted string
         PacketDeli = Chr(192) & Chr(128)
         ' A header with an empty body and packet type 0x4C.
-        CB = Header("4C", Nothing)
-        Return CB
+        Return Header("4C", Nothing)
     End Function
 
     ''' <summary>

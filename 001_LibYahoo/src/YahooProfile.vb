@@ -14,11 +14,11 @@ Public Class YahooProfile
     Public Event Connected()
     Public Event Completed()
     Public Event Disconnect()
-    Sub New(ByVal hostName As String, ByVal portName As Integer, _
+    Sub New(ByVal hostName As String, ByVal port As Integer, _
     ByVal serviceID As String)
         MyClass.New()
         strProfileHost = hostName
-        intProfilePort = portName
+        intProfilePort = port
         strService = serviceID
     End Sub
     Sub New()
