@@ -37,7 +37,7 @@ namespace GARVAVIK
                 // button below.
                 formProfile.btTitle.Text = ("      " + contactInfo.NickName);
                 formProfile.lbContactID.Text = contactInfo.UserID;
-                formProfile.lbStatus.Text = Program.Language[((ContactStatus)(contactInfo.Status)).ToString()];
+                formProfile.lbStatus.Text = Program.Language[contactInfo.Status.ToString()];
                 formProfile.lbAccount.Text = (Program.Language["Account"] + ":");
                 formProfile.lbAccountID.Text = account.UserID;
                 // A missing avatar is replaced with the default image and stored back on the
@@ -178,7 +178,7 @@ namespace GARVAVIK
                             formProfile.btTitle.Image = ((System.Drawing.Image)(Properties.Resources.Yahoo_offline));
                         }
                         formProfile.btTitle.Text = ("      " + contactInfo.UserID);
-                        formProfile.lbStatus.Text = Program.Language[((ContactStatus)(contactInfo.Status)).ToString()];
+                        formProfile.lbStatus.Text = Program.Language[contactInfo.Status.ToString()];
                         #endregion
 
                         break;
@@ -194,7 +194,7 @@ namespace GARVAVIK
                             formProfile.btTitle.Image = ((System.Drawing.Image)(Properties.Resources.Yahoo_offline));
                         }
                         formProfile.btTitle.Text = ("      " + contactInfo.UserID);
-                        formProfile.lbStatus.Text = Program.Language[((ContactStatus)(contactInfo.Status)).ToString()];
+                        formProfile.lbStatus.Text = Program.Language[contactInfo.Status.ToString()];
                         #endregion
 
                         break;
@@ -396,7 +396,7 @@ namespace GARVAVIK
                     {
                         // Group nodes get a menu only in sort mode 3, and never the "Others"
                         // group.
-                        if (((SortType != 3) || tvContacts.SelectedNode.Text.Equals("Others")))
+                        if (((SortType != (int)GARVAVIK.SortType.Group) || tvContacts.SelectedNode.Text.Equals("Others")))
                         {
                             return;
                         }
@@ -571,8 +571,7 @@ namespace GARVAVIK
                 // from the input length, because one character may take several bytes.
                 char[] resultUtf8 = new Char[utf8.GetCharCount(byteUtf8, 0, byteUtf8.Length)];
                 utf8.GetChars(byteUtf8, 0, byteUtf8.Length, resultUtf8, 0);
-                string strTemp = new string(resultUtf8);
-                return strTemp;
+                return new string(resultUtf8);
             }
             catch (Exception ex)
             {
@@ -586,7 +585,7 @@ namespace GARVAVIK
             {
                 // Sort mode 3 shows groups at the top level, so Rename applies to the selected
                 // group. Any other mode renames the selected contact.
-                if (SortType == 3)
+                if (SortType == (int)GARVAVIK.SortType.Group)
                 {
                     if (!tvContacts.SelectedNode.Text.Equals("Others"))
                     {
@@ -686,7 +685,7 @@ namespace GARVAVIK
                         {
                             str = strName.Remove(strName.IndexOf("("), strName.Length - strName.IndexOf("("));
                         }
-                        frmRenameContact = new FrmRenameContact(str.ToString());
+                        frmRenameContact = new FrmRenameContact(str);
                     }
                     else
                     {
@@ -697,7 +696,7 @@ namespace GARVAVIK
                         {
                             str = strName.Substring(0, i);
                         }
-                        frmRenameContact = new FrmRenameContact(str.ToString());
+                        frmRenameContact = new FrmRenameContact(str);
                     }
                     
                     if ((DialogResult.OK == frmRenameContact.ShowDialog(this)))

@@ -616,7 +616,7 @@ namespace GARVAVIK
                 // The first argument picks the status passed to the service, here Available with
                 // no message; the away and invisible handlers pass other codes with a text
                 // argument.
-                aimAccount.SetStatusAccount(2, null);
+                aimAccount.SetStatusAccount((int)Services.AIMAccountStatus.Available, null);
                 SetNodeFontAccInvisible(Program.account[((System.Windows.Forms.ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text, GARVAVIK.Service.AIM], false);
             }
             catch (Exception ex)
@@ -647,7 +647,7 @@ namespace GARVAVIK
                 if (!chattingAIMAccount.ContainsKey(((System.Windows.Forms.ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text)) return;
                 GARVAVIK.Services.ServiceAIM aimAccount = (GARVAVIK.Services.ServiceAIM)this.chattingAIMAccount[((System.Windows.Forms.ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text];
                 // Away sends a fixed English away message regardless of the selected language.
-                aimAccount.SetStatusAccount(3, "I'm away.");
+                aimAccount.SetStatusAccount((int)Services.AIMAccountStatus.Away, "I'm away.");
                 SetNodeFontAccInvisible(Program.account[((System.Windows.Forms.ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text, GARVAVIK.Service.AIM], false);
             }
             catch (Exception ex)
@@ -664,7 +664,7 @@ namespace GARVAVIK
                 GARVAVIK.Services.ServiceAIM aimAccount = (GARVAVIK.Services.ServiceAIM)this.chattingAIMAccount[((System.Windows.Forms.ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text];
                 // The second argument is the string "true", passed together with the invisible
                 // status code.
-                aimAccount.SetStatusAccount(4, "true");
+                aimAccount.SetStatusAccount((int)Services.AIMAccountStatus.Invisible, "true");
                 // Marks the account node as invisible in the contact list, matching the ICQ
                 // invisible handler.
                 SetNodeFontAccInvisible(Program.account[((System.Windows.Forms.ToolStripMenuItem)sender).OwnerItem.OwnerItem.Text, GARVAVIK.Service.AIM], true);

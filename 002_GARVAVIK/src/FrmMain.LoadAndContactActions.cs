@@ -303,19 +303,19 @@ namespace GARVAVIK
                     foreach(AccountInfo item in Program.account.AutoLoginAccounts)
                     {
                         // Each auto-login account is connected in turn on the UI thread.
-                        ConnectService((AccountInfo)item);
+                        ConnectService(item);
                     }
 
                     for (int i = 0; i < Program.configInfo.AccountPOP3.Count; i++)
                     {
                         string server = Program.configInfo.AccountPOP3[i].Server;
-                        string user = Program.configInfo.AccountPOP3[i].FullName;
+                        string fullName = Program.configInfo.AccountPOP3[i].FullName;
                         string pass = Program.configInfo.AccountPOP3[i].Password;
-                        POP3client pop = new POP3client(server, Program.configInfo.AccountPOP3[i].Port, Program.configInfo.AccountPOP3[i].UserName, pass, user);
+                        POP3client pop = new POP3client(server, Program.configInfo.AccountPOP3[i].Port, Program.configInfo.AccountPOP3[i].UserName, pass, fullName);
                         // POP3 clients are keyed by FullName. Two POP3 accounts with the same
                         // FullName make Hashtable.Add throw, which abandons the loop and skips
                         // ApplyLanguage.
-                        POP3EMail.Add(user, pop);
+                        POP3EMail.Add(fullName, pop);
                     }
                 }
 
@@ -694,8 +694,7 @@ namespace GARVAVIK
                         //Kiếm tra group có trùng
                         foreach (string item in Program.GroupList)
                         {
-                            string n = item;
-                            if (n.ToLower().Equals(name.ToLower()))
+                            if (item.ToLower().Equals(name.ToLower()))
                             {
                                 OMMessageBox frmShowMessage = new OMMessageBox();
                                 frmShowMessage.Show(Program.Language["ThisGroupIsAlreadyExist"]);
@@ -709,11 +708,10 @@ namespace GARVAVIK
                     {
                         foreach (string item in Program.GroupList)
                         {
-                            string n = item;
                             // In group mode a name is also refused when a top-level node already
                             // has that lowercased key. This check sits inside the loop, so it only
                             // runs when GroupList is non-empty.
-                            if (n.ToLower().Equals(name.ToLower()) ||
+                            if (item.ToLower().Equals(name.ToLower()) ||
                                 tvContacts.Nodes.ContainsKey(name.ToLower()))
                             {
                                 OMMessageBox frmShowMessage = new OMMessageBox();

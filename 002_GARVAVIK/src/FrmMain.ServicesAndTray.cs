@@ -273,7 +273,7 @@ namespace GARVAVIK
                 }
                 // The service's own header goes once its last account has left it; with no
                 // account left the list is emptied.
-                if (SortType == 1 && tvContacts.Nodes.ContainsKey(service.ToString()) && tvContacts.Nodes[service.ToString()].Nodes.Count == 0)
+                if (SortType == (int)GARVAVIK.SortType.Service && tvContacts.Nodes.ContainsKey(service.ToString()) && tvContacts.Nodes[service.ToString()].Nodes.Count == 0)
                     tvContacts.Nodes.RemoveByKey(service.ToString());
                 if (Program.account.NumberAccountOnConnect == 0)
                     tvContacts.Nodes.Clear();

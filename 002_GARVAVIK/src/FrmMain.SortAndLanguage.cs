@@ -80,7 +80,7 @@ namespace GARVAVIK
                         }
                         // The "Collapse" image is set on an emptied header for every sort mode
                         // except by service.
-                        if (SortType != 1)
+                        if (SortType != (int)GARVAVIK.SortType.Service)
                         {
                             if (tvContacts.Nodes[strService].Nodes.Count == 0)
                             {
@@ -221,7 +221,6 @@ namespace GARVAVIK
                                 TreeNode tNode = (TreeNode)o;
                                 ContactInfo contactInfo = (ContactInfo)tNode.Tag;
                                 AccountInfo accountInfo = contactInfo.AccountInfo;
-                                TreeNode miTag = (TreeNode)tNode;
                                 if (sortCall)
                                 {
                                     if (!showOff)
@@ -229,13 +228,13 @@ namespace GARVAVIK
                                         tNode.Remove();
                                         // Pending and blocked contacts go under the Offline header
                                         // together with offline ones.
-                                        if (!((ContactStatus)contactInfo.Status).ToString().Contains("Offline") && !((ContactInfo)miTag.Tag).Status.ToString().Contains("Pending") && !((ContactInfo)miTag.Tag).Status.ToString().Contains("Block"))
+                                        if (!contactInfo.Status.ToString().Contains("Offline") && !((ContactInfo)tNode.Tag).Status.ToString().Contains("Pending") && !((ContactInfo)tNode.Tag).Status.ToString().Contains("Block"))
                                         {
-                                            if (!tvContacts.Nodes["Online"].Nodes.ContainsKey(miTag.Name)) tvContacts.Nodes["Online"].Nodes.Add(miTag);
+                                            if (!tvContacts.Nodes["Online"].Nodes.ContainsKey(tNode.Name)) tvContacts.Nodes["Online"].Nodes.Add(tNode);
                                         }
                                         else
                                         {
-                                            if (!tvContacts.Nodes["Offline"].Nodes.ContainsKey(miTag.Name)) tvContacts.Nodes["Offline"].Nodes.Add(miTag);
+                                            if (!tvContacts.Nodes["Offline"].Nodes.ContainsKey(tNode.Name)) tvContacts.Nodes["Offline"].Nodes.Add(tNode);
                                         }
                                     }
                                     else
@@ -243,7 +242,7 @@ namespace GARVAVIK
                                         if (contactInfo.Status != ContactStatus.Offline)
                                         {
                                             tNode.Remove();
-                                            if (!tvContacts.Nodes["Online"].Nodes.ContainsKey(miTag.Name)) tvContacts.Nodes["Online"].Nodes.Add(miTag);
+                                            if (!tvContacts.Nodes["Online"].Nodes.ContainsKey(tNode.Name)) tvContacts.Nodes["Online"].Nodes.Add(tNode);
                                         }
                                     }
                                 }
@@ -252,13 +251,13 @@ namespace GARVAVIK
                                     if (showOff)
                                     {
                                         tNode.Remove();
-                                        if (!((ContactStatus)contactInfo.Status).ToString().Contains("Offline") && !((ContactInfo)miTag.Tag).Status.ToString().Contains("Pending") && !((ContactInfo)miTag.Tag).Status.ToString().Contains("Block"))
+                                        if (!contactInfo.Status.ToString().Contains("Offline") && !((ContactInfo)tNode.Tag).Status.ToString().Contains("Pending") && !((ContactInfo)tNode.Tag).Status.ToString().Contains("Block"))
                                         {
-                                            if (!tvContacts.Nodes["Online"].Nodes.ContainsKey(miTag.Name)) tvContacts.Nodes["Online"].Nodes.Add(miTag);
+                                            if (!tvContacts.Nodes["Online"].Nodes.ContainsKey(tNode.Name)) tvContacts.Nodes["Online"].Nodes.Add(tNode);
                                         }
                                         else
                                         {
-                                            if (!tvContacts.Nodes["Offline"].Nodes.ContainsKey(miTag.Name)) tvContacts.Nodes["Offline"].Nodes.Add(miTag);
+                                            if (!tvContacts.Nodes["Offline"].Nodes.ContainsKey(tNode.Name)) tvContacts.Nodes["Offline"].Nodes.Add(tNode);
                                         }
                                     }
                                     else
@@ -266,7 +265,7 @@ namespace GARVAVIK
                                         if (contactInfo.Status != ContactStatus.Offline)
                                         {
                                             tNode.Remove();
-                                            if (!tvContacts.Nodes["Online"].Nodes.ContainsKey(miTag.Name)) tvContacts.Nodes["Online"].Nodes.Add(miTag);
+                                            if (!tvContacts.Nodes["Online"].Nodes.ContainsKey(tNode.Name)) tvContacts.Nodes["Online"].Nodes.Add(tNode);
                                         }
                                     }
                                 }
@@ -304,8 +303,7 @@ namespace GARVAVIK
                                     TreeNode tNode = (TreeNode)o;
                                     ContactInfo contactInfo = (ContactInfo)tNode.Tag;
                                     AccountInfo accountInfo = contactInfo.AccountInfo;
-                                    TreeNode miTag = (TreeNode)tNode;
-                                    // A contact with no group ends the whole method, so contacts
+                                        // A contact with no group ends the whole method, so contacts
                                     // after it are not placed and EndUpdate is skipped.
                                     if (contactInfo.Group == string.Empty || contactInfo.Group == null)
                                         return;
@@ -322,14 +320,14 @@ namespace GARVAVIK
                                         if (!showOff)
                                         {
                                             tNode.Remove();
-                                            if (!tvContacts.Nodes[group].Nodes.ContainsKey(miTag.Name)) tvContacts.Nodes[group].Nodes.Add(miTag);
+                                            if (!tvContacts.Nodes[group].Nodes.ContainsKey(tNode.Name)) tvContacts.Nodes[group].Nodes.Add(tNode);
                                         }
                                         else
                                         {
                                             if (contactInfo.Status != ContactStatus.Offline)
                                             {
                                                 tNode.Remove();
-                                                if (!tvContacts.Nodes[group].Nodes.ContainsKey(miTag.Name)) tvContacts.Nodes[group].Nodes.Add(miTag); ;
+                                                if (!tvContacts.Nodes[group].Nodes.ContainsKey(tNode.Name)) tvContacts.Nodes[group].Nodes.Add(tNode); ;
                                             }
                                         }
                                     }
@@ -338,14 +336,14 @@ namespace GARVAVIK
                                         if (showOff)
                                         {
                                             tNode.Remove();
-                                            if (!tvContacts.Nodes[group].Nodes.ContainsKey(miTag.Name)) tvContacts.Nodes[group].Nodes.Add(miTag);
+                                            if (!tvContacts.Nodes[group].Nodes.ContainsKey(tNode.Name)) tvContacts.Nodes[group].Nodes.Add(tNode);
                                         }
                                         else
                                         {
                                             if (contactInfo.Status != ContactStatus.Offline)
                                             {
                                                 tNode.Remove();
-                                                if (!tvContacts.Nodes[group].Nodes.ContainsKey(miTag.Name)) tvContacts.Nodes[group].Nodes.Add(miTag);
+                                                if (!tvContacts.Nodes[group].Nodes.ContainsKey(tNode.Name)) tvContacts.Nodes[group].Nodes.Add(tNode);
                                             }
                                         }
                                     }
@@ -531,8 +529,7 @@ namespace GARVAVIK
                                         TreeNode tNode = (TreeNode)o;
                                         ContactInfo contactInfo = (ContactInfo)tNode.Tag;
                                         AccountInfo accountInfo = contactInfo.AccountInfo;
-                                        TreeNode miTag = (TreeNode)tNode;
-                                        if (sortCall)
+                                                if (sortCall)
                                         {
                                             if (!showOff)
                                             {
@@ -540,14 +537,14 @@ namespace GARVAVIK
                                                 // Each contact is put under its own service's
                                                 // header. A missing header throws here, and the rest
                                                 // of AddOffline is skipped.
-                                                if (!tvContacts.Nodes[contactInfo.AccountInfo.Service.ToString()].Nodes.ContainsKey(miTag.Name)) tvContacts.Nodes[contactInfo.AccountInfo.Service.ToString()].Nodes.Add(miTag);
+                                                if (!tvContacts.Nodes[contactInfo.AccountInfo.Service.ToString()].Nodes.ContainsKey(tNode.Name)) tvContacts.Nodes[contactInfo.AccountInfo.Service.ToString()].Nodes.Add(tNode);
                                             }
                                             else
                                             {
                                                 if (contactInfo.Status != ContactStatus.Offline)
                                                 {
                                                     tNode.Remove();
-                                                    if (!tvContacts.Nodes[contactInfo.AccountInfo.Service.ToString()].Nodes.ContainsKey(miTag.Name)) tvContacts.Nodes[contactInfo.AccountInfo.Service.ToString()].Nodes.Add(miTag);
+                                                    if (!tvContacts.Nodes[contactInfo.AccountInfo.Service.ToString()].Nodes.ContainsKey(tNode.Name)) tvContacts.Nodes[contactInfo.AccountInfo.Service.ToString()].Nodes.Add(tNode);
                                                 }
                                             }
                                         }
@@ -556,14 +553,14 @@ namespace GARVAVIK
                                             if (showOff)
                                             {
                                                 tNode.Remove();
-                                                if (!tvContacts.Nodes[contactInfo.AccountInfo.Service.ToString()].Nodes.ContainsKey(miTag.Name)) tvContacts.Nodes[contactInfo.AccountInfo.Service.ToString()].Nodes.Add(miTag);
+                                                if (!tvContacts.Nodes[contactInfo.AccountInfo.Service.ToString()].Nodes.ContainsKey(tNode.Name)) tvContacts.Nodes[contactInfo.AccountInfo.Service.ToString()].Nodes.Add(tNode);
                                             }
                                             else
                                             {
                                                 if (contactInfo.Status != ContactStatus.Offline)
                                                 {
                                                     tNode.Remove();
-                                                    if (!tvContacts.Nodes[contactInfo.AccountInfo.Service.ToString()].Nodes.ContainsKey(miTag.Name)) tvContacts.Nodes[contactInfo.AccountInfo.Service.ToString()].Nodes.Add(miTag);
+                                                    if (!tvContacts.Nodes[contactInfo.AccountInfo.Service.ToString()].Nodes.ContainsKey(tNode.Name)) tvContacts.Nodes[contactInfo.AccountInfo.Service.ToString()].Nodes.Add(tNode);
                                                 }
                                             }
                                         }
@@ -842,13 +839,13 @@ namespace GARVAVIK
                 Program.SaveExceptionError("getLanguageList", GetType().Name, e.ToString());
             }
         }
-        private StringDictionary LoadLanguage(string country)
+        private StringDictionary LoadLanguage(string path)
         {
             StringDictionary stDictionaryLanguage = new StringDictionary();
             try
             {
                 XmlDocument doc = new XmlDocument();
-                doc.Load(country);
+                doc.Load(path);
                 foreach (XmlNode node in doc.DocumentElement.ChildNodes)
                 {
                     // Each child element of the root becomes one entry, keyed by its element name.
@@ -1033,7 +1030,7 @@ namespace GARVAVIK
                 offlineNode = Program.Language["Offline"];
                 // Only the status view shows the "Online" and "Offline" headers. Their Name keys
                 // stay fixed and only the Text is relabelled.
-                if (SortType == 2)
+                if (SortType == (int)GARVAVIK.SortType.Status)
                 {
                     if (tvContacts.Nodes.ContainsKey("Online"))
                         tvContacts.Nodes["Online"].Text = onlineNode;

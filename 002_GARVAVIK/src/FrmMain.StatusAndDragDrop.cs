@@ -109,7 +109,7 @@ namespace GARVAVIK
                 ContactInfo ci = (ContactInfo)(tvContacts.SelectedNode.Tag);
                 FrmGetInforProfile f = new FrmGetInforProfile(ci);
                 // The node's image key gives the contact's status text to the profile window.
-                f.Status = tvContacts.SelectedNode.ImageKey.ToString();
+                f.Status = tvContacts.SelectedNode.ImageKey;
                 f.FormMain = this;
                 f.ShowDialog(this);
             }
@@ -285,7 +285,7 @@ namespace GARVAVIK
                             if (chattingAIMAccount.ContainsKey(Program.account.AccountAIM.ConnectedAccount[i].UserID))
                             {
                                 ServiceAIM objChatAIM = (ServiceAIM)chattingAIMAccount[Program.account.AccountAIM.ConnectedAccount[i].UserID];
-                                objChatAIM.SetStatusAccount(2, null);
+                                objChatAIM.SetStatusAccount((int)AIMAccountStatus.Available, null);
                                 SetNodeFontAccInvisible(Program.account.AccountAIM.ConnectedAccount[i], false);
                             }
                         }
@@ -604,7 +604,7 @@ namespace GARVAVIK
                             if (chattingAIMAccount.ContainsKey(Program.account.AccountAIM.ConnectedAccount[i].UserID))
                             {
                                 ServiceAIM objChatAIM = (ServiceAIM)chattingAIMAccount[Program.account.AccountAIM.ConnectedAccount[i].UserID];
-                                objChatAIM.SetStatusAccount(3, strMessageAway);
+                                objChatAIM.SetStatusAccount((int)AIMAccountStatus.Away, strMessageAway);
                                 SetNodeFontAccInvisible(Program.account.AccountAIM.ConnectedAccount[i], false);
                             }
                         }
@@ -701,7 +701,7 @@ namespace GARVAVIK
                     // contact's group, and any other value keeps contacts at the top level.
                     switch (SortType)
                     {
-                        case 1:        //---Sort by Account---
+                        case (int)GARVAVIK.SortType.Service:        //---Sort by Account---
                             switch (ai.Service)
                             {
                                 case Service.AIM:
@@ -727,11 +727,11 @@ namespace GARVAVIK
                                     break;
                             }
                             break;
-                        case 2:        //---Sort by Status---
+                        case (int)GARVAVIK.SortType.Status:        //---Sort by Status---
                             // Every status other than Offline is filed under the "Online" parent.
                             if (cInfo.Status != ContactStatus.Offline) { name1 = "Online"; } else { name1 = "Offline"; }
                             break;
-                        case 3:        //---Sort by Group---
+                        case (int)GARVAVIK.SortType.Group:        //---Sort by Group---
                             name1 = cInfo.Group;
                             break;
                         default:       //---Sort by Contact---
@@ -817,7 +817,7 @@ namespace GARVAVIK
                             ServiceAIM objChatAIM = (ServiceAIM)chattingAIMAccount[Program.account.AccountAIM.ConnectedAccount[i].UserID];
                             // The string "true" is passed as the second argument for this AIM
                             // status.
-                            objChatAIM.SetStatusAccount(4, "true");
+                            objChatAIM.SetStatusAccount((int)AIMAccountStatus.Invisible, "true");
                             SetNodeFontAccInvisible(Program.account.AccountAIM.ConnectedAccount[i], true);
                         }
 
@@ -916,7 +916,7 @@ namespace GARVAVIK
                 {
                     // Dragging is allowed only when SortType is 3 (by group) or the default (by
                     // contact). Sorting by account, by status or SortType 4 blocks it.
-                    if (this.SortType == 1 || this.SortType == 2 || this.SortType == 4) return;
+                    if (this.SortType == (int)GARVAVIK.SortType.Service || this.SortType == (int)GARVAVIK.SortType.Status || this.SortType == 4) return;
                     // Set the drag node and initiate the DragDrop
                     this.DoDragDrop(e.Item, DragDropEffects.Move);
                 }
