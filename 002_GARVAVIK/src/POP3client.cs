@@ -48,9 +48,7 @@ namespace GARVAVIK
                 user = user_name;
                 pwd = password;
                 fullName = full_name;
-                string str;
-                str = connect();
-                if (str.Contains("Error"))
+                if (connect().Contains("Error"))
                 {
                     Program.SaveExceptionError("Connect to Server", "POP3 Client",Program.Language["CannotConnectToServer"] + " :" + pop);
                     
@@ -339,8 +337,7 @@ namespace GARVAVIK
             if (state == connect_state.TRANSACTION)
             {
                 issue_command("STAT");
-                string response = read_single_line_response();
-                return response;
+                return read_single_line_response();
             } else
             {
                 return "Error! Connection state not = TRANSACTION";

@@ -28,7 +28,7 @@ namespace GARVAVIK
         private bool firstCheckMail = true;
         private delegate void mailAlertDelegate(string str);
 
-        public short newMail = (short)0;
+        public short newMail = 0;
         private string lastAccessed = "01-Jan-1900 00:00:00";
 
         /// <summary>

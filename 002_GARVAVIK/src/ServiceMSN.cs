@@ -455,13 +455,13 @@ namespace GARVAVIK
                     string temp = "";
                     switch (formMain.SortType)
                     {
-                        case 1:
+                        case (int)SortType.Service:
                             temp = "MSN";
                             break;
-                        case 2:
+                        case (int)SortType.Status:
                             temp = Program.contact[contact.Mail, Program.account[username, Service.MSN]].Status.ToString();
                             break;
-                        case 3:
+                        case (int)SortType.Group:
                             temp = Program.contact[contact.Mail, Program.account[username, Service.MSN]].Group;
                             break;
                         default:

@@ -210,10 +210,10 @@ namespace GARVAVIK
                 string strUpdate = contact2.ScreenName;
                 // The suffix is cut at its first " - ( ", so a display name that itself contains
                 // that sequence is cut there too.
-                int timeToStop = strUpdate.IndexOf(" - ( ");
-                if (timeToStop >= 0)
+                int moodStart = strUpdate.IndexOf(" - ( ");
+                if (moodStart >= 0)
                 {
-                    strUpdate = strUpdate.Remove(timeToStop);
+                    strUpdate = strUpdate.Remove(moodStart);
                 }
                 if (splitString.Length > 3)
                 {
@@ -393,7 +393,7 @@ namespace GARVAVIK
         /// </summary>
         private void StartCheckSkypeClient(object sender, EventArgs e)
         {
-            IntPtr checkExits = Win32API.FindWindowNullWindowCaption("tSkMainForm.UnicodeClass", (int)0);
+            IntPtr checkExits = Win32API.FindWindowNullWindowCaption("tSkMainForm.UnicodeClass", 0);
             if (checkExits == IntPtr.Zero)
             {
                 // Are not login
@@ -442,7 +442,7 @@ namespace GARVAVIK
         /// </summary>
         public bool CheckSkypeWindow()
         {
-            IntPtr checkExits = Win32API.FindWindowNullWindowCaption("tSkMainForm.UnicodeClass", (int)0);
+            IntPtr checkExits = Win32API.FindWindowNullWindowCaption("tSkMainForm.UnicodeClass", 0);
             if (checkExits != IntPtr.Zero)
             {
                 if (Win32API.IsWindowVisible(checkExits))
@@ -451,7 +451,7 @@ namespace GARVAVIK
                 }
             }
             
-            checkExits = Win32API.FindWindowNullWindowCaption("TskMultiChatForm.UnicodeClass", (int)0);
+            checkExits = Win32API.FindWindowNullWindowCaption("TskMultiChatForm.UnicodeClass", 0);
             if (checkExits != IntPtr.Zero)
             {
 
@@ -462,7 +462,7 @@ namespace GARVAVIK
 
         public bool CheckSkypeChatWindow()
         {
-            IntPtr checkExits = Win32API.FindWindowNullWindowCaption("TskMultiChatForm.UnicodeClass", (int)0);
+            IntPtr checkExits = Win32API.FindWindowNullWindowCaption("TskMultiChatForm.UnicodeClass", 0);
             if (checkExits != IntPtr.Zero)
             {
 
@@ -479,7 +479,7 @@ namespace GARVAVIK
         {
             while (this.CheckSkypeChatWindow())
             {
-                IntPtr window = Win32API.FindWindowNullWindowCaption("TskMultiChatForm.UnicodeClass", (int)0);
+                IntPtr window = Win32API.FindWindowNullWindowCaption("TskMultiChatForm.UnicodeClass", 0);
                 Win32API.SendMessage(window, (uint)Win32API.Message.WM_CLOSE, 0, 0);
                 Thread.Sleep(100);
             }
@@ -918,7 +918,7 @@ namespace GARVAVIK
                 // versions every contact keeps the default avatar.
                 if (protocolVersion == 7)
                 {
-                    AvatarDirectory = Program.PathApp.ToString() + "\\Image\\SkypeAvatar";
+                    AvatarDirectory = Program.PathApp + "\\Image\\SkypeAvatar";
                     if (!Directory.Exists(AvatarDirectory))
                     {
                         Directory.CreateDirectory(AvatarDirectory);
@@ -1074,10 +1074,10 @@ namespace GARVAVIK
             string patch = "";
             switch (this.frmMain.SortType)
             {
-                case 1:
+                case (int)SortType.Service:
                     patch = "Skype";
                     break;
-                case 2:
+                case (int)SortType.Status:
                     patch = Program.contact[userHandle, Program.account[skypeUsername, Service.Skype]].Status.ToString();
                     // Pending and blocked contacts sit under "Offline" when sorted by status.
                     if (patch.Contains("Offline") || patch.Contains("Pending") || patch.Contains("Block"))
@@ -1089,7 +1089,7 @@ namespace GARVAVIK
                         patch = "Online";
                     }
                     break;
-                case 3:
+                case (int)SortType.Group:
                     patch = Program.contact[userHandle, Program.account[skypeUsername, Service.Skype]].Group;
                     break;
                 default:

@@ -42,7 +42,7 @@ namespace GARVAVIK
         public AccountInfo ai;
         public ContactInfo ci;
         System.Windows.Forms.Timer timer;
-        private DateTime TimeReciTp2;
+        private DateTime endReceiveTyping;
         /// <summary>
         /// True while the contact is not in the account's contact list. This decides whether typing
         /// notices go out when the setting for new contacts is off.
@@ -178,7 +178,7 @@ namespace GARVAVIK
             try
             {
                 if(Start)
-                    if (TimeReciTp2 < DateTime.Now)
+                    if (endReceiveTyping < DateTime.Now)
                         tabPageMSN.SetStatusOnline();
             }
             catch (Exception ex)
@@ -273,7 +273,7 @@ namespace GARVAVIK
                 tabPageMSN.SetStatusOnline(true);
                 // The typing status is shown for 5 seconds after each notice. timer_Tick clears it
                 // once that time has passed.
-                TimeReciTp2 = DateTime.Now.AddSeconds(5);
+                endReceiveTyping = DateTime.Now.AddSeconds(5);
                 Start = true;
             }
             catch (Exception ex)

@@ -266,10 +266,10 @@ namespace GARVAVIK
 
                     lastTyping = DateTime.Now;
                 }
-                catch (Exception eAoudp)
+                catch (Exception sendEx)
                 {
-                    MessageBox.Show(eAoudp.Message);
-                    Program.SaveExceptionError("sendMessage", "TabPageYahoo", eAoudp.ToString());
+                    MessageBox.Show(sendEx.Message);
+                    Program.SaveExceptionError("sendMessage", "TabPageYahoo", sendEx.ToString());
                 }
 
                 #endregion

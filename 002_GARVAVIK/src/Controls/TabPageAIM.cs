@@ -298,20 +298,20 @@ namespace GARVAVIK.Controls
         #endregion
         public bool Action_Click()
         {
-            bool Visible = true;
+            bool notExistContact = true;
             try
             {
                 foreach (ContactInfo cont in Program.contact.ContactOfAccount(this.ai))
                 {
                     if (cont == this.ci)
-                        return !Visible;
+                        return !notExistContact;
                 }
             }
             catch(Exception ex)
             {
                 Program.SaveExceptionError("Action_Click()","TabPageAIM",ex.ToString());
             }
-            return Visible;
+            return notExistContact;
         }
         #endregion
 

@@ -7,13 +7,13 @@ namespace GARVAVIK.Services
 {
     public class PreHooks : IAccPreferencesHook
     {
-        Dictionary<string, object> has = new Dictionary<string, object>();
+        Dictionary<string, object> values = new Dictionary<string, object>();
 
         object IAccPreferencesHook.GetChildSpecifiers(string specifier)
         {
             List<string> childs = new List<string>();
             string prefix = specifier.Length == 0 ? "" : specifier + ".";
-            foreach (string child in has.Keys)
+            foreach (string child in values.Keys)
             {
                 // Keys below the specifier count, nested ones too, but not a key that only
                 // begins with the same text ("ab" does not list "abc"). Reset keys stay listed.
@@ -44,20 +44,20 @@ namespace GARVAVIK.Services
         object IAccPreferencesHook.GetValue(string specifier)
         {
             // A missing key and a reset key both yield null.
-            if (has.ContainsKey(specifier)) return has[specifier];
+            if (values.ContainsKey(specifier)) return values[specifier];
             else return null;
         }
 
         void IAccPreferencesHook.Reset(string specifier)
         {
             // Reset keeps the key with a null value rather than removing it.
-            has[specifier] = null;
+            values[specifier] = null;
         }
 
         void IAccPreferencesHook.SetValue(string specifier, object value)
         {
-            if (!has.ContainsKey(specifier)) has.Add(specifier, value);
-            else has[specifier] = value;
+            if (!values.ContainsKey(specifier)) values.Add(specifier, value);
+            else values[specifier] = value;
         }
     }
 }

@@ -199,13 +199,13 @@ namespace GARVAVIK.Services
                             string gtemp = "";
                             switch (mainForm.SortType)
                             {
-                                case 1:
+                                case (int)SortType.Service:
                                     gtemp = "AIM";
                                     break;
-                                case 2:
+                                case (int)SortType.Status:
                                     gtemp = Program.contact[newUser.Name, Program.account[accountAIM, Service.AIM]].Status.ToString();
                                     break;
-                                case 3:
+                                case (int)SortType.Group:
                                     gtemp = Program.contact[newUser.Name, Program.account[accountAIM, Service.AIM]].Group;
                                     break;
                                 default:
@@ -217,7 +217,7 @@ namespace GARVAVIK.Services
                             {
                                 // In status sort the existence check uses the recorded status
                                 // name; a contact that was online sits under "Online".
-                                if (mainForm.SortType == 2)
+                                if (mainForm.SortType == (int)SortType.Status)
                                     gtemp = "Online";
                                 mainForm.tvContacts.Nodes[gtemp].Nodes[newUser.Name + "@" + accountAIM + ".AIM"].ImageKey = "AIM_block";
                                 mainForm.tvContacts.Nodes[gtemp].Nodes[newUser.Name + "@" + accountAIM + ".AIM"].SelectedImageKey = "AIM_block";
@@ -441,10 +441,10 @@ namespace GARVAVIK.Services
                 string gtemp = "";
                 switch (mainForm.SortType)
                 {
-                    case 1:
+                    case (int)SortType.Service:
                         gtemp = "AIM";
                         break;
-                    case 2:
+                    case (int)SortType.Status:
                         if (Program.contact[user.Name, Program.account[accountAIM, Service.AIM]].Status == ContactStatus.Offline)
                         {
                             gtemp = "Offline";
@@ -454,7 +454,7 @@ namespace GARVAVIK.Services
                             gtemp = "Online";
                         }
                         break;
-                    case 3:
+                    case (int)SortType.Group:
                         gtemp = Program.contact[user.Name, Program.account[accountAIM, Service.AIM]].Group;
                         break;
                     default:
@@ -488,10 +488,10 @@ namespace GARVAVIK.Services
                         string gtemp = "";
                         switch (mainForm.SortType)
                         {
-                            case 1:
+                            case (int)SortType.Service:
                                 gtemp = "AIM";
                                 break;
-                            case 2:
+                            case (int)SortType.Status:
                                 if (Program.contact[user.Name, Program.account[accountAIM, Service.AIM]].Status == ContactStatus.Offline)
                                 {
                                     gtemp = "Offline";
@@ -501,7 +501,7 @@ namespace GARVAVIK.Services
                                     gtemp = "Online";
                                 }
                                 break;
-                            case 3:
+                            case (int)SortType.Group:
                                 gtemp = Program.contact[user.Name, Program.account[accountAIM, Service.AIM]].Group;
                                 break;
                             default:
@@ -565,13 +565,13 @@ namespace GARVAVIK.Services
                             string gtemp1 = "";
                             switch (mainForm.SortType)
                             {
-                                case 1:
+                                case (int)SortType.Service:
                                     gtemp1 = "AIM";
                                     break;
-                                case 2:
+                                case (int)SortType.Status:
                                     gtemp1 = Program.contact[user.Name, Program.account[accountAIM, Service.AIM]].Status.ToString();
                                     break;
-                                case 3:
+                                case (int)SortType.Group:
                                     gtemp1 = Program.contact[user.Name, Program.account[accountAIM, Service.AIM]].Group;
                                     break;
                                 default:
@@ -589,14 +589,14 @@ namespace GARVAVIK.Services
                     {
                         // The icon is read again from the user rather than from propertyValue, and
                         // only buddy-icon items are decoded.
-                        IAccBartItem strContactIcon = (IAccBartItem)user.get_Property(AccUserProp.ACCUSER_PROP_BARTICON);
-                        if (strContactIcon != null)
+                        IAccBartItem contactIcon = (IAccBartItem)user.get_Property(AccUserProp.ACCUSER_PROP_BARTICON);
+                        if (contactIcon != null)
                         {
                             try
                             {
-                                if ((AccBartItemType)strContactIcon.get_Property(AccBartItemProp.ACCBARTITEM_PROP_TYPE) == AccBartItemType.ACCBARTITEMTYPE_BARTTYPE_BUDDYICON)
+                                if ((AccBartItemType)contactIcon.get_Property(AccBartItemProp.ACCBARTITEM_PROP_TYPE) == AccBartItemType.ACCBARTITEMTYPE_BARTTYPE_BUDDYICON)
                                 {
-                                    byte[] byteAva = (byte[])strContactIcon.get_Property(AccBartItemProp.ACCBARTITEM_PROP_DATA);
+                                    byte[] byteAva = (byte[])contactIcon.get_Property(AccBartItemProp.ACCBARTITEM_PROP_DATA);
                                     Stream stream1 = new MemoryStream(byteAva, 0, byteAva.Length);
                                     Image imageContact = Image.FromStream(stream1);
 
@@ -610,7 +610,7 @@ namespace GARVAVIK.Services
                             catch (Exception)
                             {
                                 strContacIconFail = user.Name;
-                                strContactIcon.RequestProperty(AccBartItemProp.ACCBARTITEM_PROP_DATA);
+                                contactIcon.RequestProperty(AccBartItemProp.ACCBARTITEM_PROP_DATA);
                             }
                         }
                     }
@@ -765,13 +765,13 @@ namespace GARVAVIK.Services
                 string gtemp = "";
                 switch (mainForm.SortType)
                 {
-                    case 1:
+                    case (int)SortType.Service:
                         gtemp = "AIM";
                         break;
-                    case 2:
+                    case (int)SortType.Status:
                         gtemp = Program.contact[newUser.Name, Program.account[accountAIM, Service.AIM]].Status.ToString();
                         break;
-                    case 3:
+                    case (int)SortType.Group:
                         gtemp = Program.contact[newUser.Name, Program.account[accountAIM, Service.AIM]].Group;
                         break;
                     default:
@@ -799,7 +799,7 @@ namespace GARVAVIK.Services
                 {
                     // In status sort the node is looked up under "Online" even when the new state
                     // is away.
-                    if (mainForm.SortType == 2)
+                    if (mainForm.SortType == (int)SortType.Status)
                         gtemp = "Online";
                     mainForm.OnlineContacts(Program.contact[newUser.Name, Program.account[accountAIM, Service.AIM]]);
                     if (_state2 == AccUserState.ACCUSERSTATE_ONLINE)
@@ -937,17 +937,17 @@ namespace GARVAVIK.Services
                 {
                     case -1:
                         break;
-                    case 2:
+                    case (int)AIMAccountStatus.Available:
                         aSession.set_Property(AccSessionProp.ACCSESSION_PROP_PRIVACY, "false");
                         aSession.set_Property(AccSessionProp.ACCSESSION_PROP_AWAYMESSAGE, null);
                         status = AIMAccountStatus.Available;
                         break;
-                    case 3:
+                    case (int)AIMAccountStatus.Away:
                         aSession.set_Property(AccSessionProp.ACCSESSION_PROP_PRIVACY, "false");
                         aSession.set_Property(AccSessionProp.ACCSESSION_PROP_AWAYMESSAGE, statusMessage);
                         status = AIMAccountStatus.Away;
                         break;
-                    case 4:
+                    case (int)AIMAccountStatus.Invisible:
                         aSession.set_Property(AccSessionProp.ACCSESSION_PROP_PRIVACY, "true");
                         status = AIMAccountStatus.Invisible;
                         break;
@@ -1125,7 +1125,7 @@ namespace GARVAVIK.Services
             set { status = value; }
         }
         
-        public AIMBlockContact SSIEEdit
+        public AIMBlockContact BlockState
         {
             get { return _block; }
             set { _block = value; }

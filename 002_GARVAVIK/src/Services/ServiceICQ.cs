@@ -445,10 +445,10 @@ namespace GARVAVIK.Services
 				}
 				// The tab title and message label use the contact's display name when one is
 				// stored, and fall back to the raw screen name.
-				string key = iMessage.ScreenName;
+				string name = iMessage.ScreenName;
 				if (Program.contact.Contains(iMessage.ScreenName, Program.account[accountICQ, Service.ICQ]))
 					if (!string.IsNullOrEmpty(Program.contact[iMessage.ScreenName, Program.account[accountICQ, Service.ICQ]].ScreenName))
-						key = Program.contact[iMessage.ScreenName, Program.account[accountICQ, Service.ICQ]].ScreenName;
+						name = Program.contact[iMessage.ScreenName, Program.account[accountICQ, Service.ICQ]].ScreenName;
 				// Conversation tabs are keyed by account + sender, for example "456" + "123" gives
 				// "456123". A tab parked in tabItemCollection is moved back into tabConversation
 				// instead of creating a second tab for the same sender.
@@ -466,14 +466,14 @@ namespace GARVAVIK.Services
 				{
 					// A new tab's Name must equal the lookup key so later messages and typing
 					// notifications find it.
-					messageForm = new TabPageICQ(this, mainForm, disNameICQAcc, accountICQ, iMessage.ScreenName, key);
+					messageForm = new TabPageICQ(this, mainForm, disNameICQAcc, accountICQ, iMessage.ScreenName, name);
 					messageForm.Title = 
-						key + " (ICQ)";
+						name + " (ICQ)";
 					mainForm.formConversation.tabConversation.Items.Add(messageForm);
 					mainForm.formConversation.tabConversation.TabIndex = 0;
 					messageForm.Name = accountICQ + iMessage.ScreenName;
 				}
-				messageForm.AddMessage(key, iMessage.Message);
+				messageForm.AddMessage(name, iMessage.Message);
 				 
 			}
 			catch (Exception ex)
@@ -906,7 +906,7 @@ namespace GARVAVIK.Services
 					{
 						switch (mainForm.SortType)
 						{
-							case 1:
+							case (int)SortType.Service:
 								if (mainForm.tvContacts.Nodes.ContainsKey("ICQ") == false)
 								{
 									TreeNode tnLocal = new TreeNode();
@@ -916,7 +916,7 @@ namespace GARVAVIK.Services
 									mainForm.tvContacts.Nodes.Add(tnLocal);
 								}
 								break;
-							case 2:
+							case (int)SortType.Status:
 								if (mainForm.tvContacts.Nodes.ContainsKey("Online") == false)
 								{
 									TreeNode tnLocal = new TreeNode();
@@ -933,7 +933,7 @@ namespace GARVAVIK.Services
 									mainForm.tvContacts.Nodes.Add(tnLocal);
 								}
 								break;
-							case 3:
+							case (int)SortType.Group:
 								foreach (string st in Program.GroupList)
 								{
 									if (mainForm.tvContacts.Nodes.ContainsKey(st) == false)
@@ -981,13 +981,13 @@ namespace GARVAVIK.Services
 						// type: "ICQ", "Offline", or the contact's own group.
 						switch (mainForm.SortType)
 						{
-							case 1:
+							case (int)SortType.Service:
 								strGroup = "ICQ";
 								break;
-							case 2:
+							case (int)SortType.Status:
 								strGroup = "Offline";
 								break;
-							case 3:
+							case (int)SortType.Group:
 								strGroup = Program.contact[screename, Program.account[accountICQ, Service.ICQ]].Group;
 								break;
 							default:
@@ -1057,10 +1057,10 @@ namespace GARVAVIK.Services
 				string contactGroup = "";
 				switch (mainForm.SortType)
 				{
-					case 1:
+					case (int)SortType.Service:
 						contactGroup = "ICQ";
 						break;
-					case 2:
+					case (int)SortType.Status:
 						if (!(Program.contact[userInfo.Info.ScreenName, Program.account[accountICQ, Service.ICQ]].Status == ContactStatus.Offline))
 						{
 							contactGroup = "Online";
@@ -1070,7 +1070,7 @@ namespace GARVAVIK.Services
 							contactGroup = "Offline";
 						}
 						break;
-					case 3:
+					case (int)SortType.Group:
 						contactGroup = Program.contact[userInfo.Info.ScreenName, Program.account[accountICQ, Service.ICQ]].Group;
 						break;
 					// Sort types other than 1 to 3 keep contact nodes at the root of the tree, so
@@ -1121,7 +1121,7 @@ namespace GARVAVIK.Services
 				{
 					// Offline statuses have already returned above, so in sort type 2 the contact
 					// node is always looked up under "Online".
-					if (mainForm.SortType == 2) contactGroup = "Online";
+					if (mainForm.SortType == (int)SortType.Status) contactGroup = "Online";
 					mainForm.OnlineContacts(Program.contact[userInfo.Info.ScreenName, Program.account[accountICQ, Service.ICQ]]);
 
                     string strName = userInfo.Info.ScreenName;
@@ -1491,9 +1491,7 @@ namespace GARVAVIK.Services
 		}
 		public string getAvailableMess()
 		{
-			string machineInfo = "Hello! Please enter available message at here.";
-
-			return machineInfo;
+			return "Hello! Please enter available message at here.";
 		}
         /// <summary>
         /// The profile is sent with Encoding.Default, the system ANSI code page.

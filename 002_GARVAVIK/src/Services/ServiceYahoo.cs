@@ -70,7 +70,7 @@ namespace GARVAVIK.Services
             // The client raises its events through the main form, yet every handler still checks
             // InvokeRequired and re-posts itself with BeginInvoke, so each runs on the UI thread
             // either way.
-            YahooConnection.SynchronizingObject = (System.ComponentModel.ISynchronizeInvoke)_formMain;
+            YahooConnection.SynchronizingObject = _formMain;
             YahooConnection.TypeOfProxy = ProxyType.None;
 
             YahooConnection.Connected += new YahooClient.ConnectedEventHandler(YahooConnection_Connected);
@@ -316,10 +316,10 @@ namespace GARVAVIK.Services
                 string node = "";
                 switch (mainForm.SortType)
                 {
-                    case 1:
+                    case (int)SortType.Service:
                         node = "Yahoo";
                         break;
-                    case 2:
+                    case (int)SortType.Status:
                         {
                             // This looks up the contact by indexer, so a denial from a buddy this
                             // account does not know throws here.
@@ -329,7 +329,7 @@ namespace GARVAVIK.Services
                                 node = "Online";
                         }
                         break;
-                    case 3:
+                    case (int)SortType.Group:
                         node = Program.contact[buddyName, Program.account[yahooID, Service.Yahoo]].Group;
                         break;
                     default:
@@ -469,10 +469,10 @@ namespace GARVAVIK.Services
                     string node = "";
                     switch (mainForm.SortType)
                     {
-                        case 1:
+                        case (int)SortType.Service:
                             node = "Yahoo";
                             break;
-                        case 2:
+                        case (int)SortType.Status:
                             {
                                 if (Program.contact[buddyName, Program.account[yahooID, Service.Yahoo]].Status == ContactStatus.Invisible || Program.contact[buddyName, Program.account[yahooID, Service.Yahoo]].Status == ContactStatus.Offline)
                                     node = "Offline";
@@ -480,7 +480,7 @@ namespace GARVAVIK.Services
                                     node = "Online";
                             }
                             break;
-                        case 3:
+                        case (int)SortType.Group:
                             node = Program.contact[buddyName, Program.account[yahooID, Service.Yahoo]].Group;
                             break;
                         default:
@@ -856,10 +856,10 @@ namespace GARVAVIK.Services
                     // root.
                     switch (mainForm.SortType)
                     {
-                        case 1:
+                        case (int)SortType.Service:
                             node = "Yahoo";
                             break;
-                        case 2:
+                        case (int)SortType.Status:
                             {
                                 // Invisible and Offline contacts are both looked up under the
                                 // "Offline" node.
@@ -869,7 +869,7 @@ namespace GARVAVIK.Services
                                     node = "Online";
                             }
                             break;
-                        case 3:
+                        case (int)SortType.Group:
                             node = Program.contact[buddy.YaID.ToString(), Program.account[yahooID, Service.Yahoo]].Group;
                             break;
                         default:
@@ -1003,39 +1003,39 @@ namespace GARVAVIK.Services
                     // outside 1 to 9 is shown as Offline.
                     switch (status)
                     {
-                        case 1:
+                        case (int)Status.Busy:
                             statusIn = "Busy";
                             iconIn = "Yahoo_busy";
                             break;
-                        case 2:
+                        case (int)Status.SteppedOut:
                             statusIn = "Stepped Out";
                             iconIn = "Yahoo_busy";
                             break;
-                        case 3:
+                        case (int)Status.BeRightBack:
                             statusIn = "Be Right Back";
                             iconIn = "Yahoo_busy";
                             break;
-                        case 4:
+                        case (int)Status.NotAtMyDesk:
                             statusIn = "Not At My Desk";
                             iconIn = "Yahoo_busy";
                             break;
-                        case 5:
+                        case (int)Status.OnThePhone:
                             statusIn = "On The Phone";
                             iconIn = "Yahoo_busy";
                             break;
-                        case 6:
+                        case (int)Status.OnLine:
                             statusIn = "Online";
                             iconIn = "Yahoo_online";
                             break;
-                        case 7:
+                        case (int)Status.Offline:
                             statusIn = "Offline";
                             iconIn = "Yahoo_offline";
                             break;
-                        case 8:
+                        case (int)Status.Invisible:
                             statusIn = "Invisible";
                             iconIn = "Yahoo_offline";
                             break;
-                        case 9:
+                        case (int)Status.Available:
                             statusIn = "Available";
                             iconIn = "Yahoo_online";
                             break;
@@ -1045,9 +1045,9 @@ namespace GARVAVIK.Services
                             break;
                     }
 
-                    // Status 7 is offline and 8 is invisible; both take the offline branch below,
+                    // Status.Offline and Status.Invisible both take the offline branch below,
                     // every other value is treated as present and triggers an avatar request.
-                    if (status != 7 && status != 8)
+                    if (status != (int)Status.Offline && status != (int)Status.Invisible)
                     {
                         YahooConnection.RaiseAvatar(buddyid);
 
@@ -1088,17 +1088,17 @@ namespace GARVAVIK.Services
                         string node = "";
                         switch (mainForm.SortType)
                         {
-                            case 1:
+                            case (int)SortType.Service:
                                 node = "Yahoo";
                                 break;
-                            case 2:
+                            case (int)SortType.Status:
                                 {
                                     // In online/offline sorting an arriving buddy always belongs
                                     // under the "Online" group node.
                                     node = "Online";
                                 }
                                 break;
-                            case 3:
+                            case (int)SortType.Group:
                                 node = Program.contact[buddyid, Program.account[yahooID, Service.Yahoo]].Group;
                                 break;
                             default:

@@ -96,7 +96,7 @@ namespace GARVAVIK.Services
             {
                 isLogin = false;
                 // The per-service setting wins. "GlobalProxy" defers to the network-wide setting,
-                // and any other value leaves the client as Nonproxy, as set in the constructor.
+                // and any other value leaves the client at ProxyType.None, as set in the constructor.
                 if (Program.configInfo.PageYahooJapan.ProxyType.Contains(ProxyTypes.SOCKS4.ToString()))
                 {
                     YahooConnection.TypeOfProxy = ProxyType.Socks4;
@@ -292,17 +292,17 @@ namespace GARVAVIK.Services
                 // reach the group lookup below.
                 switch (mainForm.SortType)
                 {
-                    case 1:
+                    case (int)SortType.Service:
                         type = Service.YahooJapan.ToString();
                         break;
-                    case 2:
+                    case (int)SortType.Status:
                         // In sort mode 2 invisible and offline contacts share one group node.
                         if ((Program.contact[buddyName, Program.account[yahooID, Service.YahooJapan]].Status == ContactStatus.Invisible) || (Program.contact[buddyName, Program.account[yahooID, Service.YahooJapan]].Status == ContactStatus.Offline))
                             type = "Offline";
                         else
                             type = ContactStatus.Online.ToString();
                         break;
-                    case 3:
+                    case (int)SortType.Group:
                         type = Program.contact[buddyName, Program.account[yahooID, Service.YahooJapan]].Group;
                         break;
                     default:
@@ -418,13 +418,13 @@ namespace GARVAVIK.Services
             if (Program.contact.Contains(buddyName, Program.account[yahooID, Service.YahooJapan]))
             {
                 ArrayList al = new ArrayList();
-                YProfile abc;
+                YProfile profile;
                 al = YahooConnection.BuddyList;
                 bool isContact = false;
                 for (int i = 0; i < al.Count; i++)
                 {
-                    abc = YahooConnection.getAddress(i);
-                    if (abc.UserID == buddyName)
+                    profile = YahooConnection.getAddress(i);
+                    if (profile.UserID == buddyName)
                     {
                         isContact = true;
                         break;
@@ -440,16 +440,16 @@ namespace GARVAVIK.Services
                     string type = "";
                     switch (mainForm.SortType)
                     {
-                        case 1:
+                        case (int)SortType.Service:
                             type = "YahooJapan";
                             break;
-                        case 2:
+                        case (int)SortType.Status:
                             if ((Program.contact[buddyName, Program.account[yahooID, Service.YahooJapan]].Status == ContactStatus.Invisible) || (Program.contact[buddyName, Program.account[yahooID, Service.YahooJapan]].Status == ContactStatus.Offline))
                                 type = "Offline";
                             else
                                 type = ContactStatus.Online.ToString();
                             break;
-                        case 3:
+                        case (int)SortType.Group:
                             type = Program.contact[buddyName, Program.account[yahooID, Service.YahooJapan]].Group;
                             break;
                         default:
@@ -624,31 +624,31 @@ namespace GARVAVIK.Services
             {
                 string convert = null;
                 ArrayList al = new ArrayList();
-                YProfile abc;
+                YProfile profile;
                 al = YahooConnection.BuddyList;
                 // Indexes into the client's list through getAddress(i) rather than through al, so
                 // the count and the indexed entries both come from YahooConnection.BuddyList.
                 for (int i = 0; i < al.Count; i++)
                 {
-                    abc = YahooConnection.getAddress(i);
-                    if (abc.UserID != null)
+                    profile = YahooConnection.getAddress(i);
+                    if (profile.UserID != null)
                     {
-                        if (abc.Online == true)
+                        if (profile.Online == true)
                         {                            
                             // Avatars are requested only for buddies that are online when the list
                             // loads. Offline buddies get one later, when OnOffBuddy sees them come
                             // online.
-                            YahooConnection.RaiseAvatar(abc.UserID);
-                            if (Program.contact.Contains(abc.UserID, Program.account[yahooID, Service.YahooJapan]))
+                            YahooConnection.RaiseAvatar(profile.UserID);
+                            if (Program.contact.Contains(profile.UserID, Program.account[yahooID, Service.YahooJapan]))
                             {
                                 // The server status id is shifted down by one to index
                                 // ContactStatus. For example, id 6 becomes ContactStatus value 5.
                                 // The same minus-one mapping is used in StatusBuddy and
                                 // OnOffBuddy, so the two enums must stay offset by exactly one.
-                                Program.contact[abc.UserID, Program.account[yahooID, Service.YahooJapan]].Status = (ContactStatus)(Convert.ToInt16(abc.StatusIDInfo) - 1);
-                                if (abc.StatusInfo == null)
+                                Program.contact[profile.UserID, Program.account[yahooID, Service.YahooJapan]].Status = (ContactStatus)(Convert.ToInt16(profile.StatusIDInfo) - 1);
+                                if (profile.StatusInfo == null)
                                 {
-                                    Program.contact[abc.UserID, Program.account[yahooID, Service.YahooJapan]].NickName = "Online";
+                                    Program.contact[profile.UserID, Program.account[yahooID, Service.YahooJapan]].NickName = "Online";
                                 }
                                 else
                                 {
@@ -658,40 +658,40 @@ namespace GARVAVIK.Services
                                     // recovers those raw bytes, and decoding them as code page 932
                                     // (Shift_JIS) yields the Japanese text. Both steps must stay
                                     // paired: decoding only one way gives mojibake.
-                                    byte[] curGroup = System.Text.Encoding.GetEncoding(1252).GetBytes(abc.StatusInfo);
-                                    convert = System.Text.Encoding.GetEncoding(932).GetString(curGroup);
-                                    Program.contact[abc.UserID, Program.account[yahooID, Service.YahooJapan]].NickName = convert;
+                                    byte[] bytes = System.Text.Encoding.GetEncoding(1252).GetBytes(profile.StatusInfo);
+                                    convert = System.Text.Encoding.GetEncoding(932).GetString(bytes);
+                                    Program.contact[profile.UserID, Program.account[yahooID, Service.YahooJapan]].NickName = convert;
                                 }
-                                Program.contact[abc.UserID, Program.account[yahooID, Service.YahooJapan]].Tag = abc;
+                                Program.contact[profile.UserID, Program.account[yahooID, Service.YahooJapan]].Tag = profile;
                                 // Every known contact is reset to the placeholder avatar with Tag
                                 // "0" on each list load; a downloaded avatar replaces it later
                                 // through DownloadAvatarFileFinish.
-                                Program.contact[abc.UserID, Program.account[yahooID, Service.YahooJapan]].Avatar = Resources.noavatar;
-                                Program.contact[abc.UserID, Program.account[yahooID, Service.YahooJapan]].Avatar.Tag = "0";
-                                Program.contact[abc.UserID, Program.account[yahooID, Service.YahooJapan]].OnServer = true;
+                                Program.contact[profile.UserID, Program.account[yahooID, Service.YahooJapan]].Avatar = Resources.noavatar;
+                                Program.contact[profile.UserID, Program.account[yahooID, Service.YahooJapan]].Avatar.Tag = "0";
+                                Program.contact[profile.UserID, Program.account[yahooID, Service.YahooJapan]].OnServer = true;
                             }
                         }
                         else
                         {
-                            if (Program.contact.Contains(abc.UserID, Program.account[yahooID, Service.YahooJapan]))
+                            if (Program.contact.Contains(profile.UserID, Program.account[yahooID, Service.YahooJapan]))
                             {
-                                Program.contact[abc.UserID, Program.account[yahooID, Service.YahooJapan]].Status = ContactStatus.Offline;
-                                if (abc.StatusInfo == null)
+                                Program.contact[profile.UserID, Program.account[yahooID, Service.YahooJapan]].Status = ContactStatus.Offline;
+                                if (profile.StatusInfo == null)
                                 {
-                                    Program.contact[abc.UserID, Program.account[yahooID, Service.YahooJapan]].NickName = "Offline";
+                                    Program.contact[profile.UserID, Program.account[yahooID, Service.YahooJapan]].NickName = "Offline";
 
                                 }
                                 else
                                 {
-                                    byte[] curGroup = System.Text.Encoding.GetEncoding(1252).GetBytes(abc.StatusInfo);
-                                    convert = System.Text.Encoding.GetEncoding(932).GetString(curGroup);
-                                    Program.contact[abc.UserID, Program.account[yahooID, Service.YahooJapan]].NickName = convert;
+                                    byte[] bytes = System.Text.Encoding.GetEncoding(1252).GetBytes(profile.StatusInfo);
+                                    convert = System.Text.Encoding.GetEncoding(932).GetString(bytes);
+                                    Program.contact[profile.UserID, Program.account[yahooID, Service.YahooJapan]].NickName = convert;
 
                                 }
-                                Program.contact[abc.UserID, Program.account[yahooID, Service.YahooJapan]].Tag = abc;
-                                Program.contact[abc.UserID, Program.account[yahooID, Service.YahooJapan]].Avatar = Resources.noavatar;
-                                Program.contact[abc.UserID, Program.account[yahooID, Service.YahooJapan]].Avatar.Tag = "0";
-                                Program.contact[abc.UserID, Program.account[yahooID, Service.YahooJapan]].OnServer = true;
+                                Program.contact[profile.UserID, Program.account[yahooID, Service.YahooJapan]].Tag = profile;
+                                Program.contact[profile.UserID, Program.account[yahooID, Service.YahooJapan]].Avatar = Resources.noavatar;
+                                Program.contact[profile.UserID, Program.account[yahooID, Service.YahooJapan]].Avatar.Tag = "0";
+                                Program.contact[profile.UserID, Program.account[yahooID, Service.YahooJapan]].OnServer = true;
                             }
                         }
                     }
@@ -792,16 +792,16 @@ namespace GARVAVIK.Services
                     string type = "";
                     switch (mainForm.SortType)
                     {
-                        case 1:
+                        case (int)SortType.Service:
                             type = "YahooJapan";
                             break;
-                        case 2:
+                        case (int)SortType.Status:
                             if ((Program.contact[buddy.YaID.ToString(), Program.account[yahooID, Service.YahooJapan]].Status == ContactStatus.Invisible) || (Program.contact[buddy.YaID.ToString(), Program.account[yahooID, Service.YahooJapan]].Status == ContactStatus.Offline))
                                 type = "Offline";
                             else
                                 type = ContactStatus.Online.ToString();
                             break;
-                        case 3:
+                        case (int)SortType.Group:
                             type = Program.contact[buddy.YaID.ToString(), Program.account[yahooID, Service.YahooJapan]].Group;
                             break;
                         default:
@@ -832,8 +832,8 @@ namespace GARVAVIK.Services
                             {
                                 // The same 1252-to-932 conversion as in BuddyLoad applies here;
                                 // the node text becomes "id (status text)".
-                                byte[] curGroup = System.Text.Encoding.GetEncoding(1252).GetBytes(buddy.StatusInfo.ToString());
-                                convert = System.Text.Encoding.GetEncoding(932).GetString(curGroup);
+                                byte[] bytes = System.Text.Encoding.GetEncoding(1252).GetBytes(buddy.StatusInfo.ToString());
+                                convert = System.Text.Encoding.GetEncoding(932).GetString(bytes);
                                 mainForm.tvContacts.Nodes[buddy.YaID.ToString() + "@" + yahooID + ".YahooJapan"].Text = buddy.YaID.ToString() + " (" + convert + ")";
                                 if (buddy.Status_ID == Status.OnLine || buddy.Status_ID == Status.Available)
                                 {
@@ -893,8 +893,8 @@ namespace GARVAVIK.Services
                             }
                             // The status text is converted from 1252 bytes to Shift_JIS. The
                             // converted text is shown both in the node label and in NickName.
-                            byte[] curGroup = System.Text.Encoding.GetEncoding(1252).GetBytes(buddy.StatusInfo.ToString());
-                            convert = System.Text.Encoding.GetEncoding(932).GetString(curGroup);
+                            byte[] bytes = System.Text.Encoding.GetEncoding(1252).GetBytes(buddy.StatusInfo.ToString());
+                            convert = System.Text.Encoding.GetEncoding(932).GetString(bytes);
                             mainForm.tvContacts.Nodes[type].Nodes[buddy.YaID.ToString() + "@" + yahooID + ".YahooJapan"].Text = buddy.YaID.ToString() + " (" + convert + ")";
                             Program.contact[buddy.YaID.ToString(), Program.account[yahooID, Service.YahooJapan]].NickName = convert;
                         }
@@ -923,31 +923,31 @@ namespace GARVAVIK.Services
                     // icon. Anything else falls back to offline text and icon.
                     switch (status)
                     {
-                        case 1:
+                        case (int)Status.Busy:
                             newStatus = "Busy"; newIcon = "Yahoo_busy";
                             break;
-                        case 2:
+                        case (int)Status.SteppedOut:
                             newStatus = "Stepped Out"; newIcon = "Yahoo_busy";
                             break;
-                        case 3:
+                        case (int)Status.BeRightBack:
                             newStatus = "Be Right Back"; newIcon = "Yahoo_busy";
                             break;
-                        case 4:
+                        case (int)Status.NotAtMyDesk:
                             newStatus = "Not At My Desk"; newIcon = "Yahoo_busy";
                             break;
-                        case 5:
+                        case (int)Status.OnThePhone:
                             newStatus = "On The Phone"; newIcon = "Yahoo_busy";
                             break;
-                        case 6:
+                        case (int)Status.OnLine:
                             newStatus = "Online"; newIcon = "Yahoo_online";
                             break;
-                        case 7:
+                        case (int)Status.Offline:
                             newStatus = "Offline"; newIcon = "Yahoo_offline";
                             break;
-                        case 8:
+                        case (int)Status.Invisible:
                             newStatus = "Invisible"; newIcon = "Yahoo_offline";
                             break;
-                        case 9:
+                        case (int)Status.Available:
                             newStatus = "Available"; newIcon = "Yahoo_online";
                             break;
                         default:
@@ -995,13 +995,13 @@ namespace GARVAVIK.Services
                         string type = "";
                         switch (mainForm.SortType)
                         {
-                            case 1:
+                            case (int)SortType.Service:
                                 type = "YahooJapan";
                                 break;
-                            case 2:
+                            case (int)SortType.Status:
                                 type = "Online";
                                 break;
-                            case 3:
+                            case (int)SortType.Group:
                                 type = Program.contact[buddyid, Program.account[yahooID, Service.YahooJapan]].Group;
                                 break;
                             default:
@@ -1092,15 +1092,15 @@ namespace GARVAVIK.Services
 
                 for (; i < _buddyCol.Count; i++)
                 {
-                    YProfile abc = YahooConnection.getAddress(i);
+                    YProfile profile = YahooConnection.getAddress(i);
                     // Entries with an empty user id are skipped.
-                    if (abc.UserID != "")
+                    if (profile.UserID != "")
                     {
-                        if (!Program.contact.Contains(abc.UserID, Program.account[yahooID, Service.YahooJapan]))
+                        if (!Program.contact.Contains(profile.UserID, Program.account[yahooID, Service.YahooJapan]))
                         {
                             // New contacts start in the "Others" group with the placeholder
                             // avatar, Tag "0".
-                            ContactInfo _contact = new ContactInfo(Program.account[yahooID, Service.YahooJapan], abc.UserID, abc.UserID + "@yahoo.co.jp", abc.UserID, abc.StatusInfo, abc.UserID, abc.UserID, "Others", abc);
+                            ContactInfo _contact = new ContactInfo(Program.account[yahooID, Service.YahooJapan], profile.UserID, profile.UserID + "@yahoo.co.jp", profile.UserID, profile.StatusInfo, profile.UserID, profile.UserID, "Others", profile);
                             _contact.Avatar = Resources.noavatar;
                             _contact.Avatar.Tag = "0";
                             _contact.OnServer = true;
@@ -1141,7 +1141,7 @@ namespace GARVAVIK.Services
                     // and otherwise a new tab is made.
                     if (mainForm.formConversation.tabItemCollection.Items.ContainsKey(yaUserInfo.ToFrom.ToString() + yaUserInfo.From.ToString()) && !mainForm.formConversation.tabConversation.Items.ContainsKey(yaUserInfo.ToFrom.ToString() + yaUserInfo.From.ToString()))
                     {
-                        mainForm.formConversation.tabConversation.Items.Add((FarsiLibrary.Win.FATabStripItem)mainForm.formConversation.tabItemCollection.Items[yaUserInfo.ToFrom.ToString() + yaUserInfo.From.ToString()]);
+                        mainForm.formConversation.tabConversation.Items.Add(mainForm.formConversation.tabItemCollection.Items[yaUserInfo.ToFrom.ToString() + yaUserInfo.From.ToString()]);
                         ((UsCtrTabpage)((TabPageYahoo)mainForm.formConversation.tabConversation.Items[yaUserInfo.ToFrom.ToString() + yaUserInfo.From.ToString()]).Controls[0]).SetStatusOnline(false);
                         mainForm.formConversation.tabItemCollection.Items.RemoveByKey(yaUserInfo.ToFrom.ToString() + yaUserInfo.From.ToString());
                     }
@@ -1151,10 +1151,10 @@ namespace GARVAVIK.Services
                     {
                         // Only a newly created tab receives the message through incomingMessage
                         // here.
-                        TabPageYahoo aaa = new TabPageYahoo(yaUserInfo.ToFrom.ToString(), yaUserInfo.From.ToString(), YahooConnection, "YahooJapan", mainForm);
-                        ((Control)aaa).Name = yaUserInfo.ToFrom.ToString() + yaUserInfo.From.ToString();
-                        mainForm.formConversation.tabConversation.Items.Add((FarsiLibrary.Win.FATabStripItem)aaa);
-                        aaa.incomingMessage(yaUserInfo);
+                        TabPageYahoo page = new TabPageYahoo(yaUserInfo.ToFrom.ToString(), yaUserInfo.From.ToString(), YahooConnection, "YahooJapan", mainForm);
+                        page.Name = yaUserInfo.ToFrom.ToString() + yaUserInfo.From.ToString();
+                        mainForm.formConversation.tabConversation.Items.Add(page);
+                        page.incomingMessage(yaUserInfo);
                         ((UsCtrTabpage)((TabPageYahoo)mainForm.formConversation.tabConversation.Items[yaUserInfo.ToFrom.ToString() + yaUserInfo.From.ToString()]).Controls[0]).SetStatusOnline(false);
                     }
                 }
@@ -1180,7 +1180,7 @@ namespace GARVAVIK.Services
 
                     if (mainForm.formConversation.tabItemCollection.Items.ContainsKey(_message.ToFrom.ToString() + _message.From.ToString()) && !mainForm.formConversation.tabConversation.Items.ContainsKey(_message.ToFrom.ToString() + _message.From.ToString()))
                     {
-                        mainForm.formConversation.tabConversation.Items.Add((FarsiLibrary.Win.FATabStripItem)mainForm.formConversation.tabItemCollection.Items[_message.ToFrom.ToString() + _message.From.ToString()]);
+                        mainForm.formConversation.tabConversation.Items.Add(mainForm.formConversation.tabItemCollection.Items[_message.ToFrom.ToString() + _message.From.ToString()]);
                         mainForm.formConversation.tabConversation.SelectedItem = mainForm.formConversation.tabConversation.Items[_message.ToFrom.ToString() + _message.From.ToString()];
                         mainForm.formConversation.tabItemCollection.Items.RemoveByKey(_message.ToFrom.ToString() + _message.From.ToString());
                     }
@@ -1195,12 +1195,12 @@ namespace GARVAVIK.Services
                     }
                     else
                     {
-                        TabPageYahoo aaa = new TabPageYahoo(_message.ToFrom.ToString(), _message.From.ToString(), YahooConnection, "YahooJapan", mainForm);
-                        ((Control)aaa).Name = _message.ToFrom.ToString() + _message.From.ToString();
-                        mainForm.formConversation.tabConversation.Items.Add((FarsiLibrary.Win.FATabStripItem)aaa);
+                        TabPageYahoo page = new TabPageYahoo(_message.ToFrom.ToString(), _message.From.ToString(), YahooConnection, "YahooJapan", mainForm);
+                        page.Name = _message.ToFrom.ToString() + _message.From.ToString();
+                        mainForm.formConversation.tabConversation.Items.Add(page);
 
-                        mainForm.formConversation.tabConversation.SelectedItem = (FarsiLibrary.Win.FATabStripItem)aaa;
-                        aaa.incomingMessage(_message);
+                        mainForm.formConversation.tabConversation.SelectedItem = page;
+                        page.incomingMessage(_message);
 
                     }
                     // After the last message a separator line is appended to whichever tab is
