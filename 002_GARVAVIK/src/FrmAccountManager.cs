@@ -154,7 +154,7 @@ namespace GARVAVIK
 				// deleting several rows at once depends on how the ListView handles this.
 				foreach (ListViewItem item in lvAccount.SelectedItems)
 				{
-					lvi = (ListViewItem)item;
+					lvi = item;
 					// Connected (checked) accounts are skipped and left in the list; only
 					// unchecked ones are removed together with every contact belonging to them.
 					if (lvi.Checked == true)

@@ -45,7 +45,7 @@ namespace GARVAVIK
 
 			if (this.modifyAccount != null)
 			{
-				((System.Windows.Forms.ListControl)(this.icbServices)).SelectedIndex = (int)(Service)modifyAccount.Service;
+				((System.Windows.Forms.ListControl)(this.icbServices)).SelectedIndex = (int)modifyAccount.Service;
 				this.tbUserID.Text = modifyAccount.UserID;
 				this.tbPassword.Text = modifyAccount.Password;
 				this.chbRememberPassword.Checked = modifyAccount.RememberPassword;
@@ -59,11 +59,11 @@ namespace GARVAVIK
 				// one Skype account.
 				if (((FrmAccountManager)this.Owner).formMain.chattingSkypeAccount == null)
 				{
-					this.icbServices.Items.RemoveAt(2);
+					this.icbServices.Items.RemoveAt((int)Service.Skype);
 				}
 				else if (Program.account.AccountSkype.Count>0)
 				{
-					this.icbServices.Items.RemoveAt(2);
+					this.icbServices.Items.RemoveAt((int)Service.Skype);
 				}
 			}
 		}
@@ -433,7 +433,7 @@ namespace GARVAVIK
 						}
 						else
 						{
-							newAcc = new AccountInfo((Service)service, this.tbUserID.Text, this.tbPassword.Text, this.chbRememberPassword.Checked, this.chbAutoLogin.Checked, this.chbNewMailNotifications.Checked);
+							newAcc = new AccountInfo(service, this.tbUserID.Text, this.tbPassword.Text, this.chbRememberPassword.Checked, this.chbAutoLogin.Checked, this.chbNewMailNotifications.Checked);
 							Program.account.Add(newAcc);
 
 							// A first row with an empty Name is a placeholder. It is removed, and
@@ -496,7 +496,7 @@ namespace GARVAVIK
 						}
 					}
 
-					AccountInfo mAccount = new AccountInfo((Service)service, tbUserID.Text, tbPassword.Text, chbRememberPassword.Checked, chbAutoLogin.Checked, chbNewMailNotifications.Checked);
+					AccountInfo mAccount = new AccountInfo(service, tbUserID.Text, tbPassword.Text, chbRememberPassword.Checked, chbAutoLogin.Checked, chbNewMailNotifications.Checked);
 					// The new entry is stored under the old ID and service, so it replaces the
 					// account being edited rather than adding one.
 					Program.account[modifyAccount.UserID, modifyAccount.Service] = mAccount;

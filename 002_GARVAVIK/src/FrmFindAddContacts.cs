@@ -746,18 +746,18 @@ namespace GARVAVIK
                 {
                     btSearch.Enabled = false;
                     btAddFromList.Enabled = true;
-                    ListViewItem lvi = lvResult.Items.Add(((string[]) result)[1]);
-                    if (((string[]) result)[2] != "&nbsp;")
+                    ListViewItem lvi = lvResult.Items.Add(result[1]);
+                    if (result[2] != "&nbsp;")
                     {
-                        lvi.SubItems.Add(((string[]) result)[2]);
+                        lvi.SubItems.Add(result[2]);
                     }
                     else
                     {
                         lvi.SubItems.Add("");
                     }
-                    if (((string[]) result)[3] != "&nbsp;")
+                    if (result[3] != "&nbsp;")
                     {
-                        lvi.SubItems.Add(((string[]) result)[3]);
+                        lvi.SubItems.Add(result[3]);
                     }
                     else
                     {
@@ -766,9 +766,9 @@ namespace GARVAVIK
                     // The e-mail column is built from the ID plus the domain for the selected
                     // Yahoo network.
                     if (icbServices.Text == "Yahoo")
-                        lvi.SubItems.Add(((string[])result)[1] + "@yahoo.com");
+                        lvi.SubItems.Add(result[1] + "@yahoo.com");
                     else
-                        lvi.SubItems.Add(((string[])result)[1] + "@yahoo.co.jp");
+                        lvi.SubItems.Add(result[1] + "@yahoo.co.jp");
                         
                     // The widths 140 + 70 + 70 + 190 add up to 470, which fits inside the
                     // 485-pixel list.

@@ -240,15 +240,15 @@ namespace GARVAVIK
 			// SelectedIndex is -1 when no item is selected. That happens after Items.Clear and
 			// when the user deselects. Only a real index is passed to loadPagePOP3, so the page is
 			// never loaded with -1.
-			int go = lsAccountListPOP3.SelectedIndex;
-			if (go == -1)
+			int selectedIndex = lsAccountListPOP3.SelectedIndex;
+			if (selectedIndex == -1)
 			{
 				btRemoveUsername.Enabled = false;
 			}
 			else
 			{
 				btRemoveUsername.Enabled = true;
-				loadPagePOP3(go);
+				loadPagePOP3(selectedIndex);
 			}
 		}
 
@@ -885,7 +885,7 @@ namespace GARVAVIK
 			PageYahooJapan yahooJapanTemplate = Program.configInfo.PageYahooJapan;
 			PageSkype skypeTemplate = Program.configInfo.PageSkype;
 			PageFile fileTemplate = Program.configInfo.PageFile;
-			PageGoggle GattoTemplate = Program.configInfo.PageGoggle;
+			PageGoggle googleTemplate = Program.configInfo.PageGoggle;
 			TypingNotify isTypingTemplate = Program.configInfo.TypingNotify;
 			PageArchive archiveTemplate = Program.configInfo.PageArchive;
 			PageAIM aimInfoTemplate = Program.configInfo.PageAIM;
@@ -909,7 +909,7 @@ namespace GARVAVIK
 			loadPageYahooJapan(yahooJapanTemplate);
 			loadPageSkype(skypeTemplate);
 			loadPageFile(fileTemplate);
-			loadPageGoggle(GattoTemplate);
+			loadPageGoggle(googleTemplate);
 			loadTypingNotify(isTypingTemplate);
 			loadPageArchive(archiveTemplate);
 			loadPageAIM(aimInfoTemplate);
@@ -1117,23 +1117,19 @@ namespace GARVAVIK
 				// only one can be shown at a time.
 				if(pal.AlertWhen ==0)
 				{
-					AlertContactOnline aco = Program.configInfo.AlertContactOnline;
-					loadAlertOnline(aco);
+					loadAlertOnline(Program.configInfo.AlertContactOnline);
 				}
 				else if (pal.AlertWhen==1)
 				{
-					AlertContactOffline acof = Program.configInfo.AlertContactOffline;
-					loadAlertOffline(acof);
+					loadAlertOffline(Program.configInfo.AlertContactOffline);
 				}
 				else if(pal.AlertWhen==2)
 				{
-					AlertReceiveMessange arm = Program.configInfo.AlertReceiveMessange;
-					loadAlertReceiveMessage(arm);
+					loadAlertReceiveMessage(Program.configInfo.AlertReceiveMessange);
 				}
 				else if(pal.AlertWhen==3)
 				{
-					AlertReceiveEmail are = Program.configInfo.AlertReceiveEmail;
-					loadAlertReceiveEmail(are);
+					loadAlertReceiveEmail(Program.configInfo.AlertReceiveEmail);
 				}
 				// This runs after the sub-record is loaded, so a disabled alert sound overrides
 				// the play-sound value that record just set. Enabled is never set back to true in

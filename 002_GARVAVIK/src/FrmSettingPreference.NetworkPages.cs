@@ -171,8 +171,8 @@ namespace GARVAVIK
                 this.txtExternalIP.Text=pi.ExternalProxyIP;
                 this.chkExternalIP.Checked=pi.CheckProxyIP;
                 this.chkAuthenticationICQ.Checked= pi.Authentication;
-                // Credential fields follow the authentication flag; lines 172-173 set the same two
-                // fields again from the checkbox just assigned, giving the same result.
+                // Credential fields follow the authentication flag; the last two lines of this block
+                // set the same two fields again from the checkbox just assigned, giving the same result.
                 this.txtUserProxyICQ.Enabled=pi.Authentication;
                 this.txtPasswordProxyICQ.Enabled=pi.Authentication;
                 this.lbUserProxyICQ.Enabled=pi.Authentication;
@@ -232,7 +232,7 @@ namespace GARVAVIK
                 this.chkTimeOut.Checked=pm.DisplayTime;
                 this.txtLogServerMSN.Text=pm.LoginServer;
                 this.maskPortMSN.Text=pm.Port;
-                this.chkUseHTTPMSN.Checked=pm.UseHTML;
+                this.chkUseHTTPMSN.Checked=pm.UseHTTP;
                 this.cbProxyTypeMSN.Text=pm.ProxyType;
                 this.chkVoidChatMSN.Checked=pm.VoidChat;
                 this.chkVieoMSN.Checked=pm.VideoChat;
@@ -297,10 +297,10 @@ namespace GARVAVIK
                                 }
                                 if (count > 1)
                                 {
-                                    string svn = "";
-                                    svn = this.txtPOP3Server.Text.Substring(this.txtPOP3Server.Text.IndexOf('.') + 1);
+                                    string mailDomain = "";
+                                    mailDomain = this.txtPOP3Server.Text.Substring(this.txtPOP3Server.Text.IndexOf('.') + 1);
 
-                                    this.fullName = this.txtUserNamePOP3.Text + "@" + svn;
+                                    this.fullName = this.txtUserNamePOP3.Text + "@" + mailDomain;
 
                                 }
 
@@ -509,9 +509,9 @@ namespace GARVAVIK
                                             }
                                             if (count > 1)
                                             {
-                                                string svn = "";
-                                                svn = this.txtPOP3Server.Text.Substring(this.txtPOP3Server.Text.IndexOf('.') + 1);
-                                                this.fullName = this.txtUserNamePOP3.Text + "@" + svn;
+                                                string mailDomain = "";
+                                                mailDomain = this.txtPOP3Server.Text.Substring(this.txtPOP3Server.Text.IndexOf('.') + 1);
+                                                this.fullName = this.txtUserNamePOP3.Text + "@" + mailDomain;
 
                                             }
 

@@ -641,7 +641,7 @@ namespace GARVAVIK
 					lvIndex.Text = "";
 					lvAccountIcon.Items.Add( lvIndex);
 
-					pbAccountIcon.Image = (System.Drawing.Image)(this.ilAccountIcon.Images[currentImage]);
+					pbAccountIcon.Image = this.ilAccountIcon.Images[currentImage];
 					this.pathImage.Add((this.pathImageAvatar + "\\Avatar" + fileNameTemp).Replace('\\', Path.DirectorySeparatorChar));
 				}
 				catch(Exception err)

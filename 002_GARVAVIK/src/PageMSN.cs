@@ -79,7 +79,7 @@ namespace GARVAVIK {
             set { port = value; }
         }
 
-        public bool UseHTML {
+        public bool UseHTTP {
             get { return useHTTP; }
             set { useHTTP = value; }
         }
