@@ -1,6 +1,6 @@
 // Stand-in for the POP3 mail server and the web servers: Yahoo profile pages, Yahoo chat room list, Gmail Atom feed, avatar pictures.
 /*
- * POP3 (network "pop3" of the accounts file): USER, PASS, STAT, LIST [n], UIDL, RETR n, NOOP, QUIT, as 002_GARVAVIK/src/POP3client.cs speaks it.
+ * POP3 (network "pop3" of the accounts file): USER, PASS, STAT, LIST [n], UIDL, RETR n, NOOP, QUIT, as GARVAVIK/POP3client.cs speaks it.
  * HTTP/1.0, one request a connection, answered whole and closed (YahooProfile and YRoomList parse when the server closes):
  *   GET /<id>                         Yahoo profile page: <div id="ypfl-basics"> with "</dt> <dd>value</dd>" items (ID, then the
  *                                     profile fields) for a yahoo user, and "Yahoo! JAPAN ID" for a yahoojp user; 404 for neither.
