@@ -700,19 +700,19 @@ namespace GARVAVIK
                     this.tvContacts.Indent = 10;
                     if (!tvContacts.Nodes.ContainsKey("Online"))
                     {
-                        TreeNode miOnline = new TreeNode();
-                        miOnline.Name = "Online";
+                        TreeNode OnlineNode = new TreeNode();
+                        OnlineNode.Name = "Online";
                         // Lookups use the fixed names "Online" and "Offline". The displayed text
                         // comes from onlineNode and offlineNode and may differ from those names.
-                        miOnline.Text = onlineNode;
-                        this.tvContacts.Nodes.Add(miOnline);
+                        OnlineNode.Text = onlineNode;
+                        this.tvContacts.Nodes.Add(OnlineNode);
                     }
                     if (!tvContacts.Nodes.ContainsKey("Offline"))
                     {
-                        TreeNode miOffline = new TreeNode();
-                        miOffline.Name = "Offline";
-                        miOffline.Text = offlineNode;
-                        this.tvContacts.Nodes.Add(miOffline);
+                        TreeNode OfflineNode = new TreeNode();
+                        OfflineNode.Name = "Offline";
+                        OfflineNode.Text = offlineNode;
+                        this.tvContacts.Nodes.Add(OfflineNode);
                     }
                     if (this.miShowOfflineContacts.Checked)
                     {
