@@ -80,8 +80,7 @@ namespace GARVAVIK
                     this.btBrowseAlert.TabIndex = 7;
                        // Loading happens after the controls are back on the panel, so the values
                        // land on the controls the user sees.
-                       AlertContactOnline onl =  Program.configInfo.AlertContactOnline;
-                       this.loadAlertOnline(onl);
+                       this.loadAlertOnline(Program.configInfo.AlertContactOnline);
                        
                      
                 }
@@ -125,8 +124,7 @@ namespace GARVAVIK
                      this.txtURLSoundAlert.TabIndex = 5;
                      this.btPlaySoundAlert.TabIndex = 6;
                      this.btBrowseAlert.TabIndex = 7;
-                    AlertContactOffline off =  Program.configInfo.AlertContactOffline;
-                    this.loadAlertOffline(off);
+                    this.loadAlertOffline(Program.configInfo.AlertContactOffline);
                 }
                 // New message layout: flashing box at y 200, sound row at y 232, bottom-message
                 // box at y 264, with tab indexes 3 to 8.
@@ -172,8 +170,7 @@ namespace GARVAVIK
                     this.btPlaySoundAlert.TabIndex = 6;
                     this.btBrowseAlert.TabIndex = 7;
                     this.chkShowMessageAlertBottom.TabIndex = 8;
-                    AlertReceiveMessange m = Program.configInfo.AlertReceiveMessange;
-                    this.loadAlertReceiveMessage(m);
+                    this.loadAlertReceiveMessage(Program.configInfo.AlertReceiveMessange);
                 }
                 // E-mail layout puts the sound row first at y 200 and show-message at y 232. Tab
                 // indexes start at 4, so 3 is not used here.
@@ -219,8 +216,7 @@ namespace GARVAVIK
                     this.btBrowseAlert.TabIndex = 7;
                     this.chkShowIconAlert.TabIndex = 8;
                     this.chkShowMessageAlert.TabIndex = 9;
-                    AlertReceiveEmail r = Program.configInfo.AlertReceiveEmail;
-                    this.loadAlertReceiveEmail (r);
+                    this.loadAlertReceiveEmail(Program.configInfo.AlertReceiveEmail);
                     
                 }
             }

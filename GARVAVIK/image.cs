@@ -51,7 +51,7 @@ namespace GARVAVIK
             img = _img;
             // No file backs an image built this way, so Path is set to the current working
             // directory, not to an image file.
-            imagePath = System.Environment.CurrentDirectory.ToString();
+            imagePath = System.Environment.CurrentDirectory;
         }
         /// <summary>
         /// Đường dẫn hình ảnh
