@@ -31,6 +31,8 @@ Public Class YRoomList
     Public Event Disconnect()
 
     Public Sub Connect()
+        _roomList.Clear()
+        received.SetLength(0)
         wsClient.Connect(strProfileHost, intProfilePort)
     End Sub
 
@@ -66,7 +68,6 @@ Public Class YRoomList
         ' "&apos;".
         data2 = Replace(data2, "&apos;", "'")
         data2 = Replace(data2, "&amp;", "&")
-        data2 = Replace(data2, "&quot;", """")
 
         Dim arrData As String() = Split(data2, "<room ")
 
@@ -80,6 +81,7 @@ Public Class YRoomList
             strID = Split(strID, """")(0)
             Dim strName As String = Split(arrData(j), "name=""")(1)
             strName = Split(strName, """")(0)
+            strName = Replace(strName, "&quot;", """")
             newRoom.ID = CInt(strID)
             newRoom.Name = strName
 

@@ -42,7 +42,8 @@ Public Class ServerTests
     Public Sub New()
         File.WriteAllLines(accounts, {"user yahoo alice apple", "user yahoo bob banana",
                                       "contact yahoo alice Friends bob", "contact yahoo bob Friends alice"}.Concat(
-                           Enumerable.Range(1, 60).Select(Function(i) "room 1600004725 " & (1600326500 + i) & " Room" & i)))
+                           Enumerable.Range(1, 60).Select(Function(i) "room 1600004725 " & (1600326500 + i) & " Room" & i)).Concat(
+                           {"room 1600004725 1600326561 Say ""hi"" here"}))
         server = StandIn.Server.Start(accounts, 0, 0, 0, 0, 0)
     End Sub
 
@@ -77,7 +78,7 @@ Public Class ServerTests
     End Sub
 
     <Fact>
-    Public Sub RoomList_LongerThanOneRead_IsReadWhole()
+    Public Sub RoomList_LongerThanOneRead_IsReadWholeOnceWithQuotedNames()
         Dim rooms As New YRoomList("127.0.0.1", server.Ports(4)), completed As Integer
         AddHandler rooms.Completed, Sub() Interlocked.Increment(completed)
         rooms.CatRoom = "1600004725"
@@ -85,7 +86,13 @@ Public Class ServerTests
         Assert.True(SpinWait.SpinUntil(Function() completed > 0, 5000), "Completed not raised")
         Thread.Sleep(300)
         Assert.Equal(1, completed)
-        Assert.Equal(60, rooms.RoomListCount)
+        Assert.Equal(61, rooms.RoomListCount)
         Assert.Equal("Room60", rooms(59).Name)
+        Assert.Equal("Say ""hi"" here", rooms(60).Name)
+
+        ' Asked again, the list holds the rooms once.
+        rooms.Connect()
+        Assert.True(SpinWait.SpinUntil(Function() completed = 2, 5000), "Completed not raised again")
+        Assert.Equal(61, rooms.RoomListCount)
     End Sub
 End Class
