@@ -47,6 +47,7 @@ Partial Public Class YahooClient
             Dim buf As Byte() = New Byte(_packetSize - 1) {}
             socket.BeginReceive(buf, 0, buf.Length, SocketFlags.None, AddressOf ReceiveCallBack, buf)
         Catch ex As Exception
+            RaiseEvent Disconect()
         End Try
     End Sub
 
