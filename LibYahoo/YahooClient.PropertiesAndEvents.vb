@@ -416,7 +416,7 @@ Partial Public Class YahooClient
                 Next
             Loop
 
-            If PTime = -1 Then
+            If intTimesFaild > intTimesOK Then
                 RaiseEvent DisconnectError("Ping to server : " + p.GetLastError().Description + " . Please check your network ! ")
                 arrDebug.Add("Ping to server : " + p.GetLastError().Description)
             End If
