@@ -24,6 +24,7 @@ Public Class YahooProfile
     Sub New()
     End Sub
     Public Sub Connect()
+        strParse = "" : intPerson = 0
         wsClient.Connect(strProfileHost, intProfilePort)
     End Sub
 
